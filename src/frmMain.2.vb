@@ -113,6 +113,8 @@ Partial Public Class frmMain
     '   終了処理
     '------------------------------------------------------------------------------------------------
     Private Sub frmMain_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        ' Application.Exit below closes this form again; that second closing has nothing to do.
+        If e.CloseReason = CloseReason.ApplicationExitCall Then Exit Sub
         Try
             'フォームのサイズの保存
             If Me.WindowState <> FormWindowState.Minimized Then
@@ -163,7 +165,7 @@ Partial Public Class frmMain
         'Femap出力メニュー非表示
         MnuFemapExeOutput.Visible = False
         'スプレッド初期化処理
-        ret = SprClear(SprInput)
+        ret = SprInitAll(SprInput)
         If ret.Length <> 0 Then
             MessageBox.Show(ret, "エラー", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Exit Sub

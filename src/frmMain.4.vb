@@ -72,7 +72,7 @@ Partial Public Class frmMain
                                             ' The edited cell is reselected before the message so
                                             ' the user returns to the path cell.
                                             .SetActiveCell(e.Row, e.Column)
-                                            MessageBox.Show("テキスト形式の" & .RowHeader.Cells(2, 0).Text & Main.FileTable & "は存在しません。", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                                            MessageBox.Show("テキスト形式の" & .RowHeader.Cells(e.Row, 0).Text & Main.FileTable & "は存在しません。", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                             FlagSheetChange = True
                                             Exit Sub
                                         End If
@@ -81,7 +81,7 @@ Partial Public Class frmMain
                                     If Main.FileTable.Length <> 0 Then
                                         If Not File.Exists(Main.FileTable) Then
                                             .SetActiveCell(e.Row, e.Column)
-                                            MessageBox.Show("テキスト形式の" & .RowHeader.Cells(2, 0).Text & Main.FileTable & "は存在しません。", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                                            MessageBox.Show("テキスト形式の" & .RowHeader.Cells(e.Row, 0).Text & Main.FileTable & "は存在しません。", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                             FlagSheetChange = True
                                             Exit Sub
                                         End If
