@@ -173,19 +173,19 @@ Partial Module MdInput
                 For i = 5 To 4 + BarDimSt
                     If Double.TryParse(str(i), a) Then
                         If a < 0 Then
-                            Return numRow.ToString & "行目の梁プロパティデータのdim" & str(i - 4).ToString.Trim & "をチェックして下さい。" & vbLf & "Dim" & str(i - 4).ToString.Trim & "は0以上を入力して下さい。"
+                            Return numRow.ToString & "行目の梁プロパティデータのdim" & (i - 4).ToString & "をチェックして下さい。" & vbLf & "Dim" & (i - 4).ToString & "は0以上を入力して下さい。"
                         End If
                     Else
-                        Return numRow.ToString & "行目の梁プロパティデータのdim" & str(i - 4).ToString.Trim & "をチェックして下さい。" & vbLf & "Dim" & str(i - 4).ToString.Trim & "には実数を入力して下さい。"
+                        Return numRow.ToString & "行目の梁プロパティデータのdim" & (i - 4).ToString & "をチェックして下さい。" & vbLf & "Dim" & (i - 4).ToString & "には実数を入力して下さい。"
                     End If
 
                     '各寸法のdimをチェック(未定義dimが存在する場合)
                     If str(i).Trim.Length = 0 Then
-                        Return numRow.ToString & "行目の梁プロパティデータのdim" & str(i - 4).ToString.Trim & "をチェックして下さい。" & vbLf & "Dim" & str(i - 4).ToString.Trim & "は必ず入力して下さい。"
+                        Return numRow.ToString & "行目の梁プロパティデータのdim" & (i - 4).ToString & "をチェックして下さい。" & vbLf & "Dim" & (i - 4).ToString & "は必ず入力して下さい。"
                     Else
                         If Double.TryParse(str(i), a) Then
                             If a < 0 Then
-                                Return numRow.ToString & "行目の梁プロパティデータのdim" & str(i - 4).ToString.Trim & "をチェックして下さい。" & vbLf & "Dim" & str(i - 4).ToString.Trim & "は0以上を入力して下さい。"
+                                Return numRow.ToString & "行目の梁プロパティデータのdim" & (i - 4).ToString & "をチェックして下さい。" & vbLf & "Dim" & (i - 4).ToString & "は0以上を入力して下さい。"
                             End If
                             Select Case i
                                 Case 5

@@ -15,7 +15,6 @@ Partial Module MdOutput
             Dim maxL As Integer = 0
             Dim blnH As Boolean = True
             Dim tmaxL As Object = 0
-            Dim preOut1 As Integer = 0
             Dim preOut2 As Integer = 0
 
             ' An empty bar list counts as success and writes nothing, not even the header.
@@ -192,58 +191,32 @@ Partial Module MdOutput
                         '断面リスト時
                         'di(1)-(6)
                         ' di(1)
-                        If blnH = True OrElse .di1 <> Ba(preOut1).di1 Then
-                            sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .di1)
-                        Else
-                            sData = sData & " ," & Space(FmtL.DouW)
-                        End If
+                        sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .di1)
 
                         ' di(2)
                         If .di2 <> 0 Then
-                            If blnH = True OrElse .di2 <> Ba(preOut1).di2 Then
-                                sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .di2)
-                            Else
-                                sData = sData & " ," & Space(FmtL.DouW)
-                            End If
+                            sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .di2)
 
                             ' di(3)
                             If .di3 <> 0 Then
-                                If blnH = True OrElse .di3 <> Ba(preOut1).di3 Then
-                                    sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .di3)
-                                Else
-                                    sData = sData & " ," & Space(FmtL.DouW)
-                                End If
+                                sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .di3)
 
                                 ' di(4)
                                 If .di4 <> 0 Then
-                                    If blnH = True OrElse .di4 <> Ba(preOut1).di4 Then
-                                        sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .di4)
-                                    Else
-                                        sData = sData & " ," & Space(FmtL.DouW)
-                                    End If
+                                    sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .di4)
 
                                     ' di(5)
                                     If .di5 <> 0 Then
-                                        If blnH = True OrElse .di5 <> Ba(preOut1).di5 Then
-                                            sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .di5)
-                                        Else
-                                            sData = sData & " ," & Space(FmtL.DouW)
-                                        End If
+                                        sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .di5)
 
                                         ' di(6)
                                         If .di6 <> 0 Then
-                                            If blnH = True OrElse .di6 <> Ba(preOut1).di6 Then
-                                                sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .di6)
-                                            Else
-                                                sData = sData & " ," & Space(FmtL.DouW)
-                                            End If
+                                            sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .di6)
                                         End If
                                     End If
                                 End If
                             End If
                         End If
-
-                        preOut1 = gid1
                     End If
 
                     'データ出力

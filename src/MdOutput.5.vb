@@ -15,6 +15,8 @@ Partial Module MdOutput
                 Dim iel_PR As Integer = 0           '圧力データ番号
                 Dim iel_Fe As Integer = 0
                 Dim iln As Integer = 0
+                Dim ivc As Integer = 0              '一つ前のベクトルのデータ
+                Dim ipc As Integer = 0              '一つ前の係数(PC,PB)のデータ
                 Dim s As String = ""
                 Dim TitleLength As Integer = 0 'デフォルトは何も設定しない
                 Dim wFirst As Boolean = True
@@ -207,37 +209,39 @@ Partial Module MdOutput
                             '
                             Select Case .iType
                                 Case 11, 31 To 36, 41 To 46, 51 To 56, 61 To 66
-                                    ' Components are compared with Lo(iln), and iln only moves
-                                    ' when a type 31 row is written. So the baseline is the last
-                                    ' type 31 row, not the row just before. TypeSame forces all
-                                    ' three values on the first row of a run of force-type rows.
-                                    If TypeSame OrElse .Loadx <> Lo(iln).Loadx Then
+                                    ' Components are compared with Lo(ivc), the last row of this
+                                    ' group, from which the reader fills a blank component.
+                                    ' TypeSame forces all three values on the first row of a run
+                                    ' of force-type rows.
+                                    If TypeSame OrElse .Loadx <> Lo(ivc).Loadx Then
                                         s = s & " ," & FormDou(FmtL.DouW, FmtL.DouD, .Loadx)
                                     Else
                                         s = s & " ," & Space(FmtL.DouW)
                                     End If
-                                    If TypeSame OrElse .Loady <> Lo(iln).Loady Then
+                                    If TypeSame OrElse .Loady <> Lo(ivc).Loady Then
                                         s = s & " ," & FormDou(FmtL.DouW, FmtL.DouD, .Loady)
                                     Else
                                         s = s & " ," & Space(FmtL.DouW)
                                     End If
-                                    If TypeSame OrElse .Loadz <> Lo(iln).Loadz Then
+                                    If TypeSame OrElse .Loadz <> Lo(ivc).Loadz Then
                                         s = s & " ," & FormDou(FmtL.DouW, FmtL.DouD, .Loadz)
                                     Else
                                         s = s & " ," & Space(FmtL.DouW)
                                     End If
+                                    ivc = iel
 
                                 Case 71 To 76, 81 To 86
-                                    If TypeSame OrElse .Loadx <> Lo(iln).Loadx Then
+                                    If TypeSame OrElse .Loadx <> Lo(ipc).Loadx Then
                                         s = s & " ," & FormDou(FmtL.DouW, FmtL.DouD, .Loadx)
                                     Else
                                         s = s & " ," & Space(FmtL.DouW)
                                     End If
-                                    If TypeSame OrElse .Loady <> Lo(iln).Loady Then
+                                    If TypeSame OrElse .Loady <> Lo(ipc).Loady Then
                                         s = s & " ," & FormDou(FmtL.DouW, FmtL.DouD, .Loady)
                                     Else
                                         s = s & " ," & Space(FmtL.DouW)
                                     End If
+                                    ipc = iel
 
                             End Select
                             '荷重値
@@ -336,9 +340,9 @@ Partial Module MdOutput
                                 wFile.WriteLine("$　固有値解析データ")
                                 wFile.WriteLine("$----------------------------------------------------")
                             End If
-                            ' One EL line is written per entry, with the maximum frequency. No
+                            ' One EI line is written per entry, with the maximum frequency. No
                             ' fields are blanked here.
-                            s = "EL    ," & FormInt(FmtL.IntW, .id) & " ," & FormDou(FmtL.DouW, FmtL.DouD, .FreqMax)  '最大振動数　2016.01.12 追加
+                            s = "EI    ," & FormInt(FmtL.IntW, .id) & " ," & FormDou(FmtL.DouW, FmtL.DouD, .FreqMax)  '最大振動数　2016.01.12 追加
                             wFile.WriteLine(s)
                             wFirst = False
                         End With

@@ -364,6 +364,7 @@ Partial Module MdOutput
 
                     wFile.WriteLine(sText)
 
+                    matO = mat
                     bFirst = False
                 End If
             Next
@@ -440,6 +441,16 @@ Partial Module MdOutput
                         sText &= " ," & FormDou(FmtL.DouW, FmtL.DouD, d.thic)
                     Else
                         sText &= " ," & Space(FmtL.DouW)
+                    End If
+                    If bFirst = True OrElse d.ElemShape <> Sh(shO).ElemShape Then
+                        sText &= " ," & FormInt(FmtL.IntW, d.ElemShape)
+                    Else
+                        sText &= " ," & Space(FmtL.IntW)
+                    End If
+                    If bFirst = True OrElse d.mappedlevel <> Sh(shO).mappedlevel Then
+                        sText &= " ," & FormInt(FmtL.IntW, d.mappedlevel)
+                    Else
+                        sText &= " ," & Space(FmtL.IntW)
                     End If
                     wFile.WriteLine(sText)
 
