@@ -925,14 +925,28 @@ Partial Module MdOutput
                         Cmd = Cmd & " ," & FormInt(FmtL.IntW, .inc)
                     End If
                     Cmd = Cmd & " ," & FormInt(FmtL.IntW, .numElem)
-                    Cmd = Cmd & " ," & FormDou(FmtL.DouW, FmtL.DouD, .meshSize)
-                    Cmd = Cmd & " ," & FormInt(FmtL.IntW, .minLine)
-                    Cmd = Cmd & " ," & FormInt(FmtL.IntW, .minClosed)
-                    Cmd = Cmd & " ," & FormInt(FmtL.IntW, .minOther)
+                    'エレメント数を指定した時 (0:計算 以外)、エレメントサイズと最小分割数は空欄
+                    If .numElem = 0 Then
+                        Cmd = Cmd & " ," & FormDou(FmtL.DouW, FmtL.DouD, .meshSize)
+                        Cmd = Cmd & " ," & FormInt(FmtL.IntW, .minLine)
+                        Cmd = Cmd & " ," & FormInt(FmtL.IntW, .minClosed)
+                        Cmd = Cmd & " ," & FormInt(FmtL.IntW, .minOther)
+                    Else
+                        Cmd = Cmd & " ," & Space(FmtL.DouW)
+                        Cmd = Cmd & " ," & Space(FmtL.IntW)
+                        Cmd = Cmd & " ," & Space(FmtL.IntW)
+                        Cmd = Cmd & " ," & Space(FmtL.IntW)
+                    End If
                     Cmd = Cmd & " ," & FormInt(FmtL.IntW, .biasMethod)
                     Cmd = Cmd & " ," & FormInt(FmtL.IntW, .spacing)
-                    Cmd = Cmd & " ," & FormDou(FmtL.DouW, FmtL.DouD, .bias)
-                    Cmd = Cmd & " ," & FormInt(FmtL.IntW, .biasLoc)
+                    '分割方法が等間隔 (0) の時、バイアス値とバイアス位置は空欄
+                    If .biasMethod <> 0 Then
+                        Cmd = Cmd & " ," & FormDou(FmtL.DouW, FmtL.DouD, .bias)
+                        Cmd = Cmd & " ," & FormInt(FmtL.IntW, .biasLoc)
+                    Else
+                        Cmd = Cmd & " ," & Space(FmtL.DouW)
+                        Cmd = Cmd & " ," & Space(FmtL.IntW)
+                    End If
 
                     wFile.WriteLine(Cmd)
 
