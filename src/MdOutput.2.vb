@@ -15,7 +15,6 @@ Partial Module MdOutput
             Dim maxL As Integer = 0
             Dim blnH As Boolean = True
             Dim tmaxL As Object = 0
-            Dim preOut2 As Integer = 0
 
             ' An empty bar list counts as success and writes nothing, not even the header.
             If num.Bar = 0 Then Return ""
@@ -73,120 +72,117 @@ Partial Module MdOutput
                     If .Type = "INPUT" Then
                         '入力モード時
                         '断面積
-                        If blnH = True OrElse .a <> Ba(preOut2).a Then
+                        If blnH = True OrElse .a <> 0 Then
                             sData = sData & " ," & FormExp(FmtL.ExpW, FmtL.ExpD, .a)
                         Else
                             sData = sData & " ," & Space(FmtL.ExpW)
                         End If
 
                         'I1
-                        If blnH = True OrElse .i1 <> Ba(preOut2).i1 Then
+                        If blnH = True OrElse .i1 <> 0 Then
                             sData = sData & " ," & FormExp(FmtL.ExpW, FmtL.ExpD, .i1)
                         Else
                             sData = sData & " ," & Space(FmtL.ExpW)
                         End If
 
                         'I2
-                        If blnH = True OrElse .i2 <> Ba(preOut2).i2 Then
+                        If blnH = True OrElse .i2 <> 0 Then
                             sData = sData & " ," & FormExp(FmtL.ExpW, FmtL.ExpD, .i2)
                         Else
                             sData = sData & " ," & Space(FmtL.ExpW)
                         End If
 
                         'J
-                        If blnH = True OrElse .j <> Ba(preOut2).j Then
+                        If blnH = True OrElse .j <> 0 Then
                             sData = sData & " ," & FormExp(FmtL.ExpW, FmtL.ExpD, .j)
                         Else
                             sData = sData & " ," & Space(FmtL.ExpW)
                         End If
 
                         '非構造質量
-                        If blnH = True OrElse .nsm <> Ba(preOut2).nsm Then
+                        If blnH = True OrElse .nsm <> 0 Then
                             sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .nsm)
                         Else
                             sData = sData & " ," & Space(FmtL.DouW)
                         End If
 
                         'c1
-                        If blnH = True OrElse .c1 <> Ba(preOut2).c1 Then
+                        If blnH = True OrElse .c1 <> 0 Then
                             sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .c1)
                         Else
                             sData = sData & " ," & Space(FmtL.DouW)
                         End If
 
                         'c2
-                        If blnH = True OrElse .c2 <> Ba(preOut2).c2 Then
+                        If blnH = True OrElse .c2 <> 0 Then
                             sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .c2)
                         Else
                             sData = sData & " ," & Space(FmtL.DouW)
                         End If
 
                         'd1
-                        If blnH = True OrElse .d1 <> Ba(preOut2).d1 Then
+                        If blnH = True OrElse .d1 <> 0 Then
                             sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .d1)
                         Else
                             sData = sData & " ," & Space(FmtL.DouW)
                         End If
 
                         'd2
-                        If blnH = True OrElse .d2 <> Ba(preOut2).d2 Then
+                        If blnH = True OrElse .d2 <> 0 Then
                             sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .d2)
                         Else
                             sData = sData & " ," & Space(FmtL.DouW)
                         End If
 
                         'e1
-                        If blnH = True OrElse .e1 <> Ba(preOut2).e1 Then
+                        If blnH = True OrElse .e1 <> 0 Then
                             sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .e1)
                         Else
                             sData = sData & " ," & Space(FmtL.DouW)
                         End If
 
                         'e2
-                        If blnH = True OrElse .e2 <> Ba(preOut2).e2 Then
+                        If blnH = True OrElse .e2 <> 0 Then
                             sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .e2)
                         Else
                             sData = sData & " ," & Space(FmtL.DouW)
                         End If
 
                         'f1
-                        If blnH = True OrElse .f1 <> Ba(preOut2).f1 Then
+                        If blnH = True OrElse .f1 <> 0 Then
                             sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .f1)
                         Else
                             sData = sData & " ," & Space(FmtL.DouW)
                         End If
 
                         'f2
-                        If blnH = True OrElse .f2 <> Ba(preOut2).f2 Then
+                        If blnH = True OrElse .f2 <> 0 Then
                             sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .f2)
                         Else
                             sData = sData & " ," & Space(FmtL.DouW)
                         End If
 
                         'k1
-                        If blnH = True OrElse .k1 <> Ba(preOut2).k1 Then
+                        If blnH = True OrElse .k1 <> 0 Then
                             sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .k1)
                         Else
                             sData = sData & " ," & Space(FmtL.DouW)
                         End If
 
                         'k2
-                        If blnH = True OrElse .k2 <> Ba(preOut2).k2 Then
+                        If blnH = True OrElse .k2 <> 0 Then
                             sData = sData & " ," & FormDou(FmtL.DouW, FmtL.DouD, .k2)
                         Else
                             sData = sData & " ," & Space(FmtL.DouW)
                         End If
 
                         'i12
-                        If blnH = True OrElse .i12 <> Ba(preOut2).i12 Then
+                        If blnH = True OrElse .i12 <> 0 Then
                             sData = sData & " ," & FormExp(FmtL.ExpW, FmtL.ExpD, .i12)
                         Else
                             sData = sData & " ," & Space(FmtL.ExpW)
                         End If
 
-                        ' This is set only after an INPUT row, so later INPUT rows skip over
-                        ' section-list rows when they compare values.
-                        preOut2 = gid1
                     ElseIf Not (.Type.Substring(0, 1) = "J" Or .Type.Substring(0, 1) = "U") AndAlso .di1 <> 0 Then
                         '断面リスト時
                         'di(1)-(6)
