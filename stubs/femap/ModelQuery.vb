@@ -18,10 +18,18 @@ Namespace femap
             Return Elems.Values.Where(Function(e) e.GeomType = geomType AndAlso e.GeomID = geomID).Select(Function(e) e.ID).ToArray()
         End Function
 
-        ''' <summary>IDs of the nodes on a geometry entity: the nodes of its elements and the
-        ''' nodes made on it, in ascending order.</summary>
+        ''' <summary>IDs of the nodes on a geometry entity: the nodes of its elements, the
+        ''' nodes made on it and, on a curve, every node lying on it, in ascending order.</summary>
         Friend Function NodesOn(geomType As Integer, geomID As Integer) As Integer()
             Dim ids As New SortedSet(Of Integer)
+            Dim c As Curve = Nothing
+            If geomType = zDataType.FT_CURVE AndAlso Curves.TryGetValue(geomID, c) Then
+                Dim tol As Double = Tolerance * Math.Max(1, CurveLength(c))
+                For Each n As Node In Nodes.Values
+                    Dim xyz As Double() = {n.x, n.y, n.z}
+                    If Dist(CurveAt(c, ParamAt(c, xyz)), xyz) <= tol Then ids.Add(n.ID)
+                Next
+            End If
             For Each e As Elem In Elems.Values
                 If e.GeomType = geomType AndAlso e.GeomID = geomID Then
                     For Each n As Integer In e.node
