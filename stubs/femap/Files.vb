@@ -1,5 +1,7 @@
 ' Stand-in for the FEMAP API (COM library "femap"): writing the model (NASTRAN bulk deck,
-' model file), reading DXF, and putting loads on geometry onto the mesh.
+' model file), reading DXF, and putting loads on geometry onto the mesh. It writes NASTRAN decks
+' only: feFileWriteAnsys, feFileWriteAbaqus, feFileWriteDyna and feFileWriteMarc answer 0 and
+' write no file.
 Imports System.Globalization
 Imports System.IO
 Imports System.Text
