@@ -1,7 +1,7 @@
 ' Stand-in for the FEMAP API (COM library "femap"): writing the model (NASTRAN bulk deck,
-' model file), reading DXF, and putting loads on geometry onto the mesh. It writes NASTRAN decks
-' only: feFileWriteAnsys, feFileWriteAbaqus, feFileWriteDyna and feFileWriteMarc answer 0 and
-' write no file.
+' model file) and putting loads on geometry onto the mesh. It writes NASTRAN decks only:
+' feFileWriteAnsys, feFileWriteAbaqus, feFileWriteDyna and feFileWriteMarc answer 0 and write no
+' file.
 Imports System.Globalization
 Imports System.IO
 Imports System.Text
@@ -386,98 +386,6 @@ Namespace femap
                 l.Put(l.NextEmptyID())
             Next
             LoadSets(sid).IsExpanded = True
-            Return -1
-        End Function
-
-        ''' <summary>Reads the points and lines (LINE, POLYLINE/LWPOLYLINE vertices), arcs and
-        ''' circles of a DXF file as points and curves.</summary>
-        Public Function feFileReadDxf(ByVal prompt As Boolean, ByVal path As String, ByVal a As Boolean, ByVal b As Boolean, ByVal c As Boolean,
-                                      ByVal d As Boolean, ByVal e As Boolean, ByVal f As Boolean, ByVal g As Boolean, ByVal h As Boolean,
-                                      ByVal i As Boolean, ByVal tol As Double) As Integer
-            Dim lines As String()
-            Try
-                lines = File.ReadAllLines(path)
-            Catch ex As Exception
-                Return 0
-            End Try
-            If tol <= 0 Then tol = Tolerance
-            Dim pointAt As Func(Of Double(), Integer) =
-                Function(xyz)
-                    For Each p As Point In Points.Values
-                        If Math.Abs(p.x - xyz(0)) <= tol AndAlso Math.Abs(p.y - xyz(1)) <= tol AndAlso Math.Abs(p.z - xyz(2)) <= tol Then Return p.ID
-                    Next
-                    Return NewPoint(xyz)
-                End Function
-            Dim k As Integer = 0
-            Dim entity As String = ""
-            Dim vals As New Dictionary(Of Integer, Double)
-            Dim verts As New List(Of Double())
-            Dim flush As Action =
-                Sub()
-                    Dim v As Func(Of Integer, Double) = Function(code) If(vals.ContainsKey(code), vals(code), 0)
-                    Select Case entity
-                        Case "LINE"
-                            NewCurve(0, pointAt({v(10), v(20), v(30)}), pointAt({v(11), v(21), v(31)}))
-                        Case "CIRCLE", "ARC"
-                            Dim ctr As Double() = {v(10), v(20), v(30)}
-                            Dim r As Double = v(40)
-                            Dim a0 As Double = If(entity = "ARC", v(50), 0) * Math.PI / 180
-                            Dim a1 As Double = If(entity = "ARC", v(51), 180) * Math.PI / 180
-                            If entity = "ARC" AndAlso a1 <= a0 Then a1 += 2 * Math.PI
-                            Dim am As Double = If(entity = "ARC", (a0 + a1) / 2, a0 + Math.PI / 2)
-                            Dim ps As Integer = pointAt({ctr(0) + r * Math.Cos(a0), ctr(1) + r * Math.Sin(a0), ctr(2)})
-                            Dim pm As Integer = pointAt({ctr(0) + r * Math.Cos(am), ctr(1) + r * Math.Sin(am), ctr(2)})
-                            Dim pe As Integer = pointAt({ctr(0) + r * Math.Cos(a1), ctr(1) + r * Math.Sin(a1), ctr(2)})
-                            If entity = "ARC" Then NewCurve(1, pointAt(ctr), ps, pm, pe) Else NewCurve(2, pointAt(ctr), ps, pm)
-                        Case "POINT"
-                            pointAt({v(10), v(20), v(30)})
-                    End Select
-                    vals.Clear()
-                End Sub
-            Dim polyVerts As New List(Of Integer)
-            Dim inPoly As Boolean = False
-            Do While k + 1 < lines.Length
-                Dim code As Integer
-                If Not Integer.TryParse(lines(k).Trim(), code) Then k += 1 : Continue Do
-                Dim value As String = lines(k + 1).Trim()
-                k += 2
-                If code = 0 Then
-                    If entity = "VERTEX" Then
-                        polyVerts.Add(pointAt({If(vals.ContainsKey(10), vals(10), 0), If(vals.ContainsKey(20), vals(20), 0), If(vals.ContainsKey(30), vals(30), 0)}))
-                        vals.Clear()
-                    ElseIf entity = "LWPOLYLINE" Then
-                        For Each xy As Double() In verts
-                            polyVerts.Add(pointAt({xy(0), xy(1), 0}))
-                        Next
-                        verts.Clear()
-                        inPoly = False
-                        For j As Integer = 1 To polyVerts.Count - 1
-                            NewCurve(0, polyVerts(j - 1), polyVerts(j))
-                        Next
-                        polyVerts.Clear()
-                    Else
-                        flush()
-                    End If
-                    If value = "SEQEND" OrElse (inPoly AndAlso value <> "VERTEX") Then
-                        For j As Integer = 1 To polyVerts.Count - 1
-                            NewCurve(0, polyVerts(j - 1), polyVerts(j))
-                        Next
-                        polyVerts.Clear()
-                        inPoly = False
-                    End If
-                    If value = "POLYLINE" Then inPoly = True
-                    entity = value
-                    vals.Clear()
-                ElseIf entity = "LWPOLYLINE" AndAlso code = 10 Then
-                    verts.Add({Double.Parse(value, Inv), 0})
-                ElseIf entity = "LWPOLYLINE" AndAlso code = 20 AndAlso verts.Count > 0 Then
-                    verts(verts.Count - 1)(1) = Double.Parse(value, Inv)
-                Else
-                    Dim dv As Double
-                    If Double.TryParse(value, NumberStyles.Float, Inv, dv) Then vals(code) = dv
-                End If
-            Loop
-            Changed()
             Return -1
         End Function
 
