@@ -29,12 +29,6 @@ Namespace femap
             Y = yValues.Take(numPoints).ToArray()
             Return -1
         End Function
-        Public Function GetFunctionList(ByRef numPoints As Integer, ByRef xValues() As Double, ByRef yValues() As Double) As Integer
-            numPoints = X.Length
-            xValues = CType(X.Clone(), Double())
-            yValues = CType(Y.Clone(), Double())
-            Return -1
-        End Function
     End Class
 
     Partial Public Class model

@@ -327,12 +327,6 @@ Namespace femap
             Next
             Return -1
         End Function
-        Public Function AddSet(ByVal setID As Integer) As Integer
-            Dim s As [Set] = Nothing
-            If Not Owner.Sets.TryGetValue(setID, s) Then Return 0
-            Items.UnionWith(s.Items)
-            Return -1
-        End Function
         Public Function Remove(ByVal entID As Integer) As Integer
             Return If(Items.Remove(entID), -1, 0)
         End Function
@@ -343,9 +337,6 @@ Namespace femap
         End Function
         Public Function Count() As Integer
             Return Items.Count
-        End Function
-        Public Function IsAdded(ByVal entID As Integer) As Boolean
-            Return Items.Contains(entID)
         End Function
         Public Function Reset() As Integer
             cursor = 0

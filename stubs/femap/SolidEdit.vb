@@ -33,15 +33,6 @@ Namespace femap
             Return feSolidSlice(solidSET, planeBase, planeNormal)
         End Function
 
-        ''' <summary>Slices the solid bounded by a surface by the plane of that surface.</summary>
-        Public Function feSolidSliceAlongFace(ByVal surfaceID As Integer) As Integer
-            Dim s As Surface = Nothing
-            If Not Surfaces.TryGetValue(surfaceID, s) OrElse Not Solids.ContainsKey(s.SolidID) Then Return 0
-            Dim loopXYZ As Double()() = FaceLoop(s)
-            If loopXYZ Is Nothing Then Return 0
-            Return feSolidSlice(-s.SolidID, loopXYZ(0), LoopNormal(loopXYZ))
-        End Function
-
         ''' <summary>The target solid becomes the volume it shares with the solids of a Set, which
         ''' are deleted.</summary>
         Public Function feSolidCommon(ByVal targetSolid As Integer, ByVal solidSET As Integer) As Integer
