@@ -146,7 +146,6 @@ Namespace FarPoint.Win.Spread
         End Property
 
         Public Property FrozenColumnCount As Integer
-        Public Property FrozenRowCount As Integer
         Public Property Protect As Boolean = True
         Public Property ReferenceStyle As ReferenceStyle
         Public ReadOnly Property DefaultStyle As New StyleInfo()
@@ -236,10 +235,6 @@ Namespace FarPoint.Win.Spread
             DataArea.Data.SetValue(row, column, value)
             Invalidate()
         End Sub
-
-        Public Function GetText(row As Integer, column As Integer) As String
-            Return DataArea.TextAt(row, column)
-        End Function
 
         Public Sub SetText(row As Integer, column As Integer, value As String)
             DataArea.SetText(row, column, value)
