@@ -37,7 +37,7 @@ Namespace FarPoint.Win.Spread
                 Dim n = 1
                 While Not names.Add(unique)
                     n += 1
-                    unique = Left(name, 31 - 2 - n.ToString().Length) & "(" & n & ")"
+                    unique = name.Substring(0, Math.Min(name.Length, 31 - 2 - n.ToString().Length)) & "(" & n & ")"
                 End While
                 Dim ws = book.CreateSheet(unique)
                 Dim rowOffset = If(colHeaders, sheet.ColumnHeaderRowCount, 0)
@@ -55,10 +55,6 @@ Namespace FarPoint.Win.Spread
                 book.Write(fs)
             End Using
             Return True
-        End Function
-
-        Private Shared Function Left(s As String, length As Integer) As String
-            Return s.Substring(0, Math.Min(s.Length, Math.Max(0, length)))
         End Function
 
         ''' <summary>Writes the stored cells of an area, shifted by the given offsets; numbers stay numbers.</summary>
