@@ -1,8 +1,8 @@
 ' Stand-in for the Windows command processor (cmd.exe) running a batch file, and for its fc
 ' command (file compare, text mode). "cmd /c バッチファイル" runs the file's lines one by one: fc with
-' its output redirected by > or >>, and @, echo, rem, cd and pause; %% stands for %. Batch files,
-' fc's input and its output are in code page 932 (Shift_JIS), as on a Japanese Windows. Paths written
-' with \ are taken with the host's separator.
+' its output redirected by > or >>; %% stands for %. Batch files, fc's input and its output are in
+' code page 932 (Shift_JIS), as on a Japanese Windows. Paths written with \ are taken with the
+' host's separator.
 Option Strict On
 Option Explicit On
 
@@ -12,7 +12,6 @@ Imports System.Text
 
 Module Cmd
     Private ReadOnly Sjis As Encoding = Encoding.GetEncoding(932)
-    Private EchoOn As Boolean = True
     ' fc's defaults: up to 100 differing lines are buffered (/LB100), and 2 equal lines resync (/2).
     Private Const FC_BUFFER As Integer = 100
     Private Const FC_RESYNC As Integer = 2
@@ -42,14 +41,11 @@ Module Cmd
     ' Runs one line of the batch file and returns its error level.
     Private Function RunLine(ByVal line As String) As Integer
         Dim cmdLine As String = line.Trim()
-        Dim quiet As Boolean = cmdLine.StartsWith("@")
-        If quiet Then cmdLine = cmdLine.Substring(1).Trim()
-        If cmdLine.Length = 0 OrElse cmdLine.StartsWith("::") Then Return 0
+        If cmdLine.Length = 0 Then Return 0
         Dim argv As List(Of String) = SplitArgs(cmdLine)
         Dim word As String = argv(0)
         Dim verb As String = word.ToLower()
-        If verb = "rem" Then Return 0
-        If EchoOn AndAlso Not quiet Then Console.WriteLine(Directory.GetCurrentDirectory() & ">" & cmdLine)
+        Console.WriteLine(Directory.GetCurrentDirectory() & ">" & cmdLine)
         cmdLine = cmdLine.Replace("%%", "%")
 
         ' Redirection: the first > or >> outside quotes; the rest of the line names the file.
@@ -80,36 +76,6 @@ Module Cmd
         End If
         Try
             Select Case verb
-                Case "echo"
-                    Dim text As String = cmdLine.Substring(4).Trim()
-                    If text.ToLower() = "off" Then
-                        EchoOn = False
-                    ElseIf text.ToLower() = "on" Then
-                        EchoOn = True
-                    ElseIf text.Length = 0 Then
-                        out.WriteLine("ECHO は " & If(EchoOn, "<ON>", "<OFF>") & " です。")
-                    Else
-                        out.WriteLine(cmdLine.Substring(5))
-                    End If
-                    Return 0
-                Case "cd", "chdir"
-                    If argv.Count > 1 AndAlso argv(1).ToLower() = "/d" Then argv.RemoveAt(1)
-                    If argv.Count = 1 Then
-                        out.WriteLine(Directory.GetCurrentDirectory())
-                        Return 0
-                    End If
-                    Try
-                        Directory.SetCurrentDirectory(HostPath(argv(1)))
-                    Catch ex As Exception
-                        Console.Error.WriteLine("指定されたパスが見つかりません。")
-                        Return 1
-                    End Try
-                    Return 0
-                Case "pause"
-                    out.WriteLine("続行するには何かキーを押してください . . .")
-                    out.Flush()
-                    Console.In.Read()
-                    Return 0
                 Case "fc"
                     Return Fc(argv, out)
                 Case Else
