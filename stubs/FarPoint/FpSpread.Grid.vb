@@ -424,13 +424,19 @@ Namespace FarPoint.Win.Spread
             Next
         End Sub
 
-        ''' <summary>Scrolls the tab strip so the active sheet's tab is in view.</summary>
-        Private Sub ShowActiveTab()
-            If activeIndex < 0 OrElse Not Sheets(activeIndex).Visible Then Return
+        ''' <summary>Indexes of the sheets whose tabs show, in order.</summary>
+        Private Function ShownSheets() As List(Of Integer)
             Dim shown As New List(Of Integer)
             For i = 0 To Sheets.Count - 1
                 If Sheets(i).Visible Then shown.Add(i)
             Next
+            Return shown
+        End Function
+
+        ''' <summary>Scrolls the tab strip so the active sheet's tab is in view.</summary>
+        Private Sub ShowActiveTab()
+            If activeIndex < 0 OrElse Not Sheets(activeIndex).Visible Then Return
+            Dim shown = ShownSheets()
             Dim position = shown.IndexOf(activeIndex)
             If position < tabOffset Then tabOffset = position
             Dim avail = Width - 2 * TabButtonWidth - 2
@@ -473,7 +479,7 @@ Namespace FarPoint.Win.Spread
                 If hit.Key = -2 Then
                     tabOffset = Math.Max(0, tabOffset - 1)
                 ElseIf hit.Key = -3 Then
-                    tabOffset = Math.Min(Math.Max(0, Sheets.Count - 1), tabOffset + 1)
+                    tabOffset = Math.Min(Math.Max(0, ShownSheets().Count - 1), tabOffset + 1)
                 Else
                     SwitchSheetByUser(hit.Key)
                 End If
