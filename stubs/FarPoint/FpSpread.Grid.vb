@@ -465,7 +465,14 @@ Namespace FarPoint.Win.Spread
             For Each cs In colSlots
                 If pt.X >= cs.Pos AndAlso pt.X < cs.Pos + cs.Size Then column = cs.Index
             Next
-            Return row >= 0 AndAlso column >= 0
+            If row < 0 OrElse column < 0 Then Return False
+            ' A point anywhere in a spanned block is on its first cell.
+            Dim span = DirectCast(ActiveSheet.Models.Span, DefaultSheetSpanModel).Find(row, column)
+            If span IsNot Nothing Then
+                row = span.Row
+                column = span.Column
+            End If
+            Return True
         End Function
 
         Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
