@@ -747,6 +747,12 @@ Namespace FarPoint.Win.Spread
             ShowCell(r, c)
             ComputeLayout()
             Dim rect = CellRect(r, c)
+            Dim ri = FindSlot(rowSlots, r)
+            If rect.IsEmpty AndAlso ri >= 0 Then
+                ' Frozen columns leave the cell no room on screen: it is edited at the right end of its row.
+                Dim w = Math.Min(ColumnWidth(sheet, c), gridRect.Right - dataLeft)
+                rect = New Rectangle(gridRect.Right - w, rowSlots(ri).Pos, w, rowSlots(ri).Size)
+            End If
             If rect.IsEmpty Then Return
             editing = True
             sheet.ExtentRow = -1
