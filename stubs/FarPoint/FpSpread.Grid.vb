@@ -424,13 +424,19 @@ Namespace FarPoint.Win.Spread
             Next
         End Sub
 
-        ''' <summary>Scrolls the tab strip so the active sheet's tab is in view.</summary>
-        Private Sub ShowActiveTab()
-            If activeIndex < 0 OrElse Not Sheets(activeIndex).Visible Then Return
+        ''' <summary>Indexes of the sheets whose tabs show, in order.</summary>
+        Private Function ShownSheets() As List(Of Integer)
             Dim shown As New List(Of Integer)
             For i = 0 To Sheets.Count - 1
                 If Sheets(i).Visible Then shown.Add(i)
             Next
+            Return shown
+        End Function
+
+        ''' <summary>Scrolls the tab strip so the active sheet's tab is in view.</summary>
+        Private Sub ShowActiveTab()
+            If activeIndex < 0 OrElse Not Sheets(activeIndex).Visible Then Return
+            Dim shown = ShownSheets()
             Dim position = shown.IndexOf(activeIndex)
             If position < tabOffset Then tabOffset = position
             Dim avail = Width - 2 * TabButtonWidth - 2
@@ -459,7 +465,14 @@ Namespace FarPoint.Win.Spread
             For Each cs In colSlots
                 If pt.X >= cs.Pos AndAlso pt.X < cs.Pos + cs.Size Then column = cs.Index
             Next
-            Return row >= 0 AndAlso column >= 0
+            If row < 0 OrElse column < 0 Then Return False
+            ' A point anywhere in a spanned block is on its first cell.
+            Dim span = DirectCast(ActiveSheet.Models.Span, DefaultSheetSpanModel).Find(row, column)
+            If span IsNot Nothing Then
+                row = span.Row
+                column = span.Column
+            End If
+            Return True
         End Function
 
         Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
@@ -473,7 +486,7 @@ Namespace FarPoint.Win.Spread
                 If hit.Key = -2 Then
                     tabOffset = Math.Max(0, tabOffset - 1)
                 ElseIf hit.Key = -3 Then
-                    tabOffset = Math.Min(Math.Max(0, Sheets.Count - 1), tabOffset + 1)
+                    tabOffset = Math.Min(Math.Max(0, ShownSheets().Count - 1), tabOffset + 1)
                 Else
                     SwitchSheetByUser(hit.Key)
                 End If
@@ -734,6 +747,12 @@ Namespace FarPoint.Win.Spread
             ShowCell(r, c)
             ComputeLayout()
             Dim rect = CellRect(r, c)
+            Dim ri = FindSlot(rowSlots, r)
+            If rect.IsEmpty AndAlso ri >= 0 Then
+                ' Frozen columns leave the cell no room on screen: it is edited at the right end of its row.
+                Dim w = Math.Min(ColumnWidth(sheet, c), gridRect.Right - dataLeft)
+                rect = New Rectangle(gridRect.Right - w, rowSlots(ri).Pos, w, rowSlots(ri).Size)
+            End If
             If rect.IsEmpty Then Return
             editing = True
             sheet.ExtentRow = -1
