@@ -185,6 +185,20 @@ Public Class DlgOptCondition
                 Exit Sub
             End If
 
+            If Double.TryParse(Me.TxtEpA.Text, dd) Then
+                If dd > 0 Then
+                    Opt.ErDoa = dd
+                Else
+                    MessageBox.Show("最大角度には0より大きい値を入力して下さい。", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                    Me.TxtEpA.Focus()
+                    Exit Sub
+                End If
+            Else
+                MessageBox.Show("最大角度には実数を入力して下さい。", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+                Me.TxtEpA.Focus()
+                Exit Sub
+            End If
+
             If Double.TryParse(Me.TxtEpRbe.Text, dd) Then
                 If dd > 0 Then
                     Opt.ErRbe = dd

@@ -141,7 +141,11 @@ Partial Module MdSprGet
                                             ' SetBarValue and skips the rest of the row. i stays
                                             ' 0, so the dimension and geometry checks below never
                                             ' run for it.
-                                            Call SetBarValue(num.Bar)
+                                            SprGetPBar = SetBarValue(num.Bar)
+                                            If SprGetPBar.Length <> 0 Then
+                                                SprTopLeftActive(SprObj, Row, Col)
+                                                Exit Function
+                                            End If
                                             Exit For
                                         End If
                                     Case Else

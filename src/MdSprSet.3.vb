@@ -190,6 +190,7 @@ QQQ2:
                             End If
                         End If
                     End With
+                    SIdx0 = SIdx
 
 Panel1_Next_Loop:
                 Next
