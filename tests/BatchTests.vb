@@ -1,4 +1,5 @@
 ''' <summary>The batch menus 一括処理 and ファイル比較, each on a folder of model files.</summary>
+<Collection("Program")>
 Public Class BatchTests
 
     Private Shared Function FolderOfModels() As String
@@ -21,12 +22,16 @@ Public Class BatchTests
     Public Sub ReadSaveThenCompareFolders()
         Dim dir = FolderOfModels(), out = FemapTests.NewFolder()
         Dim frm = SheetTests.NewForm()
-        Assert.Equal({"2のファイルを読み込み" & out & "に保存しました。"}, Ui.Click(frm.mnuAutoInputOutput, Ui.Folders(dir, out)))
-        Assert.Equal(2, Directory.GetFiles(out, "*.inp").Length)
+        FemapTests.ModelIn(dir, "roundtrip.inp")
+        Assert.Equal({"3のファイルを読み込み" & out & "に保存しました。"}, Ui.Click(frm.mnuAutoInputOutput, Ui.Folders(dir, out)))
+        ' saved files read and save again to the same text
+        Dim again = FemapTests.NewFolder()
+        Assert.Equal({"3のファイルを読み込み" & again & "に保存しました。"}, Ui.Click(frm.mnuAutoInputOutput, Ui.Folders(out, again)))
+        Assert.All(Directory.GetFiles(out), Sub(f) Assert.Equal(File.ReadAllText(f), File.ReadAllText(Path.Combine(again, Path.GetFileName(f)))))
 
         Ui.Click(frm.mnuFileAutoFileChack, Ui.Folders(dir, out))
         Dim bat = File.ReadAllLines(Path.Combine(dir, "Z-CUI_Check_ALL.bat"))
-        Assert.Equal(2, bat.Count(Function(l) l.StartsWith("fc ")))
+        Assert.Equal(3, bat.Count(Function(l) l.StartsWith("fc ")))
         Dim lst = Path.Combine(dir, "Z-CUI_Check.lst")
         For i = 1 To 100
             If File.Exists(lst) AndAlso File.ReadAllText(lst).Contains("plate.inp") Then Exit For

@@ -1,6 +1,8 @@
 Imports System.Text
 
-''' <summary>Femap実行 > 実行: the model built in FEMAP (the stand-in), meshed and exported as a NASTRAN deck.</summary>
+''' <summary>Femap実行 > 実行 and ファイルを開いて実行: the model built in FEMAP (the stand-in) and exported as
+''' a NASTRAN deck, checked for what the program decides from its input.</summary>
+<Collection("Program")>
 Public Class FemapTests
 
     Friend Shared Function NewFolder() As String
@@ -17,58 +19,68 @@ Public Class FemapTests
         Return f
     End Function
 
-    ''' <summary>ファイルを開いて実行: file, sheets, check, FEMAP.</summary>
-    Friend Shared Function Run(dir As String, name As String, Optional ByRef frm As frmMain = Nothing) As String
-        frm = SheetTests.NewForm()
-        Dim msg = MdInput.GetFileModel(True, ModelIn(dir, name))
-        If msg = "" Then msg = MdSprSet.SprSetInputAll(frm.SprInput)
-        If msg = "" Then msg = MdSprGet.SprGetInputAll(frm.SprInput)
-        If msg = "" Then msg = MdInput.CheckInput()
-        If msg = "" Then
-            MdFemap.femap = CreateObject("femap.model")
-            MdFemap.femap.feAppVisible(True)
-            msg = MdFemap.FemapCreatModel()
-        End If
-        Return msg
+    ''' <summary>ファイルを開く, then Femap実行 > 実行.</summary>
+    Friend Shared Function Run(dir As String, name As String) As frmMain
+        Dim frm = SheetTests.Opened(ModelIn(dir, name))
+        Dim messages = Ui.Click(frm.MnuFemapExecEexec)
+        Assert.All(messages, Sub(m) Assert.Equal("Femapの処理を終了しました。", m))
+        Return frm
     End Function
 
-    Private Shared Function Count(deck As String, card As String) As Integer
-        Return deck.Split({vbCrLf, vbLf}, StringSplitOptions.None).Count(Function(l) l.StartsWith(card))
+    Private Shared Function Deck(dir As String, name As String) As String()
+        Return File.ReadAllLines(Path.Combine(dir, Path.ChangeExtension(name, ".dat")))
+    End Function
+
+    ''' <summary>The deck's small fields (8 characters) of a card's lines.</summary>
+    Private Shared Function Cards(lines As String(), card As String) As List(Of String())
+        Return lines.Where(Function(l) l.StartsWith(card.PadRight(8))).
+            Select(Function(l) Enumerable.Range(0, (l.Length + 7) \ 8).Select(Function(i) l.Substring(i * 8, Math.Min(8, l.Length - i * 8)).Trim()).ToArray()).ToList()
+    End Function
+
+    ''' <summary>The GRID at a point's coordinates.</summary>
+    Private Shared Function NodeAt(lines As String(), x As Double, y As Double, z As Double) As String
+        Return Cards(lines, "GRID").Single(Function(g) CDbl(g(3)) = x AndAlso CDbl(g(4)) = y AndAlso CDbl(g(5)) = z)(1)
     End Function
 
     <Fact>
     Public Sub FrameIsBuiltAndExported()
         Dim dir = NewFolder()
-        Assert.Equal("", Run(dir, "frame.inp"))
-        Dim deck = File.ReadAllText(Path.Combine(dir, "frame.dat"))
-        Assert.Equal(12, Count(deck, "CBAR"))
-        Assert.Equal(13, Count(deck, "GRID"))
-        Assert.Contains("Property 1 : BAR50X100", deck)
-        Assert.True(Count(deck, "SPC1") > 0)
-        Assert.Equal(1, Count(deck, "FORCE   "))
+        Run(dir, "frame.inp")
+        Dim lines = Deck(dir, "frame.inp")
+        Dim foot1 = NodeAt(lines, 0, 0, 0), top1 = NodeAt(lines, 0, 0, 3000), foot2 = NodeAt(lines, 4000, 0, 0)
+        Assert.Equal({foot1, foot2}, Cards(lines, "SPC1").Select(Function(c) c(3)).OrderBy(Function(n) CInt(n)))
+        Assert.All(Cards(lines, "SPC1"), Sub(c) Assert.Equal("123456", c(2)))
+        Assert.Equal({"FORCE", "1", top1, "", "10000.", "1.", "0.", "0."}, Cards(lines, "FORCE").Single())
+        Assert.Contains("$ Femap with NX Nastran Property 1 : BAR50X100", lines)
+        Assert.Equal({"50.", "100."}, lines(Array.FindIndex(lines, Function(l) l.StartsWith("PBARL   1")) + 1).Split({" "c}, StringSplitOptions.RemoveEmptyEntries))
+        Assert.Equal({"MAT1", "1", "205000.", "79000.", "0.3", "7.85-9"}, Cards(lines, "MAT1").Single())
         Assert.True(File.Exists(Path.Combine(dir, "frame.modfem")))
     End Sub
 
+    ''' <summary>The edge x = 0 (curve 4) is fixed: every node on it, the corners other meshes made too.</summary>
     <Fact>
-    Public Sub PlateIsMeshedIntoQuads()
+    Public Sub PlateEdgeSupportFixesEveryNodeOnTheCurve()
         Dim dir = NewFolder()
-        Assert.Equal("", Run(dir, "plate.inp"))
-        Dim deck = File.ReadAllText(Path.Combine(dir, "plate.dat"))
-        Assert.Equal(16, Count(deck, "CQUAD4"))
-        Assert.Equal(1, Count(deck, "PSHELL"))
+        Run(dir, "plate2.inp")
+        Dim lines = Deck(dir, "plate2.inp")
+        Dim onEdge = Cards(lines, "GRID").Where(Function(g) CDbl(g(3)) = 0).Select(Function(g) g(1)).OrderBy(Function(n) CInt(n)).ToList()
+        Assert.Equal(6, onEdge.Count)   ' 5 divisions
+        Assert.Equal(onEdge, Cards(lines, "SPC1").Select(Function(c) c(3)).OrderBy(Function(n) CInt(n)).ToList())
+        Assert.Equal({"PSHELL", "5", "1", "12."}, Cards(lines, "PSHELL").Single().Take(4))
+        Assert.Equal(NodeAt(lines, 2000, 1000, 0), Cards(lines, "FORCE").Single()(2))
     End Sub
 
     <Theory>
-    <InlineData("curves.inp", "CBAR", 36)>
-    <InlineData("editcurve.inp", "CBAR", 50)>
-    <InlineData("editsurface2.inp", "CQUAD4", 48)>
-    <InlineData("slicesolid.inp", "CTETRA", 66)>
-    <InlineData("primitives.inp", "CTETRA", 1286)>
-    <InlineData("editsolid.inp", "CTETRA", 1432)>
-    Public Sub EditedAndDerivedGeometryIsMeshed(model As String, card As String, elements As Integer)
+    <InlineData("curves.inp", "CBAR", "1")>
+    <InlineData("editcurve.inp", "CBAR", "1")>
+    <InlineData("editsurface2.inp", "CQUAD4", "2")>
+    <InlineData("slicesolid.inp", "CTETRA", "3")>
+    <InlineData("primitives.inp", "CTETRA", "3")>
+    <InlineData("editsolid.inp", "CTETRA", "3")>
+    Public Sub EditedAndDerivedGeometryIsMeshedWithItsProperty(model As String, card As String, pid As String)
         Dim dir = NewFolder()
-        Assert.Equal("", Run(dir, model))
-        Assert.Equal(elements, Count(File.ReadAllText(Path.Combine(dir, Path.ChangeExtension(model, ".dat"))), card))
+        Run(dir, model)
+        Assert.Contains(Cards(Deck(dir, model), card), Function(e) e(2) = pid)
     End Sub
 
     <Fact>
@@ -79,24 +91,29 @@ Public Class FemapTests
     End Sub
 
     <Fact>
+    Public Sub OpenAndRunBuildsTheFile()
+        Dim dir = NewFolder()
+        Dim frm = SheetTests.NewForm()
+        Assert.Equal({"Femapの処理を終了しました。"}, Ui.Click(frm.MnuFileOpenExec, Ui.FileName(ModelIn(dir, "frame.inp"))))
+        Assert.Equal("PORTAL FRAME", Main.Title.Trim())
+        Assert.True(File.Exists(Path.Combine(dir, "frame.dat")))
+    End Sub
+
+    <Fact>
     Public Sub ResultsMenuAttachesToRunningModel()
-        Dim frm As frmMain = Nothing
-        Assert.Equal("", Run(NewFolder(), "frame.inp", frm))
+        Dim frm = Run(NewFolder(), "frame.inp")
         Dim running = MdFemap.femap
         MdFemap.femap = Nothing
         Assert.Empty(Ui.Click(frm.MnuFemapExeOutput))
         Assert.Same(running, MdFemap.femap)
     End Sub
-End Class
 
-''' <summary>ファイル > NASTRANのPBARにコメント追加 (ChnPbar): section comments after each property line.</summary>
-Public Class ChnPbarTests
-
+    ''' <summary>ファイル > PBARに寸法コメントの追加: section comments after each property line.</summary>
     <Fact>
-    Public Sub AddsSectionCommentsKeepingCards()
-        Dim deck = Path.GetTempFileName()
+    Public Sub PbarMenuAddsSectionComments()
+        Dim deck = Path.Combine(NewFolder(), "bars.dat")
         File.WriteAllLines(deck, {"$ Femap with NX Nastran Property 1 : L100X100X10", "PBAR           1       1    1900.", "$ Femap with NX Nastran Property 2 : H200X100X5.5X8", "PBAR           2       1    2667."})
-        Assert.Equal("", MdFemap.ChnPbar(deck))
+        Assert.Equal({deck & "ファイルのPBARに寸法のコメントを追加しました。"}, Ui.Click(SheetTests.NewForm().MnuFilePBar, Ui.FileName(deck)))
         Dim lines = File.ReadAllLines(deck)
         Assert.Equal(2, lines.Count(Function(l) l.StartsWith("PBAR")))
         Assert.Contains("$ Femap with NX Nastran PropShape 1 : 11,0.,100,100,0.,0.,10,10", lines)

@@ -1,7 +1,7 @@
-Imports FarPoint.Excel
-Imports ExcelDataReader
+Imports System.Windows.Forms
 
-''' <summary>The input sheets on the Spread stand-in: a model fills them, they are read back, saved as .xls.</summary>
+''' <summary>The input sheets: ファイルを開く and ファイルを保存, 新しいファイルを開く, typing into cells, Delete.</summary>
+<Collection("Program")>
 Public Class SheetTests
 
     ' The main window as the program starts it (trial check, settings, sheets made by SprInitAll)
@@ -15,70 +15,55 @@ Public Class SheetTests
         Return frm
     End Function
 
-    Private Shared Function LoadedForm(model As String) As frmMain
+    ''' <summary>ファイル > ファイルを開く on a text model.</summary>
+    Friend Shared Function Opened(model As String) As frmMain
         Dim frm = NewForm()
-        Assert.Equal("", MdInput.GetFileModel(False, FileModelTests.Data(model)))
-        Assert.Equal("", MdSprSet.SprSetInputAll(frm.SprInput))
+        Assert.Equal({"インプットファイルを読込みました。"}, Ui.Click(frm.MnuFileOpen, Ui.FileName(model)))
         Return frm
     End Function
 
     <Fact>
-    Public Sub ModelFillsSheetsAndReadsBack()
-        Dim frm = LoadedForm("minimal.inp")
+    Public Sub OpenTextModelFillsSheets()
+        Dim frm = Opened(FileModelTests.Data("minimal.inp"))
+        Assert.EndsWith("minimal.inp】", frm.Text)
+        Assert.Equal("MINIMAL BEAM", frm.SprInput.Sheets(0).Cells(1, 0).Text)
         Dim points = frm.SprInput.Sheets("ポイント")
         Assert.Equal(1000.0, CDbl(points.Cells(2, 3).Value))  ' point 3, Y
-        MdInput.ClearData()
-        Assert.Equal("", MdSprGet.SprGetInputAll(frm.SprInput))
-        Assert.Equal(3, num.Point)
-        Assert.Equal(2, num.Geometry)
-        ' line 2's PID and divisions were left blank as repeats of line 1
-        Assert.Equal(1, Gm(InIdx(2).Gm).pid)
-        Assert.Equal(4, Gm(InIdx(2).Gm).dv)
-        Assert.Equal(1000.0, Po(InIdx(3).Po).y)
+        Assert.Equal("STEEL", frm.SprInput.Sheets("マテリアル").Cells(0, 2).Text)
     End Sub
 
+    ''' <summary>Open, save, open the saved file, save again: the same sheets and the same text, over rows
+    ''' whose blanks the reader fills from other rows.</summary>
     <Fact>
-    Public Sub EverySheetGivesBackTheFileModel()
-        Dim direct = Path.GetTempFileName(), viaSheets = Path.GetTempFileName()
-        Assert.Equal("", MdInput.GetFileModel(False, FileModelTests.Data("roundtrip.inp")))
-        Assert.Equal("", MdOutput.PutFileModel(direct))
-        Dim frm = LoadedForm("roundtrip.inp")
-        Assert.Equal("", MdSprGet.SprGetInputAll(frm.SprInput))
-        Assert.Equal("", MdOutput.PutFileModel(viaSheets))
-        ' rows come back in ID order; cells a row's settings grey out (mesh sizes) are dropped
-        Dim kept = Function(f As String) File.ReadAllLines(f).Where(Function(l) Not l.StartsWith("MCUSI") AndAlso Not l.StartsWith("MSUAU")).OrderBy(Function(l) l).ToList()
-        Assert.Equal(kept(direct), kept(viaSheets))
+    Public Sub SavedModelOpensBackTheSame()
+        Dim dir = FemapTests.NewFolder()
+        Dim out1 = Path.Combine(dir, "saved1.inp"), out2 = Path.Combine(dir, "saved2.inp")
+        Dim frm = Opened(FileModelTests.Data("roundtrip.inp"))
+        Assert.Equal({"CSV形式で" & out1 & "に保存しました。"}, Ui.Click(frm.MnuFileSave, Ui.FileName(out1)))
+        frm = Opened(out1)
+        Assert.Equal({"CSV形式で" & out2 & "に保存しました。"}, Ui.Click(frm.MnuFileSave, Ui.FileName(out2)))
+        Assert.Equal(File.ReadAllText(out1), File.ReadAllText(out2))
+        ' what the second save read from the reopened sheets is the first model's
+        With Sh(InIdx(12).Sh)
+            Assert.Equal(3, .ElemShape)        ' 三角形(2次)
+            Assert.Equal(0, .mappedlevel)
+        End With
+        Assert.Equal(0.0, Ma(InIdx(2).Ma).den)
+        Assert.Equal({0.0, 0.0, -1.0}, {Lo(InIdx(2).Lo).Loadx, Lo(InIdx(2).Lo).Loady, Lo(InIdx(2).Lo).Loadz})
+        Assert.Equal({0.0, 0.0, -1.0}, {Lo(InIdx(3).Lo).Loadx, Lo(InIdx(3).Lo).Loady, Lo(InIdx(3).Lo).Loadz})
+        Assert.Equal({100.0, 60.0, 6.0, 6.0}, {Ba(InIdx(22).Ba).di1, Ba(InIdx(22).Ba).di2, Ba(InIdx(22).Ba).di3, Ba(InIdx(22).Ba).di4})
+        Assert.Equal(500.0, Ba(InIdx(24).Ba).a)
+        Assert.Equal(250.0, Eg(InIdx(9).Eg).FreqMax)
+        Assert.Equal(8, Cum(InIdx(80).Cum).numElem)
     End Sub
 
     <Fact>
     Public Sub MissingRequiredDataGivesMessage()
-        Dim frm = LoadedForm("minimal.inp")
+        Dim frm = Opened(FileModelTests.Data("minimal.inp"))
         frm.SprInput.Sheets(0).Cells(6, 0).Value = 0  ' 処理ステップ: analysis needs SID and a load
-        Assert.NotEqual("", MdSprGet.SprGetInputAll(frm.SprInput))
+        Assert.Equal({"拘束(SID)は必ず入力して下さい。"}, Ui.Click(frm.MnuFileSave))
     End Sub
 
-    <Fact>
-    Public Sub SaveExcelWritesSheetValues()
-        Dim frm = LoadedForm("minimal.inp")
-        Dim xls = Path.Combine(Path.GetTempPath(), "sheets.xls")
-        Assert.True(frm.SprInput.SaveExcel(xls, ExcelSaveFlags.SaveCustomColumnHeaders Or ExcelSaveFlags.SaveAsViewed))
-        Using s = File.OpenRead(xls), r = ExcelReaderFactory.CreateReader(s)
-            Dim names As New List(Of String)
-            Dim found = False
-            Do
-                names.Add(r.Name)
-                If r.Name = "ポイント" Then
-                    While r.Read()
-                        For c = 0 To r.FieldCount - 1
-                            If Convert.ToString(r.GetValue(c)) = "1000" Then found = True
-                        Next
-                    End While
-                End If
-            Loop While r.NextResult()
-            Assert.Contains("マテリアル", names)
-            Assert.True(found)
-        End Using
-    End Sub
     <Fact>
     Public Sub TypedTablePathIsChecked()
         Dim frm = NewForm()
@@ -86,9 +71,9 @@ Public Class SheetTests
         frm.SprInput.ActiveSheet.SetActiveCell(3, 0)
         Dim messages = Ui.Act(Sub() Ui.Type(frm.SprInput, "/no/such.tbl"))
         Assert.Equal("/no/such.tbl", frm.SprInput.ActiveSheet.Cells(3, 0).Text)
-        Assert.Single(messages)
-        Assert.Contains("/no/such.tblは存在しません。", messages(0))
+        Assert.Equal({"テキスト形式の床応答ファイル/no/such.tblは存在しません。"}, messages)
     End Sub
+
     <Fact>
     Public Sub MovingOnShowsRowAndCellHelp()
         Dim frm = NewForm()
@@ -99,13 +84,43 @@ Public Class SheetTests
         Assert.EndsWith(" / 2", frm.StaLabel.Text)
         Assert.Contains("X", frm.Content.Text)
     End Sub
+
+    ''' <summary>次元 2D changes the sheets; 新しいファイルを開く then gives them as a fresh start does.</summary>
     <Fact>
-    Public Sub ChoosingTwoDimensionsChangesSheets()
+    Public Sub NewFileAfterTwoDimensionsGivesFreshSheets()
         Dim frm = NewForm()
+        Dim lines = frm.SprInput.Sheets(7)
+        frm.SprInput.ActiveSheetIndex = 7  ' ライン: TYPE P greys the Pin column
+        lines.SetActiveCell(0, 0)
+        Ui.Act(Sub() Ui.Type(frm.SprInput, "P"))
+        Assert.False(lines.Cells(0, 3).CanFocus)
+        frm.SprInput.ActiveSheetIndex = 0
         frm.SprInput.ActiveSheet.SetActiveCell(4, 0)  ' 解析セット: 次元
         Ui.Act(Sub() Ui.Type(frm.SprInput, "2"))
         Assert.Equal("軸対称プロパティ", frm.SprInput.Sheets(3).SheetName)
         Assert.False(frm.SprInput.Sheets(4).Visible)
-        Ui.Act(Sub() Ui.Type(frm.SprInput, "3"))
+
+        Assert.Empty(Ui.Click(frm.MnuFileNew))
+        Assert.Equal(3, CInt(frm.SprInput.Sheets(0).Cells(4, 0).Value))
+        Assert.Equal("板プロパティ", frm.SprInput.Sheets(3).SheetName)
+        Assert.All(Enumerable.Range(0, frm.SprInput.Sheets.Count), Sub(i) Assert.True(frm.SprInput.Sheets(i).Visible))
+        Assert.All(Enumerable.Range(0, frm.SprInput.Sheets(0).RowCount), Sub(r) Assert.True(frm.SprInput.Sheets(0).Rows(r).Visible))
+        lines = frm.SprInput.Sheets(7)
+        Assert.Equal("", lines.Cells(0, 0).Text)
+        Assert.True(lines.Cells(0, 3).CanFocus)
+        Assert.Equal(lines.Cells(1, 3).BackColor, lines.Cells(0, 3).BackColor)
+        Assert.Equal(0, num.Point)
+    End Sub
+
+    <Fact>
+    Public Sub DeleteKeyClearsActiveCell()
+        Dim frm = NewForm()
+        Dim sheet = frm.SprInput.ActiveSheet
+        sheet.Cells(1, 0).Text = "TITLE"
+        sheet.Cells(2, 0).Text = "SUB"
+        sheet.SetActiveCell(1, 0)
+        Ui.Press(frm.SprInput, Keys.Delete)
+        Assert.Equal("", sheet.Cells(1, 0).Text)
+        Assert.Equal("SUB", sheet.Cells(2, 0).Text)
     End Sub
 End Class

@@ -1,5 +1,18 @@
 Imports System.Windows.Forms
 
+''' <summary>Every test runs behind the trial check: the program's main window (its default instance)
+''' is shown, as the program starts, before any test touches the program's code.</summary>
+Public Class ProgramStarted
+    Public Sub New()
+        BELVOZA.My.MyProject.Forms.frmMain.Show()
+    End Sub
+End Class
+
+<CollectionDefinition("Program")>
+Public Class ProgramCollection
+    Implements ICollectionFixture(Of ProgramStarted)
+End Class
+
 ''' <summary>
 ''' Clicks a menu item of the main window and answers the modal dialogs and message boxes it opens,
 ''' as a user would: each new modal form is passed to the answer, message boxes are noted and closed.
@@ -47,6 +60,21 @@ Friend Class Ui
                    dlg.OK_Button.PerformClick()
                End Sub
     End Function
+
+    ''' <summary>Types a file name into an open or save dialog and presses its Open or Save button;
+    ''' any other dialog the menu shows (such as DlgSheetName) goes to other.</summary>
+    Friend Shared Function FileName(name As String, Optional other As Action(Of Form) = Nothing) As Action(Of Form)
+        Return Sub(f)
+                   Dim box = f.Controls.OfType(Of ComboBox)().FirstOrDefault(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown)
+                   If box Is Nothing Then
+                       other(f)
+                       Return
+                   End If
+                   box.Text = name
+                   f.Controls.OfType(Of Button)().First(Function(b) b.Text = "Open" OrElse b.Text = "Save").PerformClick()
+               End Sub
+    End Function
+
     ''' <summary>Types text into the active cell of the spreadsheet and presses Enter, through the
     ''' control's own key handling (X has no window manager here to give it the keyboard focus).</summary>
     Friend Shared Sub Type(spread As Control, text As String)  ' a combo cell picks the item the text starts
@@ -56,5 +84,10 @@ Friend Class Ui
         Dim editor As Control = t.GetField("textEditor", flags).GetValue(spread)
         If editor.Visible Then editor.Text = text Else editor = t.GetField("comboEditor", flags).GetValue(spread)
         t.GetMethod("EditorKeyDown", flags).Invoke(spread, {editor, New KeyEventArgs(Keys.Enter)})
+    End Sub
+
+    ''' <summary>Presses a key on the spreadsheet, through the control's own key handling.</summary>
+    Friend Shared Sub Press(spread As Control, key As Keys)
+        spread.GetType().GetMethod("OnKeyDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(spread, {New KeyEventArgs(key)})
     End Sub
 End Class
