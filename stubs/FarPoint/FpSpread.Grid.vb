@@ -557,6 +557,9 @@ Namespace FarPoint.Win.Spread
 #Region "Moving and selecting"
 
         Private Function Focusable(sheet As SheetView, r As Integer, c As Integer) As Boolean
+            ' a cell under a spanned block is reached through the block's first cell
+            Dim span = DirectCast(sheet.Models.Span, DefaultSheetSpanModel).Find(r, c)
+            If span IsNot Nothing AndAlso (span.Row <> r OrElse span.Column <> c) Then Return False
             Return sheet.Rows(r).Visible AndAlso sheet.Columns(c).Visible AndAlso sheet.Cells(r, c).CanFocus
         End Function
 
