@@ -174,8 +174,8 @@ Partial Module MdOutput
                                     iel_Fe = iel_Fe + 1
                                     iel_PR = 0
                                     ' Only the first of a run of 31/41/51/61 rows writes all
-                                    ' coordinates. Later type 31 rows blank values equal to the
-                                    ' previous type 31 row.
+                                    ' coordinates. Later rows blank values equal to the
+                                    ' previous row of the group.
                                     wFirst = (iel_Fe = 1)
 
                                 Case 32 To 34, 42 To 44, 52 To 54, 62 To 64, 71 To 76
@@ -252,7 +252,7 @@ Partial Module MdOutput
                                     For i = 0 To .p.Length - 1
                                         s = s & " ," & FormInt(FmtL.IntW, .p(i))
                                     Next
-                                Case 31
+                                Case 31, 41, 51, 61
                                     For i = 0 To .x.Length - 1
                                         ' y and z are indexed by the length of x, and Lo(iln).x
                                         ' must have at least as many elements. Otherwise the index

@@ -282,7 +282,8 @@ Partial Module MdSprGet
                                                 ' Target IDs are never inherited from the previous
                                                 ' row, and no later column on this row is read.
                                                 Exit For
-                                            Case "PREB", "FORB", "FORN",
+                                            Case "PREB", "FORB", "FORN", "MOMB", "MOMN",
+                                                 "DISB", "DISN", "ROTB", "ROTN",
                                                  "PBFX", "PBFY", "PBFZ", "PBXE", "PBYE", "PBZE"
                                                 '前の行の座標をコピー
                                                 If ToID <> -1 Then
@@ -291,10 +292,11 @@ Partial Module MdSprGet
                                                     If vIdxR <= Lo(ToID).x.Length - 1 Then
                                                         Select Case Left(.ColumnHeader.Cells(1, ci).Text, 1)
                                                             Case "X"
-                                                                ' For FORN, a blank X with blank Y and Z to its
-                                                                ' right ends the point list. This lets a row hold
-                                                                ' fewer points than the row it inherits from.
-                                                                If Lo(num.Load).Type = "FORN" Then
+                                                                ' For FORN, MOMN, DISN and ROTN, a blank X with blank
+                                                                ' Y and Z to its right ends the point list after the
+                                                                ' first point. This lets a row hold fewer points than
+                                                                ' the row it inherits from.
+                                                                If Right(Lo(num.Load).Type, 1) = "N" AndAlso vIdxR >= 0 Then
                                                                     If .Cells(ri, ci).Text.Trim.Length = 0 Then
                                                                         '1列右の文字列を取得
                                                                         If .Cells(ri, ci + 1).Text.Trim.Length = 0 Then

@@ -347,11 +347,11 @@ Partial Module MdSprGet
                         MdMain.Ln(MdMain.num.LocalId).x = varNodeX
                         MdMain.Ln(MdMain.num.LocalId).y = varNodeY
                         MdMain.Ln(MdMain.num.LocalId).z = varNodeZ
-                    ElseIf MdMain.Ln(MdMain.num.LocalId).iType >= 2 AndAlso MdMain.Ln(MdMain.num.LocalId).iType <= 9 AndAlso pnum = 0 Then
+                    ElseIf MdMain.Ln(MdMain.num.LocalId).iType >= 2 AndAlso MdMain.Ln(MdMain.num.LocalId).iType <= 15 AndAlso pnum = 0 Then
                         Call SprTopLeftActive(SprObj, row, 5)
                         SprGetLocalId = "IDは最低1つは入力して下さい。"
                         Exit Function
-                    ElseIf MdMain.Ln(MdMain.num.LocalId).iType >= 2 AndAlso MdMain.Ln(MdMain.num.LocalId).iType <= 9 AndAlso pnum <> 0 Then
+                    ElseIf MdMain.Ln(MdMain.num.LocalId).iType >= 2 AndAlso MdMain.Ln(MdMain.num.LocalId).iType <= 15 AndAlso pnum <> 0 Then
                         MdMain.Ln(MdMain.num.LocalId).p = varNodeMesh
                     End If
                 Next

@@ -119,4 +119,14 @@ Public Class FemapTests
         Assert.Contains("$ Femap with NX Nastran PropShape 1 : 11,0.,100,100,0.,0.,10,10", lines)
         Assert.Equal(2, lines.Count(Function(l) l.StartsWith("$ Femap with NX Nastran PropShape")))
     End Sub
+
+    ''' <summary>A 座標系設定 row of type BC puts the BCY plane (θ = 30°) in cylindrical system 3, where
+    ''' only point 3 lies.</summary>
+    <Fact>
+    Public Sub LocalSystemRowPlacesTheSupportPlane()
+        Dim dir = NewFolder()
+        Run(dir, "csys_lnbc.inp")
+        Dim lines = Deck(dir, "csys_lnbc.inp")
+        Assert.Equal({"SPC1", "1", "3", NodeAt(lines, 866.0254, 500, 0)}, Cards(lines, "SPC1").Single(Function(c) c(2) = "3"))
+    End Sub
 End Class

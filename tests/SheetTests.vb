@@ -55,6 +55,8 @@ Public Class SheetTests
         Assert.Equal(500.0, Ba(InIdx(24).Ba).a)
         Assert.Equal(250.0, Eg(InIdx(9).Eg).FreqMax)
         Assert.Equal(8, Cum(InIdx(80).Cum).numElem)
+        Assert.Equal({1000.0, 0.0, 0.0}, {Lo(InIdx(5).Lo).x(0), Lo(InIdx(5).Lo).y(0), Lo(InIdx(5).Lo).z(0)})   ' MOMN at the FORN's point
+        Assert.Equal({0.0, 1000.0, 0.0}, {Lo(InIdx(6).Lo).x(0), Lo(InIdx(6).Lo).y(0), Lo(InIdx(6).Lo).z(0)})   ' DISN at its own
     End Sub
 
     <Fact>

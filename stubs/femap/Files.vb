@@ -161,7 +161,8 @@ Namespace femap
                 WriteElem(sb, e)
             Next
             For Each p As Prop In Props.Values
-                sb.AppendLine(String.Format(Inv, "{0}Property {1} : {2}", prefix, p.ID, p.title))
+                ' A property with no title (a node mass's) is listed as Untitled.
+                sb.AppendLine(String.Format(Inv, "{0}Property {1} : {2}", prefix, p.ID, If(p.title = "", "Untitled", p.title)))
                 WriteProp(sb, p)
             Next
             For Each m As Matl In Matls.Values
