@@ -29,17 +29,19 @@ Public Class BatchTests
         Assert.Equal({"3のファイルを読み込み" & again & "に保存しました。"}, Ui.Click(frm.mnuAutoInputOutput, Ui.Folders(out, again)))
         Assert.All(Directory.GetFiles(out), Sub(f) Assert.Equal(File.ReadAllText(f), File.ReadAllText(Path.Combine(again, Path.GetFileName(f)))))
 
-        Ui.Click(frm.mnuFileAutoFileChack, Ui.Folders(dir, out))
+        Assert.Equal({"3のファイルを処理しました。" & vbLf & dir & "\Z-CUI_Check_ALL.batでバッチファイル" & vbLf & dir & "\ Z-CUI_Check.lstでチェックリストを保存しました。"},
+                     Ui.Click(frm.mnuFileAutoFileChack, Ui.Folders(dir, out)))
         Dim bat = File.ReadAllLines(Path.Combine(dir, "Z-CUI_Check_ALL.bat"))
         Assert.Equal(3, bat.Count(Function(l) l.StartsWith("fc ")))
-        Dim lst = Path.Combine(dir, "Z-CUI_Check.lst")
-        For i = 1 To 100
-            If File.Exists(lst) AndAlso File.ReadAllText(lst).Contains("plate.inp") Then Exit For
+        ' the batch runs on after the message: wait (up to 20 s) for fc to list every file
+        Dim lst = Path.Combine(dir, "Z-CUI_Check.lst"), list = ""
+        Dim names = {"frame.inp", "plate.inp", "roundtrip.inp"}
+        For i = 1 To 200
+            If File.Exists(lst) Then list = File.ReadAllText(lst, System.Text.Encoding.GetEncoding(932))
+            If names.All(Function(n) list.Contains(n)) Then Exit For
             Threading.Thread.Sleep(100)
         Next
-        Dim list = File.ReadAllText(lst, System.Text.Encoding.GetEncoding(932))
-        Assert.Contains("frame.inp", list)
-        Assert.Contains("plate.inp", list)
+        Assert.All(names, Sub(n) Assert.Contains(n, list))
     End Sub
 
     <Fact>

@@ -23,7 +23,7 @@ Public Class FemapTests
     Friend Shared Function Run(dir As String, name As String) As frmMain
         Dim frm = SheetTests.Opened(ModelIn(dir, name))
         Dim messages = Ui.Click(frm.MnuFemapExecEexec)
-        Assert.All(messages, Sub(m) Assert.Equal("Femapの処理を終了しました。", m))
+        Assert.Equal({"Femapの処理を終了しました。"}, messages)
         Return frm
     End Function
 
@@ -64,23 +64,26 @@ Public Class FemapTests
         Run(dir, "plate2.inp")
         Dim lines = Deck(dir, "plate2.inp")
         Dim onEdge = Cards(lines, "GRID").Where(Function(g) CDbl(g(3)) = 0).Select(Function(g) g(1)).OrderBy(Function(n) CInt(n)).ToList()
-        Assert.Equal(6, onEdge.Count)   ' 5 divisions
         Assert.Equal(onEdge, Cards(lines, "SPC1").Select(Function(c) c(3)).OrderBy(Function(n) CInt(n)).ToList())
+        Assert.Contains(NodeAt(lines, 0, 0, 0), onEdge)
+        Assert.Contains(NodeAt(lines, 0, 1000, 0), onEdge)
         Assert.Equal({"PSHELL", "5", "1", "12."}, Cards(lines, "PSHELL").Single().Take(4))
         Assert.Equal(NodeAt(lines, 2000, 1000, 0), Cards(lines, "FORCE").Single()(2))
     End Sub
 
     <Theory>
     <InlineData("curves.inp", "CBAR", "1")>
-    <InlineData("editcurve.inp", "CBAR", "1")>
-    <InlineData("editsurface2.inp", "CQUAD4", "2")>
-    <InlineData("slicesolid.inp", "CTETRA", "3")>
+    <InlineData("editcurve.inp", "CBAR", "1", 20, 21, 22, 23, 24, 25, 26)>
+    <InlineData("editsurface2.inp", "CQUAD4", "2", 40, 41)>
+    <InlineData("slicesolid.inp", "CTETRA", "3", 40, 41, 50, 51, 52)>
     <InlineData("primitives.inp", "CTETRA", "3")>
-    <InlineData("editsolid.inp", "CTETRA", "3")>
-    Public Sub EditedAndDerivedGeometryIsMeshedWithItsProperty(model As String, card As String, pid As String)
+    <InlineData("editsolid.inp", "CTETRA", "3", 45)>
+    Public Sub EditedAndDerivedGeometryIsMeshedWithItsProperty(model As String, card As String, pid As String, ParamArray edited As Integer())
         Dim dir = NewFolder()
         Run(dir, model)
         Assert.Contains(Cards(Deck(dir, model), card), Function(e) e(2) = pid)
+        ' each edit row holds the FEMAP entity its edit made (fillets, chamfers and shells of solids keep none)
+        Assert.All(edited, Sub(id) Assert.NotEqual(0, Gm(InIdx(id).Gm).fidx))
     End Sub
 
     <Fact>

@@ -82,7 +82,68 @@ Public Class SheetTests
         Assert.Empty(Ui.Act(Sub() Ui.Type(frm.SprInput, "10")))
         Assert.Equal(1, frm.SprInput.ActiveSheet.ActiveRowIndex)
         Assert.EndsWith(" / 2", frm.StaLabel.Text)
-        Assert.Contains("X", frm.Content.Text)
+        Assert.Equal("X軸の座標値を入力して下さい。", frm.Content.Text)
+    End Sub
+
+    ''' <summary>A click on a sheet's tab shows its row count, active row and the active cell's help.</summary>
+    <Fact>
+    Public Sub TabClickShowsTheSheetsHelp()
+        Dim frm = NewForm()
+        Dim spread = frm.SprInput
+        spread.Sheets(6).SetActiveCell(2, 3)  ' ポイント: point 3, Y
+        spread.Refresh()
+        Const flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+        Dim tabs = CType(spread.GetType().GetField("tabHits", flags).GetValue(spread), List(Of KeyValuePair(Of Integer, Drawing.Rectangle)))
+        Dim tab = tabs.Single(Function(h) h.Key = 6).Value
+        spread.GetType().GetMethod("OnMouseDown", flags).Invoke(spread, {New MouseEventArgs(MouseButtons.Left, 1, tab.X + 4, tab.Y + 4, 0)})
+        Assert.Equal(6, spread.ActiveSheetIndex)
+        Assert.Equal(spread.Sheets(6).RowCount & " / 3", frm.StaLabel.Text)
+        Assert.Equal("Y軸の座標値を入力して下さい。", frm.Content.Text)
+    End Sub
+
+    ''' <summary>F9 on a TYPE sheet copies the row above's TYPE and its cell pattern (here TYPE P's grey Pin).</summary>
+    <Fact>
+    Public Sub F9CopiesTypeAndCellPatternFromRowAbove()
+        Dim frm = NewForm()
+        Dim lines = frm.SprInput.Sheets(7)
+        frm.SprInput.ActiveSheetIndex = 7  ' ライン
+        lines.SetActiveCell(0, 0)
+        Ui.Act(Sub() Ui.Type(frm.SprInput, "P"))
+        lines.SetActiveCell(1, 0)
+        Ui.Press(frm.SprInput, Keys.F9)
+        Assert.Equal(lines.Cells(0, 0).Text, lines.Cells(1, 0).Text)
+        Assert.False(lines.Cells(1, 3).CanFocus)
+        Assert.Equal(lines.Cells(0, 3).BackColor, lines.Cells(1, 3).BackColor)
+        Assert.Equal(1, lines.ActiveColumnIndex)
+    End Sub
+
+    ''' <summary>Ctrl+Tab and Ctrl+Shift+Tab on サーフェイス go to the next and back to the previous column group.</summary>
+    <Fact>
+    Public Sub CtrlTabJumpsBetweenSurfaceColumnGroups()
+        Dim frm = NewForm()
+        frm.SprInput.ActiveSheetIndex = frm.SprInput.Sheets.IndexOf(frm.SprInput.Sheets("サーフェイス"))
+        Dim sheet = frm.SprInput.ActiveSheet
+        sheet.SetActiveCell(0, 3)
+        Dim cols As New List(Of Integer)
+        For Each key In {Keys.Tab, Keys.Tab, Keys.Shift Or Keys.Tab, Keys.Shift Or Keys.Tab}
+            Ui.Press(frm.SprInput, Keys.Control Or key)
+            cols.Add(sheet.ActiveColumnIndex)
+        Next
+        Assert.Equal({6, 18, 6, 0}, cols)
+    End Sub
+
+    ''' <summary>F5 on ファイル名 opens a file dialog for the row: a .dat file goes into the cell, another is refused.</summary>
+    <Fact>
+    Public Sub F5OnFileSheetTakesTheChosenFile()
+        Dim frm = NewForm()
+        frm.SprInput.ActiveSheetIndex = 1  ' ファイル名
+        Dim sheet = frm.SprInput.ActiveSheet
+        sheet.SetActiveCell(1, 0)  ' the deck exported
+        Dim deck = Path.Combine(FemapTests.NewFolder(), "deck.dat")
+        Assert.Empty(Ui.Act(Sub() Ui.Press(frm.SprInput, Keys.F5), Ui.FileName(deck)))
+        Assert.Equal(deck, sheet.Cells(1, 0).Text)
+        Assert.Equal({sheet.RowHeader.Cells(1, 0).Text & "を指定して下さい。"}, Ui.Act(Sub() Ui.Press(frm.SprInput, Keys.F5), Ui.FileName(deck & ".txt")))
+        Assert.Equal(deck, sheet.Cells(1, 0).Text)
     End Sub
 
     ''' <summary>次元 2D changes the sheets; 新しいファイルを開く then gives them as a fresh start does.</summary>
