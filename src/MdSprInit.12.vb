@@ -46,7 +46,7 @@ Partial Module MdSprInit
                 .Sheets.Count += 1
                 ' The new sheet becomes active, so every later ActiveSheet call works on it.
                 .ActiveSheetIndex = .Sheets.Count - 1
-                .TabStrip(.ActiveSheetIndex).BackColor = Color.LightYellow
+                .TabStrip.Sheets(.ActiveSheetIndex).BackColor = Color.LightYellow
                 Dim objModel As FarPoint.Win.Spread.Model.DefaultSheetDataModel = CType(.ActiveSheet.Models.Data, FarPoint.Win.Spread.Model.DefaultSheetDataModel)
 
                 With .ActiveSheet
@@ -113,7 +113,7 @@ Partial Module MdSprInit
                 .Sheets(.ActiveSheetIndex).AlternatingRows.Count = 2
                 ' Row 1 of each pair takes the tab colour set above, so this must run after that
                 ' line; row 0 keeps the default background.
-                .Sheets(.ActiveSheetIndex).AlternatingRows(1).BackColor = .TabStrip(.ActiveSheetIndex).BackColor
+                .Sheets(.ActiveSheetIndex).AlternatingRows(1).BackColor = .TabStrip.Sheets(.ActiveSheetIndex).BackColor
 
             End With
 

@@ -12,7 +12,7 @@ Namespace FarPoint.Win.Spread
         Public Property ForeColor As Color = Color.Empty
     End Class
 
-    ''' <summary>The sheet tabs; TabStrip(i) is the tab of sheet i.</summary>
+    ''' <summary>The sheet tabs; TabStrip(i) and TabStrip.Sheets(i) are the tab of sheet i.</summary>
     Public Class TabStrip
         Private ReadOnly owner As FpSpread
 
@@ -21,6 +21,12 @@ Namespace FarPoint.Win.Spread
         End Sub
 
         Default Public ReadOnly Property Item(index As Integer) As SheetTab
+            Get
+                Return owner.Sheets(index).Tab
+            End Get
+        End Property
+
+        Public ReadOnly Property Sheets(index As Integer) As SheetTab
             Get
                 Return owner.Sheets(index).Tab
             End Get
@@ -98,11 +104,6 @@ Namespace FarPoint.Win.Spread
         Public Function IndexOf(sheet As SheetView) As Integer
             Return list.IndexOf(sheet)
         End Function
-
-        Public Sub Remove(sheet As SheetView)
-            Dim i = list.IndexOf(sheet)
-            If i >= 0 Then RemoveAt(i)
-        End Sub
 
         Public Sub RemoveAt(index As Integer)
             Dim active = owner.ActiveSheetIndex

@@ -227,17 +227,8 @@ Namespace FarPoint.Win.Spread
             Invalidate()
         End Sub
 
-        Public Function GetValue(row As Integer, column As Integer) As Object
-            Return DataArea.Data.GetValue(row, column)
-        End Function
-
         Public Sub SetValue(row As Integer, column As Integer, value As Object)
             DataArea.Data.SetValue(row, column, value)
-            Invalidate()
-        End Sub
-
-        Public Sub SetText(row As Integer, column As Integer, value As String)
-            DataArea.SetText(row, column, value)
             Invalidate()
         End Sub
 

@@ -327,9 +327,6 @@ Namespace femap
             Next
             Return -1
         End Function
-        Public Function Remove(ByVal entID As Integer) As Integer
-            Return If(Items.Remove(entID), -1, 0)
-        End Function
         Public Function Clear() As Integer
             Items.Clear()
             cursor = 0
