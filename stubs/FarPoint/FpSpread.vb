@@ -32,12 +32,6 @@ Namespace FarPoint.Win.Spread
             End Get
         End Property
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return owner.Sheets.Count
-            End Get
-        End Property
-
         Public ReadOnly Property ActiveSheetTab As SheetTab
             Get
                 Return If(owner.ActiveSheet Is Nothing, DefaultSheetTab, owner.ActiveSheet.Tab)
@@ -46,7 +40,6 @@ Namespace FarPoint.Win.Spread
 
         Public ReadOnly Property DefaultSheetTab As New SheetTab()
         Public Property ButtonPolicy As TabStripButtonPolicy
-        Public Property Editable As Boolean
     End Class
 
     ''' <summary>The sheets of the control. Setting Count adds empty sheets or drops sheets from the end.</summary>
