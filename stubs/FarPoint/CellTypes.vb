@@ -151,7 +151,6 @@ Namespace FarPoint.Win.Spread.CellType
         Public Property ItemData As String()
         Public Property EditorValue As EditorValue = EditorValue.String
         Public Property MaxDrop As Integer = 8
-        Public Property Editable As Boolean
 
         ''' <summary>Value stored for the item at index.</summary>
         Friend Function ValueAt(index As Integer) As Object
