@@ -254,20 +254,19 @@ Partial Module MdOutput
                                     Next
                                 Case 31, 41, 51, 61
                                     For i = 0 To .x.Length - 1
-                                        ' y and z are indexed by the length of x, and Lo(iln).x
-                                        ' must have at least as many elements. Otherwise the index
-                                        ' throws and the section ends in the Catch.
-                                        If wFirst OrElse .x(i) <> Lo(iln).x(i) Then
+                                        ' y and z are indexed by the length of x. A point past
+                                        ' the end of Lo(iln) is written in full.
+                                        If wFirst OrElse i >= Lo(iln).x.Length OrElse .x(i) <> Lo(iln).x(i) Then
                                             s = s & " ," & FormDou(FmtL.DouW, FmtL.DouD, .x(i))
                                         Else
                                             s = s & " ," & Space(FmtL.DouW)
                                         End If
-                                        If wFirst OrElse .y(i) <> Lo(iln).y(i) Then
+                                        If wFirst OrElse i >= Lo(iln).y.Length OrElse .y(i) <> Lo(iln).y(i) Then
                                             s = s & " ," & FormDou(FmtL.DouW, FmtL.DouD, .y(i))
                                         Else
                                             s = s & " ," & Space(FmtL.DouW)
                                         End If
-                                        If wFirst OrElse .z(i) <> Lo(iln).z(i) Then
+                                        If wFirst OrElse i >= Lo(iln).z.Length OrElse .z(i) <> Lo(iln).z(i) Then
                                             s = s & " ," & FormDou(FmtL.DouW, FmtL.DouD, .z(i))
                                         Else
                                             s = s & " ," & Space(FmtL.DouW)

@@ -153,13 +153,14 @@ Partial Module MdSprSet
                                     ' The x, y and z columns for point LaCnt start at 8 + LaCnt *
                                     ' 3; for example, the second point (LaCnt = 1) fills columns
                                     ' 11, 12 and 13. The y and z arrays must have at least as many
-                                    ' entries as x, because all three are indexed by x's length.
+                                    ' entries as x, because all three are indexed by x's length. A
+                                    ' row with another number of points than CmpPLo shows them all.
                                     For LaCnt As Integer = 0 To .x.Length - 1
                                         ' 節点x座標
                                         If (vFlag.Load = True _
                                            OrElse (CmpPLo = -1) _
-                                           OrElse (.x.Length >= Lo(CmpPLo).x.Length _
-                                               AndAlso .x(LaCnt) <> Lo(CmpPLo).x(LaCnt))) Then
+                                           OrElse (.x.Length <> Lo(CmpPLo).x.Length _
+                                               OrElse .x(LaCnt) <> Lo(CmpPLo).x(LaCnt))) Then
 
                                             DataModel.SetValue _
                                                     (Row, 8 + (LaCnt * 3), .x(LaCnt))
@@ -167,16 +168,16 @@ Partial Module MdSprSet
                                         ' 節点y座標
                                         If (vFlag.Load = True _
                                            OrElse (CmpPLo = -1) _
-                                           OrElse (.y.Length >= Lo(CmpPLo).y.Length _
-                                               AndAlso .y(LaCnt) <> Lo(CmpPLo).y(LaCnt))) Then
+                                           OrElse (.y.Length <> Lo(CmpPLo).y.Length _
+                                               OrElse .y(LaCnt) <> Lo(CmpPLo).y(LaCnt))) Then
                                             DataModel.SetValue _
                                                     (Row, 9 + (LaCnt * 3), .y(LaCnt))
                                         End If
                                         ' z座標
                                         If (vFlag.Load = True _
                                            OrElse (CmpPLo = -1) _
-                                           OrElse (.z.Length >= Lo(CmpPLo).z.Length _
-                                               AndAlso .z(LaCnt) <> Lo(CmpPLo).z(LaCnt))) Then
+                                           OrElse (.z.Length <> Lo(CmpPLo).z.Length _
+                                               OrElse .z(LaCnt) <> Lo(CmpPLo).z(LaCnt))) Then
                                             DataModel.SetValue _
                                                     (Row, 10 + (LaCnt * 3), .z(LaCnt))
                                         End If
