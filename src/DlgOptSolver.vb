@@ -14,6 +14,7 @@ Public Class DlgOptSolver
                 MessageBox.Show(Msg, "エラー", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Me.DialogResult = DialogResult.Cancel
                 Me.Close()
+                Exit Sub
             End If
             With CbxSolver
                 .Items.AddRange(SolVerName)
