@@ -63,7 +63,7 @@ Partial Public Class FrmEditProperty
                     .Columns(3).Width = 130
                     .Columns(3).HorizontalAlignment = CellHorizontalAlignment.Left
 
-                    For idx As Integer = 3 To 18
+                    For idx As Integer = 3 To .ColumnCount - 1
                         .Columns(idx).CellType = TextType
                     Next idx
                     '..行の高さ等
