@@ -215,7 +215,7 @@ Partial Public Class FrmEditProperty
                     ' Starting at -1 makes the first record land on row 0.
                     Dim row As Integer = -1
 
-                    fem_matl.first()
+                    If fem_matl.first() Then
 
                     ' Each pass writes the current material before Next advances. The loop ends
                     ' when Next returns false. Columns are ID, title, E, G, Poisson's ratio and
@@ -229,6 +229,7 @@ Partial Public Class FrmEditProperty
                         sheetDataModel.SetValue(row, 4, fem_matl.nuxy)
                         sheetDataModel.SetValue(row, 5, fem_matl.density)
                     Loop While fem_matl.[Next]()
+                    End If
 
                 End With
             End With
