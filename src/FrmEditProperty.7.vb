@@ -62,12 +62,11 @@ Partial Public Class FrmEditProperty
                         Data.SetValue(PbarRow, 2, FeObject.matlid)
                         If FeObject.type = FemapConst.zElementType.FET_L_PLATE Or FeObject.type = FemapConst.zElementType.FET_P_PLATE Then
                             Data.SetValue(PbarRow, 3, FeObject.pval(0))
-                            ' Visibility is set for every matching property, so the last one
-                            ' decides: a final axisymmetric entry hides thickness even when plate
-                            ' rows hold it.
+                            ' A plate row shows thickness; an axisymmetric row keeps it shown when
+                            ' an earlier row on this sheet has shown it.
                             sheet.Columns(3).Visible = True
                         Else
-                            sheet.Columns(3).Visible = False
+                            sheet.Columns(3).Visible = PbarRow > 0 AndAlso sheet.Columns(3).Visible
                         End If
 
                         '材料方向
