@@ -130,8 +130,8 @@ Module MdBar
             ' returns True.
             hb = h / b
             ' Approximate torsion factor for a solid rectangle. Example: b=10, h=20 gives hb=2,
-            ' j1≈0.2294 and j≈4588.
-            j1 = 1.0# / 3 * (1 - 0.63 / hb + 0.052 / (hb ^ 4))
+            ' j1≈0.2289 and j≈4578.
+            j1 = 1.0# / 3 * (1 - 0.63 / hb + 0.052 / (hb ^ 5))
             j = j1 * h * b ^ 3
             y = h / 2
             x = b / 2
@@ -439,7 +439,7 @@ Module MdBar
             ix = ix1 - a * x1 ^ 2         'ex4-25
             Dim y1 As Double = (1.0# / 2 * t1 * b1 ^ 2 +
                   1.0# / 8 * h * ((b1 + t2) ^ 2 - (b1 - t2) ^ 2) +
-                  1.0# / 8 * t3 * ((b1 - t2 + b2) ^ 2 - (b1 + t2) ^ 2)) / a
+                  1.0# / 8 * t3 * ((b1 - t2 + 2 * b2) ^ 2 - (b1 + t2) ^ 2)) / a
             iy1 = 1.0# / 3 * t1 * b1 ^ 3 +
                  1.0# / 24 * h * ((b1 + t2) ^ 3 - (b1 - t2) ^ 3) +
                  1.0# / 24 * t3 * ((b1 - t2 + 2 * b2) ^ 3 - (b1 + t2) ^ 3)
