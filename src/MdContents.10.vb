@@ -70,16 +70,16 @@ Module MdContents
                             sCmd = "投影方向のベクトル" & Right(.Cells(1, iCol).Text, 1) & "を入力して下さい。"
                         End With
                     Case "PN"
-                        sCmd = "分割点1の" & Left(sPropaty, 1) & "座標値を入力して下さい。"
+                        sCmd = "分割点1の" & Mid(sPropaty, 5, 1) & "座標値を入力して下さい。"
                     Case "EN"
-                        sCmd = "分割点の" & Left(sPropaty, 1) & "座標値を入力して下さい。"
+                        sCmd = "分割点の" & Mid(sPropaty, 5, 1) & "座標値を入力して下さい。"
                     Case Else
                         sCmd = ""
                 End Select
             Case "ベクトルX2", "ベクトルY2", "ベクトルZ2"
                 Select Case sContent
                     Case "PN"
-                        sCmd = "分割点2の" & Left(sPropaty, 1) & "座標値を入力して下さい。"
+                        sCmd = "分割点2の" & Mid(sPropaty, 5, 1) & "座標値を入力して下さい。"
                     Case Else
                         sCmd = ""
                 End Select
