@@ -376,7 +376,7 @@ Partial Module MdContents
                 ' "DV3" gives "DV".
                 Select Case (strHead & Space(2)).Substring(0, 2)
                     Case "DV"
-                        If str1 = "EX" Or str1 = "RE" Then
+                        If str1 = "PEX" Or str1 = "NEX" Or str1 = "PRE" Or str1 = "NRE" Then
                             msg = "DV1に押し出し方向のカーブ分割数、DV2～DVnにサーフェイスを構成するカーブの分割数を入力して下さい。"
                             Return msg
                         ElseIf str1 = "PR" Then
