@@ -235,8 +235,8 @@ Partial Module MdContents
                     End Select
 
                 Case "リバース"
-                    ' This needs a type code of at least four characters.
-                    Select Case SelectStr.Substring(0, 4)
+                    ' Only the first four characters of the type code decide here.
+                    Select Case Left(SelectStr, 4)
                         Case "SACU"
                             Msg = "軸方向を反転させる場合はありを選択してください。" & MsgYb
 
