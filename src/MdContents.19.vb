@@ -32,8 +32,8 @@ Partial Module MdContents
             Case "TYPE"
                 ' This list is display text only. The branches below dispatch on their own
                 ' literals, not on this string.
-                temp3 = "GRAV(加速度)、PRES,PREB(面圧)、FORN,FORP,FORC,FORS,FORB(荷重)、MOMN,MOMP,MOMC,MOMS,MOMB(モーメント)、TRAN,TRAP,TRAC,TRAS,TRAB(変位)、ROTN,ROTP,ROTC,ROTS,ROTB(変位-回転)"
-                temp3 = temp3 & "、PCFX,PXFY,PCFZ,PCXE,PCYE,PCZE(線分布荷重-カーブ)、PBFX,PBFY,PBFZ,PBXE,PBYE,PBZE(線分布荷重-範囲)"
+                temp3 = "GRAV(加速度)、PRES,PREB(面圧)、FORN,FORP,FORC,FORS,FORB(荷重)、MOMN,MOMP,MOMC,MOMS,MOMB(モーメント)、DISN,DISP,DISC,DISS,DISB(変位)、ROTN,ROTP,ROTC,ROTS,ROTB(変位-回転)"
+                temp3 = temp3 & "、PCFX,PCFY,PCFZ,PCXE,PCYE,PCZE(線分布荷重-カーブ)、PBFX,PBFY,PBFZ,PBXE,PBYE,PBZE(線分布荷重-範囲)"
                 ContLoad = temp3 & "から荷重の入力方法を選択して下さい。"
             Case "ID"
                 ContLoad = "荷重の識別IDを入力して下さい。" & MsgId
