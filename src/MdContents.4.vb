@@ -134,7 +134,7 @@ Partial Module MdContents
                 Case "NT"
                     ContLine = "終点の" + Name1(iCol - 9) + "を入力して下さい。"
                 Case "NO"
-                    ContLine = "移動元の" + Name1(iCol - 9) + "Dを入力して下さい。"
+                    ContLine = "移動元の" + Name1(iCol - 9) + "を入力して下さい。"
                 Case Else
                     ContLine = ""
             End Select
