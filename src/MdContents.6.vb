@@ -72,7 +72,7 @@ Partial Module MdContents
                         Case 40
                             ContCircle = "3点目のポイントIDを入力して下さい。"
                         Case 42
-                            ContCircle = "直径の2点目のポイントIDを入力して下さい。"
+                            ContCircle = ""
                         Case 43, 53
                             ContCircle = "直径を入力して下さい。"
                         Case 44, 45, 47, 48, 54, 55
