@@ -31,11 +31,11 @@ Partial Module MdContents
         ' first row-dependent Case.
         StrRowWk = SprObj.ActiveSheet.Cells(iRow, 0).value
         StrRowTx = SprObj.ActiveSheet.Cells(iRow, 0).Text
-        ' All three column variables hold the text of header row 0. Left and Right below slice
-        ' this same text.
+        ' The column variables hold the text of header rows 0, 1 and 2 in turn. Left and Right
+        ' below slice this text.
         StrColWk = SprObj.ActiveSheet.ColumnHeader.Cells(0, iCol).Text
-        StrColWkU = SprObj.ActiveSheet.ColumnHeader.Cells(0, iCol).Text
-        StrColWkL = SprObj.ActiveSheet.ColumnHeader.Cells(0, iCol).Text
+        StrColWkU = SprObj.ActiveSheet.ColumnHeader.Cells(1, iCol).Text
+        StrColWkL = SprObj.ActiveSheet.ColumnHeader.Cells(2, iCol).Text
         ' Fixed headers get a hint whatever the row type. Any other header falls through to the
         ' row-type switch.
         Select Case StrColWk
@@ -86,9 +86,9 @@ Partial Module MdContents
                     Case 60, 61
                         StrTp = "ポイントIDを入力して下さい。" & MsgSq
                     Case 70, 71
-                        ' The last header character is taken as the point number and the first
-                        ' three as the value label. For a header "ID2" these read "2" and "ID2".
-                        StrTp = Right(StrColWkU, 1) & "点目の" & Left(StrColWkU, 3) & "値を入力して下さい。"
+                        ' Header row 1 gives the point number after its first three characters
+                        ' and the value label in those three.
+                        StrTp = Mid(StrColWkU, 4) & "点目の" & Left(StrColWkU, 3) & "値を入力して下さい。"
                     Case 62
                         If StrColWk = "ID1" Then
                             StrTp = "中心のポイントIDを入力して下さい。"
@@ -136,7 +136,7 @@ Partial Module MdContents
                             Case "ID1", "ID2", "ID3"
                                 StrTp = "双曲線の頂点の" & Left(StrColWkL, 3) & "値を入力して下さい。"
                             Case "ID4", "ID5", "ID6"
-                                StrTp = "頂点から焦点を向く" & Left(StrColWkL, 4) & "を入力して下さい。"
+                                StrTp = "頂点から焦点を向く" & Left(StrColWkL, 5) & "を入力して下さい。"
                             Case "ID7", "ID8", "ID9"
                                 StrTp = "双曲線の終点の近接点の" & Left(StrColWkL, 3) & "値を入力して下さい。"
                         End Select
@@ -147,9 +147,9 @@ Partial Module MdContents
                             Case "ID2"
                                 StrTp = "終点のポイントIDを入力して下さい。"
                             Case "ID4", "ID5", "ID6", "ID10", "ID11", "ID12"
-                                ' Only the last character is tested, so "ID11" reads "1" (start
-                                ' point) and "ID12" reads "2" (end point).
-                                Select Case Right(StrColWkU, 1).ToString
+                                ' Only the last character of header row 2 is tested: "1" means
+                                ' start point and "2" means end point.
+                                Select Case Right(StrColWkL, 1).ToString
                                     Case "1"
                                         StrTp = "始点での接線成分の" & Left(StrColWkL, 5) & "を入力して下さい。"
                                     Case "2"
@@ -161,7 +161,7 @@ Partial Module MdContents
                             Case "ID1", "ID2", "ID3"
                                 StrTp = "始点の" & Left(SprObj.ActiveSheet.ColumnHeader.Cells(2, iCol).Text, 3) & "値を入力して下さい。"
                             Case "ID4", "ID5", "ID6", "ID10", "ID11", "ID12"
-                                Select Case Right(StrColWkU, 1).ToString
+                                Select Case Right(StrColWkL, 1).ToString
                                     Case "1"
                                         StrTp = "始点での接線成分の" & Left(StrColWkL, 5) & "を入力して下さい。"
                                     Case "2"
@@ -182,7 +182,7 @@ Partial Module MdContents
                             Case "ID1", "ID2", "ID3"
                                 StrTp = "カーブ1端の近接点の" & Left(StrColWkL, 3) & "値を入力して下さい。"
                             Case "ID4", "ID5", "ID6"
-                                StrTp = "カーブ2端の近接点の" & Left(StrColWkL, 3) & "値を入力して下さい。"
+                                StrTp = "カーブ2端の近接点の" & Left(StrColWkU, 3) & "値を入力して下さい。"
                         End Select
                     Case Else
                         ' Unlisted row types give no hint.
