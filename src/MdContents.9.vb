@@ -18,7 +18,7 @@ Partial Module MdContents
             Case "TYPE"
                 w1 = "サーフェイスの入力形式を選択して下さい。" &
                      "BC:バウンダリサーフェイス、BP:バウンダリサーフェイスコーナー3,4点、BN:バウンダリサーフェイスコーナー3,4点(座標値)、BS:ソリッド上のサーフェイス、BA:サーフェイスの追加、" &
-                     "C4:エッジ3,4本、AS:ロフト断面カーブ、RU:ルールド、EX:押し出し、ER:回転押し出し、SW:スウィープ、PP:平面、CY:円筒、NP:平面(座標値)の入力です。"
+                     "C4:エッジ3,4本、AC:ロフト断面カーブ、RU:ルールド、EX:押し出し、ER:回転押し出し、SW:スウィープ、PP:平面、CY:円筒、NP:平面(座標値)の入力です。"
             Case "ID"
                 w1 = "サーフェイスのIDを入力して下さい。" & MsgId
             Case "PID"
@@ -85,7 +85,7 @@ Partial Module MdContents
                     Select Case SprObj.ActiveSheet.Cells(iRow, 0).Text
                         Case "BC", "C4"
                             w1 = "ID" & w2.Replace("分割数", "") & "のカーブ分割数を入力して下さい。" & MsgDv
-                        Case "P4"
+                        Case "BP"
                             If Right(w2, 1) <> "4" Then
                                 ' The pair comes from this header and the next column's header.
                                 ' For example, "分割数2" followed by "分割数3" gives "ID2とID3". This
@@ -98,7 +98,7 @@ Partial Module MdContents
                             End If
                         Case "BN"
                             If Right(w2, 1) <> "4" Then
-                                ' This uses the same next-column pairing as P4, but the hint
+                                ' This uses the same next-column pairing as BP, but the hint
                                 ' refers to coordinate values instead of IDs.
                                 w1 = "座標値" & w2.Replace("分割数", "") & "と座標値" & SprObj.ActiveSheet.ColumnHeader.Cells(0, iCol + 1).Text.Replace("分割数", "") & "の間のカーブ分割数を入力して下さい。" & MsgDv
                             Else
