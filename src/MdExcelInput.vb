@@ -56,43 +56,43 @@ Module MdExcelInput
 
             '*** インプットデータから各データをセットする ***
             '＜解析セット＞
-            ErrMsg = GetExcelPutSheet(SprObj, "解析セット")
+            ErrMsg = AddMsg(ErrMsg, GetExcelPutSheet(SprObj, "解析セット"))
             '＜ファイル名＞
-            ErrMsg = GetExcelPutSheet(SprObj, "ファイル名")
+            ErrMsg = AddMsg(ErrMsg, GetExcelPutSheet(SprObj, "ファイル名"))
             '＜マテリアル＞
-            ErrMsg = GetExcelPutSheet(SprObj, "マテリアル")
+            ErrMsg = AddMsg(ErrMsg, GetExcelPutSheet(SprObj, "マテリアル"))
             '＜板プロパティ＞
-            ErrMsg = GetExcelPutSheet(SprObj, "板プロパティ")
+            ErrMsg = AddMsg(ErrMsg, GetExcelPutSheet(SprObj, "板プロパティ"))
             '＜梁プロパティ＞
-            ErrMsg = GetExcelPutSheet(SprObj, "梁プロパティ")
+            ErrMsg = AddMsg(ErrMsg, GetExcelPutSheet(SprObj, "梁プロパティ"))
             '＜ポイント＞
-            ErrMsg = GetExcelPutSheet(SprObj, "ポイント")
+            ErrMsg = AddMsg(ErrMsg, GetExcelPutSheet(SprObj, "ポイント"))
             '＜ライン＞
-            ErrMsg = GetExcelPutSheet(SprObj, "ライン")
+            ErrMsg = AddMsg(ErrMsg, GetExcelPutSheet(SprObj, "ライン"))
             '＜カーブ＞
-            ErrMsg = GetExcelPutSheet(SprObj, "カーブ")
+            ErrMsg = AddMsg(ErrMsg, GetExcelPutSheet(SprObj, "カーブ"))
             '＜サーフェイス＞
-            ErrMsg = GetExcelPutSheet(SprObj, "サーフェイス")
+            ErrMsg = AddMsg(ErrMsg, GetExcelPutSheet(SprObj, "サーフェイス"))
             '＜座標系＞
-            ErrMsg = GetExcelPutSheet(SprObj, "座標系")
+            ErrMsg = AddMsg(ErrMsg, GetExcelPutSheet(SprObj, "座標系"))
             '＜座標系設定＞
-            ErrMsg = GetExcelPutSheet(SprObj, "座標系設定")
+            ErrMsg = AddMsg(ErrMsg, GetExcelPutSheet(SprObj, "座標系設定"))
             '＜節点質量＞
-            ErrMsg = GetExcelPutSheet(SprObj, "節点質量")
+            ErrMsg = AddMsg(ErrMsg, GetExcelPutSheet(SprObj, "節点質量"))
             '＜剛体要素＞
-            ErrMsg = GetExcelPutSheet(SprObj, "剛体要素")
+            ErrMsg = AddMsg(ErrMsg, GetExcelPutSheet(SprObj, "剛体要素"))
             '＜多点拘束＞
-            ErrMsg = GetExcelPutSheet(SprObj, "多点拘束")
+            ErrMsg = AddMsg(ErrMsg, GetExcelPutSheet(SprObj, "多点拘束"))
             '＜サポート＞
-            ErrMsg = GetExcelPutSheet(SprObj, "サポート")
+            ErrMsg = AddMsg(ErrMsg, GetExcelPutSheet(SprObj, "サポート"))
             '＜拘束条件＞
-            ErrMsg = GetExcelPutSheet(SprObj, "拘束条件")
+            ErrMsg = AddMsg(ErrMsg, GetExcelPutSheet(SprObj, "拘束条件"))
             '＜静解析＞
-            ErrMsg = GetExcelPutSheet(SprObj, "静解析")
+            ErrMsg = AddMsg(ErrMsg, GetExcelPutSheet(SprObj, "静解析"))
             '＜固有値解析＞
-            ErrMsg = GetExcelPutSheet(SprObj, "固有値解析")
+            ErrMsg = AddMsg(ErrMsg, GetExcelPutSheet(SprObj, "固有値解析"))
             '＜動解析＞
-            ErrMsg = GetExcelPutSheet(SprObj, "動解析")
+            ErrMsg = AddMsg(ErrMsg, GetExcelPutSheet(SprObj, "動解析"))
 
             ' This leaves the 解析セット tab showing after the import, whichever tab the last copy
             ' activated.
@@ -108,6 +108,32 @@ Module MdExcelInput
             Return ("予期しないエラーが発生しました。" & vbLf & ex.Message & vbLf & ex.StackTrace)
         End Try
 
+    End Function
+
+    Private Function AddMsg(ByVal Msg As String, ByVal NewMsg As String) As String
+        If NewMsg.Length = 0 Then Return Msg
+        If Msg.Length = 0 Then Return NewMsg
+        Return Msg & vbLf & NewMsg
+    End Function
+
+    Private Function GetBarDimension(ByVal BarType As String) As Integer
+        Select Case BarType
+            Case "ROD"
+                Return 1
+            Case "TUBE", "BAR"
+                Return 2
+            Case "HEXA"
+                Return 3
+            Case "L", "CHAN", "T", "BOX", "CROSS", "H", "T1", "I1", "CHAN1", "Z", _
+                "CHAN2", "T2", "HAT"
+                Return 4
+            Case "HAT1"
+                Return 5
+            Case "I", "BOX1"
+                Return 6
+            Case Else
+                Return 0
+        End Select
     End Function
 
     '*** サブルーチン　エクセル形式のインプットファイルの指定シートをスプレッドにセットする ***
@@ -281,16 +307,16 @@ Module MdExcelInput
             For Ni = 0 To SheetName.Length - 1
                 If SheetName(Ni) = "マテリアル" Then
                     ErrMsg = GetExcelMaterial()
-                    If 0 < ErrMsg.Length Then Return (ErrMsg)
+                    If 0 < ErrMsg.Length Then oleCon.Close() : Return (ErrMsg)
                 End If
                 If SheetName(Ni) = "板プロパティ" Then
                     ErrMsg = GetExcelShell()
-                    If 0 < ErrMsg.Length Then Return (ErrMsg)
+                    If 0 < ErrMsg.Length Then oleCon.Close() : Return (ErrMsg)
                 End If
                 If SheetName(Ni) = "梁プロパティ" Then
                     ' True makes a library-file read error stop the bar read and be returned.
                     ErrMsg = GetExcelBar(True)
-                    If 0 < ErrMsg.Length Then Return (ErrMsg)
+                    If 0 < ErrMsg.Length Then oleCon.Close() : Return (ErrMsg)
                 End If
             Next
 
@@ -733,8 +759,8 @@ Module MdExcelInput
                         Exit For
                     End If
 
-                    ' FlagDimension is reset to 0 for every record and is raised only by a
-                    ' TYPE cell in the same row. It counts how many DIMn values the section
+                    ' FlagDimension is reset to 0 for every record and is raised by a TYPE
+                    ' cell in the same row or by an inherited TYPE. It counts how many DIMn values the section
                     ' type uses, and fill-down below copies DIMn only when n is within that
                     ' count. Example: "TUBE" gives 2, so a blank DIM1 or DIM2 cell copies from
                     ' the record above but a blank DIM3 does not.
@@ -849,6 +875,7 @@ Module MdExcelInput
                                         .mid = Ba(num.Bar - 1).mid
                                     Case "TYPE"
                                         .Type = Ba(num.Bar - 1).Type
+                                        FlagDimension = GetBarDimension(.Type)
                                     Case Else
                                         If .Type.Substring(0, 1) <> "J" AndAlso .Type.Substring(0, 1) <> "U" Then
                                             If .Type = "INPUT" Then
@@ -1369,7 +1396,8 @@ Module MdExcelInput
         Try
             Dim conSql As String = "SELECT * FROM [サーフェイス$]"         'SpreadＳheetのWorksheet名をセット(Sheetの記載方法を間違わない事＝実際のシート名に'$'を付加した名称)
             Dim Rw As DataRow
-            Dim Irow, Li As Integer
+            Dim Irow, Li, Igrc As Integer
+            Igrc = 0
             Dim ColumnTitle() As String
             '[Sheet名$]で読込む為、エラーは発生しない
             Try
@@ -1404,9 +1432,11 @@ Module MdExcelInput
                     End If
                     ' Surfaces continue the shared Gm count after lines and curves.
                     num.Geometry = num.Geometry + 1
+                    Igrc = Igrc + 1
                     ' Li restarts at -1 for every record, so each surface's line list is built
                     ' from index 0.
                     Li = -1
+                    LidList = Nothing
                     With Gm(num.Geometry)
                         For Ni = 1 To adoTbl.Columns.Count - 1
                             If VarType(Rw(Ni)) <> VariantType.Null Then            '第1項目がnullでない場合
@@ -1428,7 +1458,7 @@ Module MdExcelInput
                                         ReDim Preserve LidList(Li)
                                         LidList(Li) = Rw(Ni)
                                 End Select
-                            ElseIf num.Geometry <> 0 Then       '1番目以外の全ての項目にないデータは1つ上のデータをコピーする
+                            ElseIf Igrc <> 1 Then       '1番目以外の全ての項目にないデータは1つ上のデータをコピーする
                                 Select Case ColumnTitle(Ni)
                                     Case "PID"
                                         .pid = Gm(num.Geometry - 1).pid
@@ -1629,6 +1659,7 @@ Module MdExcelInput
                     ' Li restarts at -1 for every record, so each rigid element's point list
                     ' is built from index 0.
                     Li = -1
+                    SubpList = Nothing
                     With Rb(num.Rigid)
                         For Ni = 1 To adoTbl.Columns.Count - 1
                             If VarType(Rw(Ni)) <> VariantType.Null Then            '第1項目がnullでない場合
@@ -1661,6 +1692,7 @@ Module MdExcelInput
                                 Select Case ColumnTitle(Ni)
                                     Case "TYPE"
                                         .Type = Rb(num.Rigid - 1).Type
+                                        InIdx(.id).Rb = num.Rigid
                                     Case "ポイントID"
                                         .MainId = Rb(num.Rigid - 1).MainId
                                     Case "自由度1"
@@ -1847,7 +1879,7 @@ Module MdExcelInput
                                     Case "自由度"
                                         .comp = Rw(Ni)
                                 End Select
-                            ElseIf num.Mpc <> 0 Then       '1番目以外の全ての項目にないデータは1つ上のデータをコピーする
+                            ElseIf num.Support <> 1 Then       '1番目以外の全ての項目にないデータは1つ上のデータをコピーする
                                 Select Case ColumnTitle(Ni)
                                     Case "MID"
                                         .id = Vs(num.Support - 1).id
@@ -1926,6 +1958,7 @@ Module MdExcelInput
                     ' Li restarts at -1 for every record, so each boundary's point list is
                     ' built from index 0.
                     Li = -1
+                    PointList = Nothing
                     With Bc(num.Boundary)
                         For Ni = 1 To adoTbl.Columns.Count - 1
                             If VarType(Rw(Ni)) <> VariantType.Null Then            '第1項目がnullでない場合
