@@ -52,7 +52,7 @@ Module MdExcelTable
                     If GetSheet = SheetName(i) Then
                         Exit For
                     Else
-                        If SheetName(i).Length() = 0 Then
+                        If i = SheetName.Length() - 1 Then
                             GetFileTableExcel = "床応答曲線ファイル" & GetFile & "にシート名" & GetSheet & "はありません。" & Chr(10) & "動解析データのシート名をチェックして下さい。"
                             Exit Function
 
@@ -230,7 +230,7 @@ Module MdExcelTable
                 If GetSheet = SheetName(i) Then
                     Exit For
                 Else
-                    If SheetName(i).Length() = 0 Then
+                    If i = SheetName.Length() - 1 Then
                         GetFileCondExcel = "床応答曲線ファイル" & GetFile & "にシート名" & GetSheet & "はありません。" & Chr(10) & "動解析データのシート名をチェックして下さい。"
                         Exit Function
 
@@ -239,7 +239,7 @@ Module MdExcelTable
             Next i
 
             StrRtn = GetFileCondExcel1(GetFile, GetSheet, GetCond)
-            GetFileCondExcel = ""
+            GetFileCondExcel = StrRtn
         Catch ex As Exception
             GetFileCondExcel = "予期しないエラーが発生しました。" + Chr(10) + ex.Message + Chr(10) + ex.StackTrace
         End Try
