@@ -1129,8 +1129,8 @@ Partial Module MdFemap
                                 Po(InIdx(.id).Po).y = Po(InIdx(.p1).Po).y
                                 Po(InIdx(.id).Po).z = Po(InIdx(.p1).Po).z
 
-                                Po(InIdx(.id).Po).cd = Gm(InIdx(.p1).Gm).cd
-                                Po(InIdx(.id).Po).cp = Gm(InIdx(.p1).Gm).cp
+                                Po(InIdx(.id).Po).cd = Po(InIdx(.p1).Po).cd
+                                Po(InIdx(.id).Po).cp = Po(InIdx(.p1).Po).cp
                             End If
                         End If
                     Case 641
