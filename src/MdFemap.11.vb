@@ -220,7 +220,7 @@ Partial Module MdFemap
 					Dim idx As Integer
 					' The IDs are walked as a range, for example IDF=10, IDL=16, INC=3 visits 10,
 					' 13 and 16.
-					For idx = .idf To .idl Step .inc
+					For idx = Math.Abs(.idf) To .idl Step .inc
 						If (0 = InIdx(idx).Gm) Then
 							Continue For
 						End If
