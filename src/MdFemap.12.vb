@@ -134,7 +134,7 @@ Partial Module MdFemap
         ' Clears the set so that IDs from an earlier call are not reversed again.
         feSet.clear()
         With Gm(idx)
-            If .nfidxs = 0 Then
+            If .nfidxs <= 1 Then
                 Select Case iType
                     Case 641 'ハード点
                         realm = GetCurveElement(.fidx, ElId)
@@ -148,9 +148,9 @@ Partial Module MdFemap
                 For i As Integer = 0 To .nfidxs - 1
                     Select Case iType
                         Case 641 'ハード点
-                            realm = GetCurveElement(.fidxs(i), ElId)
+                            realm &= GetCurveElement(.fidxs(i), ElId)
                         Case 642 '面
-                            realm = GetSurfaceElement(.fidxs(i), ElId)
+                            realm &= GetSurfaceElement(.fidxs(i), ElId)
                     End Select
                     For j As Integer = 0 To ElId.Length - 1
                         feSet.add(ElId(j))
