@@ -167,6 +167,7 @@ Partial Module MdFemap
                                         If ndx0 = 0 Or nsv < 1 Then Return "剛体要素ID:" & .id & "にはメイン節点と従属の節点座標値を入力して下さい。"
 
                                         strMsg = FemapRigidNode(nRbe, .Type, InIdx(i).Rb, .comp1, .comp2, .Factor, ndx0, nsv, ndm)
+                                        If strMsg.Length <> 0 Then Return strMsg
 
                                     Case 2 ' Point
                                         nd1 = 0
@@ -191,6 +192,9 @@ Partial Module MdFemap
                                             strMsg = GetNodeCoord(nNd, ndID, x, y, z, xx, yy, zz, nd2, ndp)
                                             If strMsg.Length <> 0 Then
                                                 Return "剛体要素で" & strMsg
+                                            ElseIf nd2 = 0 Then
+                                                Return "剛体要素ID:" & .id & "の従属ポイントの" & k + 1 & "番目をチェックして下さい。" _
+                                                & vbLf & "指定したポイントに節点はありませんでした。"
                                             End If
 
                                             ReDim Preserve ndm(nsv)
@@ -199,6 +203,7 @@ Partial Module MdFemap
                                             nsv = nsv + 1
                                         Next
                                         strMsg = FemapRigidNode(nRbe, .Type, InIdx(i).Rb, .comp1, .comp2, .Factor, ndx0, nsv, ndm)
+                                        If strMsg.Length <> 0 Then Return strMsg
 
                                 End Select
                                 ' The coordinate system settings are applied to the main and
@@ -325,6 +330,7 @@ Partial Module MdFemap
                                     Next
 
                                     strMsg = FemapRigidNode(nRbe, .Type, InIdx(i).Rb, .comp1, .comp2, .Factor, nds(k), crv.Length, ndm2)
+                                    If strMsg.Length <> 0 Then Return strMsg
 
                                     ' This runs once per main node, so the whole nds set is passed
                                     ' again on every pass.
