@@ -49,6 +49,7 @@ Partial Module MdFemap
 
             For k = 1 To num.Rigid
                 Dim m As Integer = 0
+                sub_Nd = New Integer() {}
                 With Rb(k)
                     If .Type = 11 Or .Type = 12 Or .Type = 13 Or .Type = 21 Or .Type = 22 Or .Type = 23 Then
                     Else
@@ -137,6 +138,7 @@ Partial Module MdFemap
                             If errs.Length <> 0 Then Return "剛体要素で" & errs
                             errs = FemapRigidNode(nRbe, .Type, InIdx(k).Rb, .comp1, .comp2, .Factor, n, sub_Nd.Length, sub_Nd)
                     End Select
+                    If errs.Length <> 0 Then Return errs
 
                     ' The coordinate systems are applied to every matched main node, not only the
                     ' one used for the element, and to all m dependent nodes.
