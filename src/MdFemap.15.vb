@@ -32,7 +32,7 @@ Partial Module MdFemap
 
                     'データセットを設定
                     Select Case .iType
-                        Case 0, 1, 2
+                        Case -1, -2, -3, 0, 1, 2
                             fef_BCDefinition.title = "Pinned On Nodes"
                             fef_BCDefinition.OnType = 7 'ポイント
                             fef_BCDefinition.dataType = 18
@@ -65,15 +65,22 @@ Partial Module MdFemap
                                     End If
                                 Case 1
                                     For n As Integer = 0 To .x.Length - 1
+                                        Dim nSaveNode As Integer = 0
+                                        Dim nSaveCp() As Integer
                                         '節点座標指定の場合
                                         FemapMoveRotate(.cp, 0, .x(n), .y(n), .z(n), nX1, nY1, nZ1)
-                                        temp = GetNodeCoord(nNd, ndID, x, y, z, nX1, nY1, nZ1, nCpd, nCp)
+                                        temp = GetNodeCoord(nNd, ndID, x, y, z, nX1, nY1, nZ1, nSaveNode, nSaveCp)
                                         If temp.Length <> 0 Then
                                             Return "拘束条件で" & temp
                                         End If
-                                        If nCpd = 0 Then
+                                        If nSaveNode = 0 Then
                                             Return "拘束条件ID:" & .id & "の座標値X:" & .x(n) & " Y:" & .y(n) & " Z:" & .z(n) & "に節点がありませんでした。11"
                                         End If
+                                        For n2 As Integer = 0 To nSaveNode - 1
+                                            ReDim Preserve nCp(nCpd)
+                                            nCp(nCpd) = nSaveCp(n2)
+                                            nCpd = nCpd + 1
+                                        Next
                                     Next
                                 Case 2
                                     ' The nodes found for each point are appended to nCp, so the
@@ -172,6 +179,9 @@ Partial Module MdFemap
                                             nCd = Gm(InIdx(nGemId(n)).Gm).fidx
                                             '節点を検索
                                             temp = GetCurveNode(nCd, nCpd, nGeomCp)
+                                            If temp.Length <> 0 Then
+                                                Return temp
+                                            End If
                                             If nCpd = 0 Then
                                                 Return "拘束条件ID:" & .id & "のカーブID:" & nGemId(n) & "に節点がありませんでした。"
                                             End If
@@ -179,6 +189,9 @@ Partial Module MdFemap
                                             nCd = Gm(InIdx(nGemId(n)).Gm).fidx
                                             '節点を検索
                                             temp = GetSurfaceNode(nCd, nCpd, nGeomCp)
+                                            If temp.Length <> 0 Then
+                                                Return temp
+                                            End If
                                             If nCpd = 0 Then
                                                 Return "拘束条件ID:" & .id & "のサーフェイスID:" & nGemId(n) & "に節点がありませんでした。"
                                             End If
