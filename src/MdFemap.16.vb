@@ -127,6 +127,7 @@ Partial Module MdFemap
                 With Mp(im)
 
                     Dim nID As Integer
+                    If .sp = 0 Then Continue For
 
                     ' 成分ごとに処理
                     For i As Integer = 0 To Str(.comp).Trim.Length - 1
