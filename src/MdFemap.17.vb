@@ -163,6 +163,7 @@ Partial Module MdFemap
                                 If .cd <> 0 Then
                                     nSub = 0
                                     Msg = MdFemapModel.GetCurveNode(Gm(InIdx(.p(j)).Gm).fidx, nSub, cNd)
+                                    If Msg.Length Then Return Msg
                                     FemapNodeCsysSet(fNode, .cp, .cd, nSub, cNd)
                                 End If
                             Next
@@ -182,6 +183,7 @@ Partial Module MdFemap
                                 If .cd <> 0 Then
                                     nSub = 0
                                     Msg = MdFemapModel.GetSurfaceNode(Gm(InIdx(.p(j)).Gm).fidx, nSub, sNd)
+                                    If Msg.Length Then Return Msg
                                     FemapNodeCsysSet(fNode, .cp, .cd, nSub, sNd)
                                 End If
                             Next
