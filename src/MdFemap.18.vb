@@ -162,7 +162,8 @@ Partial Module MdFemap
                             pLoadDef.loadType = LoadType
                             pLoadDef.dataType = DefineType
 
-                            pLoadDef.Put(femap.Info_NextID(14))
+                            Dim LoadDefId As Integer = femap.Info_NextID(14)
+                            pLoadDef.Put(LoadDefId)
 
                             pLoadGeom.geomTYPE = GeomType
                             pLoadGeom.type = LoadType
@@ -171,7 +172,7 @@ Partial Module MdFemap
                             pLoadGeom.x = LoadX
                             pLoadGeom.y = LoadY
                             pLoadGeom.z = LoadZ
-                            pLoadGeom.LoadDefinitionID = 1
+                            pLoadGeom.LoadDefinitionID = LoadDefId
                             pLoadGeom.FaceNumber = 1
                             pLoadGeom.XOn = True
                             pLoadGeom.YOn = True
