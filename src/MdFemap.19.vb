@@ -99,7 +99,7 @@ Partial Module MdFemap
                                 .Pressure = dPress
                                 .FaceNumber = face
                                 .expanded = False
-                                .LoadDefinitionID = 1
+                                .LoadDefinitionID = nID
                                 ' The first DOF slot carries the same face code as FaceNumber.
                                 .dof(0) = face
                                 .dof(1) = 0
@@ -124,7 +124,7 @@ Partial Module MdFemap
                                 .FaceNumber = 1
                                 .CornerPressure = False
                                 .expanded = False
-                                .LoadDefinitionID = 1
+                                .LoadDefinitionID = nID
                                 For i = 0 To IdMesh.Length - 1
                                     .meshID = IdMesh(i)
                                     .Put(.NextEmptyID)
@@ -142,7 +142,7 @@ Partial Module MdFemap
                                 .YOn = True
                                 .ZOn = True
                                 .expanded = False
-                                .LoadDefinitionID = 1
+                                .LoadDefinitionID = nID
                                 For i = 0 To IdMesh.Length - 1
                                     .meshID = IdMesh(i)
                                     .Put(.NextEmptyID)
@@ -407,7 +407,7 @@ Partial Module MdFemap
                                         ei = si
                                     Else
                                         If j <> 0 Then
-                                            si = Math.Abs(.p(j - 1) + 1)
+                                            si = Math.Abs(.p(j - 1)) + 1
                                         Else
                                             si = Math.Abs(.p(j))
                                         End If
@@ -435,7 +435,7 @@ Partial Module MdFemap
                                         ei = si
                                     Else
                                         If j <> 0 Then
-                                            si = Math.Abs(.p(j - 1) + 1)
+                                            si = Math.Abs(.p(j - 1)) + 1
                                         Else
                                             si = Math.Abs(.p(j))
                                         End If
@@ -443,10 +443,10 @@ Partial Module MdFemap
                                     End If
                                     For i1 As Integer = si To ei
                                         flagb = 0
-                                        ' This Select tests iType itself, not flag, so the
-                                        ' geometry type codes listed here only match when they are
-                                        ' the entry's own iType.
-                                        Select Case .iType
+                                        ' This Select tests the referenced geometry's type for an
+                                        ' iType 6 entry, and the entry's own iType for all other
+                                        ' entries.
+                                        Select Case If(.iType = 6, Gm(InIdx(i1).Gm).iType, .iType)
                                             Case 3, 610 To 615, 641
                                                 ' Geometry without a Femap index is skipped.
                                                 If Gm(InIdx(i1).Gm).fidx <> 0 Then
@@ -468,6 +468,7 @@ Partial Module MdFemap
                                                     For p As Integer = 0 To Gm(InIdx(i1).Gm).nfidxs - 1
                                                         fno = Gm(InIdx(i1).Gm).fidxs(p)
                                                         err = MdFemapModel.GetSurfaceNode(fno, flagb, pAxis)
+                                                        If err.Length <> 0 Then Return err
                                                         FemapNodeCsysSet(fenode, .defCsys, .outCsys, flagb, pAxis)
                                                     Next
                                                 End If
@@ -482,14 +483,14 @@ Partial Module MdFemap
                                                     For p As Integer = 0 To Gm(InIdx(i1).Gm).nfidxs - 1
                                                         fno = Gm(InIdx(i1).Gm).fidxs(p)
                                                         err = MdFemapModel.GetSolidNode(fno, flagb, pAxis)
+                                                        If err.Length <> 0 Then Return err
                                                         FemapNodeCsysSet(fenode, .defCsys, .outCsys, flagb, pAxis)
                                                     Next
                                                 End If
                                         End Select
                                         ' The error is checked once per index, after
                                         ' FemapNodeCsysSet has already been called with the lookup
-                                        ' result. Inside the fidxs loops only the last lookup's
-                                        ' error is seen.
+                                        ' result. The fidxs loops return at the first failed lookup.
                                         If err.Length <> 0 Then Return err
                                     Next
                                 Next
