@@ -37,7 +37,7 @@ Partial Module MdFemap
                             endId = startId
                         Else
                             If i <> 0 Then
-                                startId = Math.Abs(.c(i - 1) + 1)
+                                startId = Math.Abs(.c(i - 1)) + 1
                             Else
                                 startId = Math.Abs(.c(i))
                             End If
@@ -67,9 +67,9 @@ Partial Module MdFemap
                                     If InIdx(k).Gm = 0 Then
                                         Continue For
                                     End If
-                                    ' Only kinds 0 to 76 and 140 to 159 are treated as curves
+                                    ' Only kinds 0 to 79 and 140 to 159 are treated as curves
                                     ' here; other kinds are skipped.
-                                    If Not ((0 <= Gm(InIdx(k).Gm).iType AndAlso Gm(InIdx(k).Gm).iType <= 76) OrElse (140 <= Gm(InIdx(k).Gm).iType AndAlso Gm(InIdx(k).Gm).iType <= 159)) Then
+                                    If Not ((0 <= Gm(InIdx(k).Gm).iType AndAlso Gm(InIdx(k).Gm).iType <= 79) OrElse (140 <= Gm(InIdx(k).Gm).iType AndAlso Gm(InIdx(k).Gm).iType <= 159)) Then
                                         Continue For
                                     End If
                                     '作成済みの曲線であるかチェック
