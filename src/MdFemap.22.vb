@@ -115,7 +115,7 @@ Partial Module MdFemap
 						' Vi(LoopX).fidx holds the id it was saved under.
 						NewView = femap.Info_NextID(CType(22, zDataType))
 					Next
-					For LoopX = num.View - 1 To 0 Step -1
+					For LoopX = num.View To 1 Step -1
 						rc = femap.feAppSetActiveView(Vi(LoopX).fidx)
 					Next
 					'画面表示タイル化
@@ -348,6 +348,7 @@ Partial Module MdFemap
 		Try
 			fileW = New StreamWriter(tmpfile, False, System.Text.Encoding.GetEncoding(932))
 		Catch
+			fileR.Close()
 			PutCmass2 = "テンポラリファイルのオープンに失敗しました。"
 			Exit Function
 		End Try
@@ -393,9 +394,13 @@ Partial Module MdFemap
 			' The input is overwritten only after both streams are closed. Any earlier exception
 			' leaves the original file unchanged.
 			File.Copy(tmpfile, GetFile, True)
+			File.Delete(tmpfile)
 			PutCmass2 = ErrorMessage
 
 		Catch ex As Exception
+			If Not fileR Is Nothing Then fileR.Close()
+			If Not fileW Is Nothing Then fileW.Close()
+			If File.Exists(tmpfile) Then File.Delete(tmpfile)
 			PutCmass2 = "NASTRANインプットの読込み中に予期しないエラーが発生しました。" & vbLf & ex.Message & vbLf & ex.StackTrace
 		End Try
 
