@@ -55,10 +55,14 @@ Partial Module MdFemap
                 If iS1 = 0 Then
                     rBuf = "サーフェイス編集ID:" & .id & "で処理に失敗しました。" & ControlChars.Lf
                     rBuf = rBuf & "サーフェイスID:" & .p1 & "は存在しませんでした。"
+                    FemapGeometryEditSufaceIntersect = rBuf
+                    Exit Function
                 End If
                 If iS2 = 0 Then
                     rBuf = "サーフェイス編集ID:" & .id & "で処理に失敗しました。" & ControlChars.Lf
                     rBuf = rBuf & "サーフェイスID:" & .p2 & "は存在しませんでした。"
+                    FemapGeometryEditSufaceIntersect = rBuf
+                    Exit Function
                 End If
 
                 fe_curve = femap.feCurve
@@ -107,10 +111,14 @@ Partial Module MdFemap
                 rBuf = GetSurfaceCurves(iS1, Gm(InIdx(.p1).Gm).fidxs, Cur1, Cur1sub)
                 If rBuf.Length <> 0 Then
                     rBuf = "サーフェイス編集ID:" & .id & "で処理に失敗しました。" & ControlChars.Lf & rBuf
+                    FemapGeometryEditSufaceIntersect = rBuf
+                    Exit Function
                 End If
                 rBuf = GetSurfaceCurves(iS2, Gm(InIdx(.p2).Gm).fidxs, Cur2, Cur2sub)
                 If rBuf.Length <> 0 Then
                     rBuf = "サーフェイス編集ID:" & .id & "で処理に失敗しました。" & ControlChars.Lf & rBuf
+                    FemapGeometryEditSufaceIntersect = rBuf
+                    Exit Function
                 End If
 
                 If .DradL = 1 Then
@@ -239,17 +247,20 @@ Partial Module MdFemap
                                     'プラスの作成データ
                                     If (ip1(0) < id_curve1 AndAlso ip1(1) >= id_curve1) Or (ip1(1) < id_curve1 AndAlso ip1(0) >= id_curve1) Then
                                         'まず1番目の断面の点を探す
+                                        FinSame = False
                                         For ic3 = 0 To iS1 - 1
-                                            FinSame = False
-                                            If TF1 = True Then
+                                            If TF1 = True AndAlso FinSame = False Then
 
                                                 For ic4 = 0 To Cur1(ic3) - 1
                                                     rBuf = MdFemapModel.GetCurveEndPoint(Cur1sub(ic3, ic4), ip2, ipot1)
-                                                    ' A match needs the original curve to share ip1(0)
-                                                    ' and to differ at the other end, so an original
-                                                    ' curve spanning the same two points is not taken.
+                                                    ' A match needs the original curve to share one end
+                                                    ' point of the new curve and to differ at the other end,
+                                                    ' so an original curve spanning the same two points is
+                                                    ' not taken.
                                                     If (ip1(0) = ipot1(0) AndAlso ip1(1) <> ipot1(1)) Or
-                                                        (ip1(0) = ipot1(1) AndAlso ip1(1) <> ipot1(0)) Then
+                                                        (ip1(0) = ipot1(1) AndAlso ip1(1) <> ipot1(0)) Or
+                                                        (ip1(1) = ipot1(1) AndAlso ip1(0) <> ipot1(0)) Or
+                                                        (ip1(1) = ipot1(0) AndAlso ip1(0) <> ipot1(1)) Then
                                                         rBuf = FemapCurveSize(Curve2PointSub(ic, ic1), Cur1Dv(ic3, ic4))
                                                         If rBuf.Length <> 0 Then
                                                             FemapGeometryEditSufaceIntersect = "サーフェイス編集ID:" & .id & "で処理に失敗しました。" & ControlChars.Lf
@@ -271,7 +282,9 @@ Partial Module MdFemap
                                                     For ic4 = 0 To Cur2(ic3) - 1
                                                         rBuf = MdFemapModel.GetCurveEndPoint(Cur2sub(ic3, ic4), ip2, ipot1)
                                                         If (ip1(0) = ipot1(0) AndAlso ip1(1) <> ipot1(1)) Or
-                                                            (ip1(0) = ipot1(1) AndAlso ip1(1) <> ipot1(0)) Then
+                                                            (ip1(0) = ipot1(1) AndAlso ip1(1) <> ipot1(0)) Or
+                                                            (ip1(1) = ipot1(1) AndAlso ip1(0) <> ipot1(0)) Or
+                                                            (ip1(1) = ipot1(0) AndAlso ip1(0) <> ipot1(1)) Then
                                                             rBuf = FemapCurveSize(Curve2PointSub(ic, ic1), Cur2Dv(ic3, ic4))
                                                             If rBuf.Length <> 0 Then
                                                                 FemapGeometryEditSufaceIntersect = "サーフェイス編集ID:" & .id & "で処理に失敗しました。" & ControlChars.Lf
@@ -314,7 +327,9 @@ Partial Module MdFemap
                                         For ic3 = 0 To Cur1(ic) - 1
                                             rBuf = MdFemapModel.GetCurveEndPoint(Cur1sub(ic, ic3), ip2, ipot1)
                                             If (ip1(0) = ipot1(0) AndAlso ip1(1) <> ipot1(1)) Or
-                                                (ip1(0) = ipot1(1) AndAlso ip1(1) <> ipot1(0)) Then
+                                                (ip1(0) = ipot1(1) AndAlso ip1(1) <> ipot1(0)) Or
+                                                (ip1(1) = ipot1(1) AndAlso ip1(0) <> ipot1(0)) Or
+                                                (ip1(1) = ipot1(0) AndAlso ip1(0) <> ipot1(1)) Then
                                                 rBuf = FemapCurveSize(Cus(ic, ic1), Cur1Dv(ic, ic3))
                                                 If rBuf.Length <> 0 Then
                                                     FemapGeometryEditSufaceIntersect = "サーフェイス編集ID:" & .id & "で処理に失敗しました。" & ControlChars.Lf
@@ -348,7 +363,9 @@ Partial Module MdFemap
                                         For ic3 = 0 To Cur2(ic) - 1
                                             rBuf = MdFemapModel.GetCurveEndPoint(Cur2sub(ic, ic3), ip2, ipot1)
                                             If (ip1(0) = ipot1(0) AndAlso ip1(1) <> ipot1(1)) Or
-                                                (ip1(0) = ipot1(1) AndAlso ip1(1) <> ipot1(0)) Then
+                                                (ip1(0) = ipot1(1) AndAlso ip1(1) <> ipot1(0)) Or
+                                                (ip1(1) = ipot1(1) AndAlso ip1(0) <> ipot1(0)) Or
+                                                (ip1(1) = ipot1(0) AndAlso ip1(0) <> ipot1(1)) Then
                                                 rBuf = FemapCurveSize(Cus2(ic, ic1), Cur2Dv(ic, ic3))
                                                 If rBuf.Length <> 0 Then
                                                     FemapGeometryEditSufaceIntersect = "サーフェイス編集ID:" & .id & "で処理に失敗しました。" & ControlChars.Lf
@@ -414,7 +431,8 @@ Partial Module MdFemap
                                     ' failure stops the loop, and earlier deletions stay done.
                                     rBuf = FemapGeometySurfaceEditDel(IdS1(0, i), IdS1(1, i), .t1)
                                     If rBuf.Length <> 0 Then
-                                        Exit For
+                                        FemapGeometryEditSufaceIntersect = "サーフェイス編集ID:" & .id & "で処理に失敗しました。" & ControlChars.Lf & rBuf
+                                        Exit Function
                                     End If
                                     Gm(InIdx(.p1).Gm).fidx = IdS1(0, i)
                                     Gm(InIdx(.p1).Gm).fidxs(i) = IdS1(0, i)
@@ -440,7 +458,8 @@ Partial Module MdFemap
                             If IdS2(0, i) <> 0 Then
                                 rBuf = FemapGeometySurfaceEditDel(IdS2(0, i), IdS2(1, i), .t2)
                                 If rBuf.Length <> 0 Then
-                                    Exit For
+                                    FemapGeometryEditSufaceIntersect = "サーフェイス編集ID:" & .id & "で処理に失敗しました。" & ControlChars.Lf & rBuf
+                                    Exit Function
                                 End If
                                 Gm(InIdx(.p2).Gm).fidx = IdS2(0, i)
                                 Gm(InIdx(.p2).Gm).fidxs(i) = IdS2(0, i)
