@@ -21,6 +21,8 @@ Partial Module MdFemap
                 If iSurface = 0 Then ''元サーフェイスが存在しない
                     sRet = "サーフェイス編集ID:" & .id & "で処理に失敗しました。" & vbLf &
                         "サーフェイスID:" & .p1 & "は存在しませんでした。"
+                    FemapGeometryEditSufaceSplitPointToPoint = sRet
+                    Exit Function
                 End If
 
                 Dim oCurve As Object = femap.fecurve
