@@ -17,7 +17,7 @@ Partial Module MdFemap
 
             ' Femap ソリッド・プリミティブを使用したサーフェイスの作成
             Dim msg As String = ""
-            Dim ori As Double() = New Double(1) {}
+            Dim ori As Double() = New Double(2) {}
             Dim sz As Double() = New Double(2) {}
             Dim ids As Integer() = New Integer(1) {}
             Dim szs As Integer() = New Integer(1) {}
