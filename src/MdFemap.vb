@@ -184,12 +184,12 @@ Partial Module MdFemap
                         If CommandPara.Length = 0 Then CommandPara = GetSetting(My.Application.Info.ProductName, "Option", SolVerName(Main.Solver) + "_Para", "&INPUT bat=no")
                         If Commandname.Length = 0 Then Return "DOSコマンド名が入力されていません｢オプション｣→｢ソルバー｣メニューをクリックしてDOSコマンドを入力して下さい。"
                         If CommandPara.Length = 0 Then Return "パラメータが入力されていません｢オプション｣→｢ソルバー｣メニューをクリックしてパラメータを入力して下さい。"
-                        If CommandPara.ToUpper.IndexOf("") = -1 Then Return "DOSコマンドのパラメータに&INPUTが入力されていません。｢オプション｣→｢ソルバー｣メニューをクリックしてパラメータに&INPUTを入力して下さい。"
+                        If CommandPara.ToUpper.IndexOf("&INPUT") = -1 Then Return "DOSコマンドのパラメータに&INPUTが入力されていません。｢オプション｣→｢ソルバー｣メニューをクリックしてパラメータに&INPUTを入力して下さい。"
                     Case Else
                         If Commandname.Length = 0 Then Commandname = GetSetting(My.Application.Info.ProductName, "Option", SolVerName(Main.Solver) + "_Com", "")
                         If Commandname.Length = 0 Then Return "DOSコマンド名が入力されていません｢オプション｣→｢ソルバー｣メニューをクリックしてDOSコマンドを入力して下さい。"
                         If CommandPara.Length = 0 Then CommandPara = GetSetting(My.Application.Info.ProductName, "Option", SolVerName(Main.Solver) + "_Para", "")
-                        If CommandPara.ToUpper.IndexOf("") = -1 Then Return "DOSコマンドのパラメータに&INPUTが入力されていません。｢オプション｣→｢ソルバー｣メニューをクリックしてパラメータに&INPUTを入力して下さい。"
+                        If CommandPara.ToUpper.IndexOf("&INPUT") = -1 Then Return "DOSコマンドのパラメータに&INPUTが入力されていません。｢オプション｣→｢ソルバー｣メニューをクリックしてパラメータに&INPUTを入力して下さい。"
                 End Select
                 Select Case SolVerName(Main.Solver)
                     Case "NX/NASTRAN"
@@ -213,6 +213,7 @@ Partial Module MdFemap
                             ' after the run.
                             p1.WaitForExit() : p1.Close() : p1.Dispose()
                         Catch ex As Exception
+                            IO.Directory.SetCurrentDirectory(defaultDir)
                             Return SolVerName(Main.Solver) + "の実行に失敗しました。" + vbLf + "オプションのDOSコマンドとパラメータをチェックして下さい。"
                         End Try
                         IO.Directory.SetCurrentDirectory(defaultDir)
