@@ -1091,7 +1091,7 @@ Module MdFemapIdSet
                 Return mes
             End If
             mes = GetSurfaceSurfaceIdCoord2(SuId, xc1, yc1, zc1, xc2, yc2, zc2, id)
-            Return ""
+            Return mes
 
         Catch ex As Exception
 
@@ -1170,6 +1170,9 @@ Module MdFemapIdSet
 
             For i = 0 To nc - 1
                 mes = GetCurveEndPoint(ca(i), np, va)
+                If mes.Length <> 0 Then
+                    Return mes
+                End If
                 mes = GetPointCoord(va(0), x3, y3, z3)
                 If mes.Length <> 0 Then
                     Return mes
@@ -1187,6 +1190,9 @@ Module MdFemapIdSet
                         CoordConpair(f1x2, f1y2, f1z2, x32, y32, z32) Then
                         For j = 0 To nc - 1
                             mes = GetCurveEndPoint(ca(j), np, va)
+                            If mes.Length <> 0 Then
+                                Return mes
+                            End If
                             mes = GetPointCoord(va(0), x3, y3, z3)
                             If mes.Length <> 0 Then
                                 Return mes
