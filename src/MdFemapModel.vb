@@ -24,8 +24,8 @@ Module MdFemapModel
             feCurve = femap.feCurve
 
             pdata = fePoint
-            pdata.first()
-            Do
+            Dim found As Boolean = pdata.first()
+            Do While found
                 ' num.Point is not reset, so points are appended after whatever Po already holds
                 ' rather than replacing it.
                 num.Point = num.Point + 1
@@ -38,13 +38,13 @@ Module MdFemapModel
                 ' InIdx maps a point ID to its slot in Po, so InIdx must be sized for the largest
                 ' point ID in the model.
                 InIdx(Po(num.Point).id).Po = num.Point
-            Loop While pdata.Next()
-            num.Point = num.Point - 1
+                found = pdata.Next()
+            Loop
 
             ''■カーブの処理 ****************************************************
             cdata = feCurve
-            cdata.first()
-            Do
+            found = cdata.first()
+            Do While found
                 num.Geometry = num.Geometry + 1
                 With Gm(num.Geometry)
                     .id = cdata.id
@@ -85,8 +85,8 @@ Module MdFemapModel
                 ' This shares the InIdx record with points: .Gm holds the curve's slot in Gm,
                 ' keyed by curve ID.
                 InIdx(Gm(num.Geometry).id).Gm = num.Geometry
-            Loop While cdata.Next()
-            num.Geometry = num.Geometry - 1
+                found = cdata.Next()
+            Loop
 
             Return ""
 
@@ -131,9 +131,9 @@ Module MdFemapModel
                         erVal = Opt.ErDoa
                     End If
                 Case 2 '球座標
-                    ' In a spherical system every axis name except "R" takes Opt.ErDoa. The axis
-                    ' select below reads only X, Y or Z, so all three take Opt.ErDoa here.
-                    If axis.Trim.ToUpper <> "R" Then
+                    ' In a spherical system X is the radius and keeps Opt.ErDou. Y and Z are
+                    ' angles, so they take Opt.ErDoa here.
+                    If axis.Trim.ToUpper <> "X" Then
                         erVal = Opt.ErDoa
                     End If
             End Select
@@ -909,6 +909,9 @@ Module MdFemapModel
             Dim pt(1) As Integer
             For i As Integer = 0 To nCurve - 1
                 msgStr = GetCurveEndPoint(id(i), type, pt)
+                If msgStr.Length <> 0 Then
+                    Return msgStr
+                End If
                 For j As Integer = 0 To 1
                     ' An end point ID of 0 is skipped, leaving that end's coordinates as they
                     ' were.
