@@ -322,7 +322,7 @@ Partial Module MdInput
                                     Case 80, 82, 83, 101
                                         If flagLid = 0 Then
                                             If lid + 1 = 99 Then
-                                                If .iType = 0 OrElse .iType = 1 Then
+                                                If .iType <> 1 Then
                                                     GetFileSurface = numRow.ToString & "行目のサーフェイスデータのカーブid: " & (lid + 1).ToString & "をチェックして下さい。" & Chr(10) & "カーブidは最大" & 99 & "までしか入力できません。"
                                                     Exit Function
                                                 ElseIf .iType = 1 Then
@@ -516,7 +516,7 @@ Partial Module MdInput
                                                 ' 57 path ids are stored, since 40 + 57 + 2 = 99, so
                                                 ' at most 99 - 40 - 2 = 57 path curves fit.
                                                 If lid + lid2 + 2 = 99 Then
-                                                    GetFileSurface = numRow.ToString & "行目のサーフェイスデータのパスカーブid:" & (lid + 1).ToString & "をチェックして下さい。" & Chr(10) & "カーブidは最大(" & 99 & "－ 断面を構成するカーブid －2)までしか入力できません。"
+                                                    GetFileSurface = numRow.ToString & "行目のサーフェイスデータのパスカーブid:" & (lid2 + 1).ToString & "をチェックして下さい。" & Chr(10) & "カーブidは最大(" & 99 & "－ 断面を構成するカーブid －2)までしか入力できません。"
                                                     Exit Function
                                                 End If
                                                 ReDim Preserve lid2Ary(lid2)
@@ -953,10 +953,10 @@ Partial Module MdInput
                         If lid >= 3 Then
                             .lid = lidAry
                         Else
-                            If .iType = 100 Then
+                            If .iType = 81 Then
                                 GetFileSurface = numRow.ToString & "行目のサーフェイスデータのポイントIDは3つ以上入力して下さい。"
                                 Exit Function
-                            ElseIf .iType = 101 Then
+                            ElseIf .iType = 100 Then
                                 GetFileSurface = numRow.ToString & "行目のサーフェイスデータのカーブIDは3つ以上入力して下さい。"
                                 Exit Function
                             End If
@@ -971,7 +971,7 @@ Partial Module MdInput
                             Exit Select
                         Else
                             Select Case .iType
-                                Case 103
+                                Case 102
                                     GetFileSurface = numRow.ToString & "行目のサーフェイスデータのカーブIDは2つ入力して下さい。"
                                     Exit Function
                                 Case Else
