@@ -62,6 +62,7 @@ Partial Module MdInput
                 nbMem05 = 0
                 nbMem06 = 0
                 nbMem07 = 0
+                nbMem08 = 0
                 nbMem09 = 0
                 FlagCrear = False
             End If
@@ -200,7 +201,7 @@ Partial Module MdInput
                                         ' the projection vector (columns 6 to 8) and the
                                         ' marker.
                                         If i - 9 < 1 Then
-                                            str_msg = numRow.ToString & "行目のサーフェイスデータの" & Labsur(i - 2) & "をチェックして下さい。" & vbLf & _
+                                            str_msg = numRow.ToString & "行目のサーフェイスデータの" & If(i - 2 < Labsur.Length, Labsur(i - 2), "投影されるサーフェイスid") & "をチェックして下さい。" & vbLf & _
                                             "投影するカーブidは1つ以上入力して下さい。"
                                             GetFileEditSurface = str_msg
                                             Exit Function
@@ -592,7 +593,7 @@ debut:
                                             ' together stay under 99. With 10 surface ids the
                                             ' error fires at the 88th curve id, so 87 fit.
                                             If nBlId + nBlId3 + 2 = 99 Then
-                                                str_msg = numRow.ToString & "行目のサーフェイス編集データのカーブid:" & (nBlId + 1).ToString & _
+                                                str_msg = numRow.ToString & "行目のサーフェイス編集データのカーブid:" & (nBlId3 + 1).ToString & _
                                                     "をチェックして下さい。" & vbLf & _
                                                    "カーブidは最大(" & 99 & "－ 断面を構成するカーブid －2)までしか入力できません。"
                                                 GetFileEditSurface = str_msg
@@ -845,6 +846,7 @@ debut:
                         End If
                         nbMem03 = nbMem01
                         nbMem05 = nbMem01
+                        nbMem06 = nbMem01
                         nbMem07 = nbMem01
                         .sVe1 = ptv1
                         .nId = nBlId
