@@ -383,7 +383,6 @@ Partial Module MdInput
                                     .MeshSize = Sum(idp).MeshSize
                                 Case 6
                                     .MinEdge = Sum(idp).MinEdge
-                                    MsgBox(.MinEdge) '--#009
                                 Case 7
                                     .MaxAngle = Sum(idp).MaxAngle
                                 Case 8
