@@ -273,7 +273,7 @@ Partial Module MdInput
                                             Exit Function
                                         End If
                                     Case 28
-                                        If iNum < 0 Or 999999999 < iNum Then
+                                        If iNum < 1 Or 999999999 < iNum Then
                                             GetFileSurfaceAutoMesh = numRow.ToString + "行目のサーフェイスオートメッシュデータの" + S(r - 2) + "をチェックして下さい。" + S(r - 2) + "には1～999999999を入力して下さい。"
                                             Exit Function
                                         End If
