@@ -256,6 +256,11 @@ Module MdInput
                                                 End If
                                                 wcnsvc(0) = o
                                             Else
+                                                If Integer.TryParse(str(ic), idGm) = False Then
+                                                    Return numRow.ToString() & "行目のソリッドデータ" &
+                                                            "の" & STR_excel(ic - 2) & "をチェックして下さい。" & vbLf &
+                                                            STR_excel(ic - 2) & "には整数を入力して下さい。"
+                                                End If
                                                 If idGm < 0 Then
                                                     Return numRow.ToString() & "行目のソリッドデータ" &
                                                             "の" & STR_excel(ic - 2) & "をチェックして下さい。" & vbLf &
@@ -391,13 +396,13 @@ Module MdInput
                                             End If
                                             .iDepthMode = idGm
                                         Case 5
-                                            If .iType = 130 Then
+                                            If .iType = 135 Then
                                                 If idGm < 0 Or idGm > 5 Then
                                                     Return numRow.ToString() & "行目のソリッドデータ" &
                                                     "の" & STR_excel(ic - 2) & "をチェックして下さい。" & vbLf &
                                                     STR_excel(ic - 2) & "には0～5を入力して下さい。"
                                                 End If
-                                            ElseIf .iType = 131 Then
+                                            ElseIf .iType = 136 Then
                                                 If idGm < 0 Or idGm > 2 Then
                                                     Return numRow.ToString() & "行目のソリッドデータ" &
                                                     "の" & STR_excel(ic - 2) & "をチェックして下さい。" & vbLf &
@@ -555,8 +560,8 @@ Module MdInput
                         If .iDepthMode = 0 Then
                             If wcnsvc(0) <= 0 Then
                                 Return numRow.ToString() & "行目のソリッドデータ" &
-                                        "の" & STR_excel(6) & "をチェックして下さい。" & vbLf &
-                                        STR_excel(6) & "は0より大きい値を入力して下さい。"
+                                        "の" & STR_excel(4) & "をチェックして下さい。" & vbLf &
+                                        STR_excel(4) & "は0より大きい値を入力して下さい。"
                             End If
                         End If
                     Case Is = 132
@@ -564,44 +569,44 @@ Module MdInput
                             Case 0, 1, 2, 4, 5
                                 If wcnsvc(0) <= 0 Then
                                     Return numRow.ToString() & "行目のソリッドデータ" &
-                                        "の" & STR_excel(6) & "をチェックして下さい。" & vbLf &
-                                    STR_excel(6) & "は0より大きい値を入力して下さい。"
+                                        "の" & STR_excel(4) & "をチェックして下さい。" & vbLf &
+                                    STR_excel(4) & "は0より大きい値を入力して下さい。"
                                 End If
                             Case 3
                                 If wcnsvc(0) < 0 Then
                                     Return numRow.ToString() & "行目のソリッドデータ" &
-                                        "の" & STR_excel(6) & "をチェックして下さい。" & vbLf &
-                                             STR_excel(6) & "は0以上を入力して下さい。"
+                                        "の" & STR_excel(4) & "をチェックして下さい。" & vbLf &
+                                             STR_excel(4) & "は0以上を入力して下さい。"
                                 End If
                         End Select
                         Select Case .iShape
                             Case 0, 1
                                 If wcnsvc(1) <= 0 Then
                                     Return numRow.ToString() & "行目のソリッドデータ" &
-                               "の" & STR_excel(7) & "をチェックして下さい。" & vbLf &
-                               STR_excel(7) & "は0より大きい値を入力して下さい。"
+                               "の" & STR_excel(5) & "をチェックして下さい。" & vbLf &
+                               STR_excel(5) & "は0より大きい値を入力して下さい。"
                                 End If
                             Case 3
                                 If wcnsvc(1) < 0 Then
                                     Return numRow.ToString() & "行目のソリッドデータ" &
-                               "の" & STR_excel(7) & "をチェックして下さい。" & vbLf &
-                               STR_excel(7) & "は0以上を入力して下さい。"
+                               "の" & STR_excel(5) & "をチェックして下さい。" & vbLf &
+                               STR_excel(5) & "は0以上を入力して下さい。"
                                 End If
                         End Select
                         Select Case .iShape
                             Case 0 To 3
                                 If wcnsvc(2) <= 0 Then
                                     Return numRow.ToString() & "行目のソリッドデータ" &
-                               "の" & STR_excel(8) & "をチェックして下さい。" & vbLf &
-                               STR_excel(8) & "は0より大きい値を入力して下さい。"
+                               "の" & STR_excel(6) & "をチェックして下さい。" & vbLf &
+                               STR_excel(6) & "は0より大きい値を入力して下さい。"
                                 End If
                         End Select
                     Case Is = 135, Is = 136
                         If .iDepthMode = 0 Then
                             If wcnsvc(0) <= 0 Then
                                 Return numRow.ToString() & "行目のソリッドデータ" &
-                                        "の" & STR_excel(6) & "をチェックして下さい。" & vbLf &
-                                        STR_excel(6) & "は0より大きい値を入力して下さい。11"
+                                        "の" & STR_excel(5) & "をチェックして下さい。" & vbLf &
+                                        STR_excel(5) & "は0より大きい値を入力して下さい。"
                             End If
                         End If
                 End Select
