@@ -29,9 +29,9 @@ Partial Module MdInput
         ' always del.
         Dim strl() As String = {"del", "p1", "p2", "p3"}
         Dim strl2() As String = {"del", "coord"}
-        Dim strlm() As String = {"del", "dirmode", "curveopt", "p1", "p2", "offset"}
+        Dim strlm() As String = {"del", "dirmode", "curveopt", "p1", "p2", "offset", "t1"}
         Dim strLM2() As String = {"del", "irota", "depthvec1", "depthvec2", "depthvec3", "dirvec11", "dirvec12", "dirvec13", "dirvec21", "dirvec22", "dirvec23"}
-        Dim strLM3() As String = {"del", "dirmode", "curveopt", "irota", "dirvec11", "dirvec12", "dirvec13", "dirvec21", "dirvec22", "dirvec23", "offset"}
+        Dim strLM3() As String = {"del", "dirmode", "curveopt", "irota", "dirvec11", "dirvec12", "dirvec13", "dirvec21", "dirvec22", "dirvec23", "offset", "t1"}
         Dim j As Integer
         Dim dbl1 As Double
         Dim intLids() As Integer
@@ -44,6 +44,7 @@ Partial Module MdInput
                 jmp2 = 0
                 jmp3 = 0
                 jmp4 = 0
+                jmp5 = 0
                 FlagCrear = False
             End If
 
@@ -122,6 +123,7 @@ Partial Module MdInput
                             Case "NPLZ"
                                 .iType = 210
                                 .iSub = 3
+                                str1 = strl2
                             Case "NMA"
                                 .iType = 211
                                 str1 = strLM2
