@@ -285,7 +285,7 @@ Partial Module MdInput
         Try
 
 
-            Dim buff As String() = {"最初のID", "最後のID", "IDの増分", "要素タイプ", "表面メッシュ", "中間ノード", "4面体生成比", "平面要素チェック",
+            Dim buff As String() = {"最初のID", "最後のID", "IDの増分", "要素タイプ", "表面メッシュ", "4面体生成比", "平面要素チェック",
                                      "平面要素削除", "中間ノードをジオメトリ上に移動", "中間ノードの最大ねじれ角"}
 
             Dim dblbuff As Double
@@ -310,7 +310,7 @@ Partial Module MdInput
                 End With
             End If
 
-            ' Pads the row to indexes 0 to 12: the type and ID columns plus one per label in buff.
+            ' Pads the row to indexes 0 to 12, so the type, the ID and every label's column exist.
             For i As Integer = str.Length To 12
                 ReDim Preserve str(i)
                 str(i) = ""
@@ -318,7 +318,7 @@ Partial Module MdInput
 
             If Integer.TryParse(str(1), intbuff) Then
 
-                If num.SurfAutoMesh = 99999 Then
+                If num.SolidAutoMesh = 99999 Then
                     Return numRow.ToString & "行目のソリッドオートメッシュデータをチェックして下さい。" & vbLf & "オートメッシュ数が制限" & 99999 & "を超えています。"
                 ElseIf 99999 < intbuff Then
                     Return numRow.ToString & "行目のソリッドオートメッシュデータのIDをチェックして下さい。" & vbLf & "idが制限" & 99999 & "を超えています。"
@@ -355,7 +355,7 @@ Partial Module MdInput
 
             With Sop(num.SolidAutoMesh)
 
-                ' As above, column i maps to buff(i - 2), covering columns 2 to 12. Column 2 is
+                ' As above, column i maps to buff(i - 2), covering columns 2 to 11. Column 2 is
                 ' handled first, so .idf is current when the last ID and increment are checked.
                 For i = 2 To buff.Length + 1
                     If str(i).Trim.Length <> 0 Then
