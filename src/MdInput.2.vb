@@ -369,7 +369,7 @@ Partial Module MdInput
                 If str(i).Trim.Length = 0 Then
                     Continue For
                 End If
-                If Double.TryParse(str(i), res) Then
+                If Integer.TryParse(str(i), res) Then
                     ' Zero is accepted, and only negative values are rejected.
                     If res < 0 Then
                         Return numRow.ToString & "行目の計算条件データの" & sItem(i - 1) & "をチェックして下さい。" & vbLf & _
@@ -411,7 +411,7 @@ Partial Module MdInput
     Public Function GetFileMaterial(ByVal numRow, ByVal str) As String
         Dim i As Integer, res As Integer, d As Double
 
-        Const ColLast As Integer = 5
+        Const ColLast As Integer = 6
         Dim sItem() As String
 
         Try
