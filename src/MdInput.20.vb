@@ -8,10 +8,10 @@ Partial Module MdInput
             If str(0).Trim.length <= 2 Then
                 Return numRow.ToString + "行目の節点質量データの最初の３文字をチェックして下さい。"
             Else
-                ' Pads the field array to eight entries so that missing trailing fields count as
-                ' blank. For example, a line split into 4 fields grows to indices 0 to 7, and
-                ' fields 4 to 7 become "".
-                For i As Integer = str.Length To 7
+                ' Pads the field array to nine entries so that missing trailing fields count as
+                ' blank. For example, a line split into 4 fields grows to indices 0 to 8, and
+                ' fields 4 to 8 become "".
+                For i As Integer = str.Length To 8
                     ReDim Preserve str(i)
                     str(i) = ""
                 Next
@@ -89,7 +89,7 @@ Partial Module MdInput
                                             End If
                                     End Select
                                 Else
-                                    Return numRow.ToString + "行目の節点質量データの" + ItemName(i - 2) + "をチェックして下さい。" + vbLf + ItemName(i - 2) + "には実数を入力して下さい。"
+                                    Return numRow.ToString + "行目の節点質量データの" + ItemName(If(i >= 6, i - 1, i - 2)) + "をチェックして下さい。" + vbLf + ItemName(If(i >= 6, i - 1, i - 2)) + "には実数を入力して下さい。"
                                 End If
                             End If
                         Else
@@ -113,6 +113,9 @@ Partial Module MdInput
                                         ' Field 6 inherits the point ID or the x coordinate,
                                         ' depending on this record's type.
                                         If Ms(num.Mass).iType = 2 Then
+                                            If Ms(num.Mass - 1).P <= 0 Then
+                                                Return numRow.ToString + "行目の節点質量データの" + ItemName(i - 2) + "をチェックして下さい。" + vbLf + ItemName(i - 2) + "には1以上を入力して下さい。"
+                                            End If
                                             .P = Ms(num.Mass - 1).P
                                         ElseIf Ms(num.Mass).iType = 1 Then
                                             .x = Ms(num.Mass - 1).x
