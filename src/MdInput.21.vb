@@ -182,13 +182,13 @@ Partial Module MdInput
                     If str(numcol).Trim().Length = 0 Then
                         ' Only the first row of each kind must fill these fields. ELAS and RBE3
                         ' need all three, and RBE2 needs only the first DOF.
-                        If elasCount = 1 AndAlso .Type = 1 AndAlso numcol <= 4 Then
+                        If elasCount = 1 AndAlso .Type Mod 10 = 1 AndAlso numcol <= 4 Then
                             Return numRow.ToString() & "行目の剛体要素データの" & strName(numcol - 2) & "をチェックして下さい。" & vbLf & _
                                "最初の" & strName(numcol - 2) & "は必ず入力して下さい。"
-                        ElseIf rb2Count = 1 AndAlso .Type = 2 AndAlso numcol <= 2 Then
+                        ElseIf rb2Count = 1 AndAlso .Type Mod 10 = 2 AndAlso numcol <= 2 Then
                             Return numRow.ToString() & "行目の剛体要素データの" & strName(numcol - 2) & "をチェックして下さい。" & vbLf & _
                                "最初の" & strName(numcol - 2) & "は必ず入力して下さい。"
-                        ElseIf rb3Count = 1 AndAlso .Type = 3 AndAlso numcol <= 4 Then
+                        ElseIf rb3Count = 1 AndAlso .Type Mod 10 = 3 AndAlso numcol <= 4 Then
                             Return numRow.ToString() & "行目の剛体要素データの" & strName(numcol - 2) & "をチェックして下さい。" & vbLf & _
                                "最初の" & strName(numcol - 2) & "は必ず入力して下さい。"
                         End If
@@ -315,7 +315,7 @@ Partial Module MdInput
                             .MainId = mainid
                         End If
                     ElseIf Integer.TryParse(str(cnt_main), intVal) Then
-                        If intVal < 0 Then
+                        If intVal <= 0 Then
                             Select Case .MainType
                                 Case 2
                                     Return numRow.ToString() & "行目の剛体要素データのメインポイントをチェックして下さい。" & vbLf & _
@@ -344,10 +344,11 @@ Partial Module MdInput
                     For x As Integer = cnt_main To str.length - 1
                         '追従座標値、フェイス数を求める。
                         If (((x - cnt_main) Mod 3 = 0)) Then
-                            ' The bound keeps x + 2 inside the array. A group that starts within
-                            ' the last two fields is never taken as the end marker.
-                            If ((x <= str.length - 3)) AndAlso (str(x).Trim().Length = 0) AndAlso _
-                            (str(x + 1).Trim().Length = 0) AndAlso (str(x + 2).Trim().Length = 0) Then
+                            ' The bounds keep x + 1 and x + 2 inside the array. A group cut short
+                            ' by the end of the fields is the end marker when its fields are blank.
+                            If (str(x).Trim().Length = 0) AndAlso _
+                            ((x + 1 > str.length - 1) OrElse (str(x + 1).Trim().Length = 0)) AndAlso _
+                            ((x + 2 > str.length - 1) OrElse (str(x + 2).Trim().Length = 0)) Then
                                 Exit For
                             Else
                                 indid += 1
@@ -394,7 +395,7 @@ Partial Module MdInput
                     arrayLenSub = mainValuex.Length
 
                 ElseIf .SubType = 2 Or .SubType = 3 Or .SubType = 4 Then
-                    If str(cnt_main).length = 0 Then
+                    If str(cnt_main).Trim().Length = 0 Then
                         Return numRow.ToString() & "行目の剛体要素データの追従ポイント、ライン又はカーブ及びサーフェイスIDは必ず入力して下さい。"
                     End If
 
