@@ -181,9 +181,9 @@ Partial Module MdInput
                                     Case Else
                                         Return numRow.ToString & "行目の座標系設定データの設定タイプをチェックして下さい。"
                                 End Select
-                                ' axis keeps the single character at position 2, the first letter
-                                ' of that code.
-                                .axis = str(i).Trim.ToUpper.substring(2, 1)
+                                ' axis keeps the single character at position 3, the second letter
+                                ' of that code: X, Y or Z for the plane types.
+                                .axis = str(i).Trim.ToUpper.substring(3, 1)
                                 Continue For
                             Case 1, 2, 3
                                 Dim iTmp As Integer
@@ -245,10 +245,10 @@ Partial Module MdInput
                                         End If
                                     Case 2 To 15
                                         Dim iTmp As Integer
-                                        Dim id() As String = {"ポイントID", "カーブID", "サーフェイスID", "ソリッドID", "節点質量", "剛体要素", "多点拘束", "拘束条件", "静荷重"}
+                                        Dim id() As String = {"ポイントID", "カーブID", "サーフェイスID", "ソリッドID", "ID", "節点質量", "剛体要素", "多点拘束", "拘束条件", "静荷重"}
                                         If Integer.TryParse(str(i), iTmp) Then
                                             If iTmp = 0 Then
-                                                Return numRow.ToString & "行目の座標系設定データの" & id(.iType - 2) & "をチェックして下さい。" & vbLf & "IDには0以外を入力して下さい。"
+                                                Return numRow.ToString & "行目の座標系設定データの" & id(If(.iType > 10, .iType - 6, .iType - 2)) & "をチェックして下さい。" & vbLf & "IDには0以外を入力して下さい。"
                                             Else
                                                 ' ID columns map to nd(i - 4), so column 4 is index
                                                 ' 0.
@@ -256,7 +256,7 @@ Partial Module MdInput
                                                 nd(i - 4) = iTmp
                                             End If
                                         Else
-                                            Return numRow.ToString & "行目の座標系設定データの" & id(.iType - 2) & "をチェックして下さい。" & vbLf & "には整数を入力して下さい。"
+                                            Return numRow.ToString & "行目の座標系設定データの" & id(If(.iType > 10, .iType - 6, .iType - 2)) & "をチェックして下さい。" & vbLf & "には整数を入力して下さい。"
                                         End If
                                 End Select
                         End Select
@@ -283,26 +283,32 @@ Partial Module MdInput
                                             ' triples never add points. Only cells of length zero
                                             ' count here, so a triple holding spaces takes
                                             ' inherited values instead.
-                                            If str(i).length = 0 AndAlso str(i + 1).length = 0 AndAlso str(i + 2).length = 0 Then
+                                            If str(i).length = 0 AndAlso (i + 1 >= str.Length OrElse str(i + 1).length = 0) AndAlso (i + 2 >= str.Length OrElse str(i + 2).length = 0) Then
                                                 'わざとブランクな座標系設定データ取り除く
                                                 Exit For
                                             Else
                                                 ' Each empty cell of a partly blank triple copies
                                                 ' the value at the same point index from the last
                                                 ' accepted node-coordinate row Ln(fr). The length
-                                                ' check runs only at the x position and rejects rows
-                                                ' with more points than that row.
+                                                ' checks reject a blank when no such row exists or
+                                                ' it has fewer points.
                                                 ReDim Preserve n(Int((i - 4) / 3))
-                                                If n.Length > Ln(fr).x.Length Then
+                                                If fr = 0 OrElse n.Length > Ln(fr).x.Length Then
                                                     Return numRow.ToString & "行目の座標系設定データのブランク座標値をチェックして下さい。"
                                                 End If
                                                 n((Int((i - 4) / 3))) = Ln(fr).x(Int((i - 4) / 3))
                                             End If
                                         Case 1
                                             ReDim Preserve ni(Int((i - 4) / 3))
+                                            If fr = 0 OrElse ni.Length > Ln(fr).y.Length Then
+                                                Return numRow.ToString & "行目の座標系設定データのブランク座標値をチェックして下さい。"
+                                            End If
                                             ni((Int((i - 4) / 3))) = Ln(fr).y(Int((i - 4) / 3))
                                         Case 2
                                             ReDim Preserve nc(Int((i - 4) / 3))
+                                            If fr = 0 OrElse nc.Length > Ln(fr).z.Length Then
+                                                Return numRow.ToString & "行目の座標系設定データのブランク座標値をチェックして下さい。"
+                                            End If
                                             nc((Int((i - 4) / 3))) = Ln(fr).z(Int((i - 4) / 3))
                                     End Select
                                 End If
@@ -344,6 +350,9 @@ Partial Module MdInput
                     ' 0, 1 and 2 pass without a lookup. Any other defCsys must match a stored Cs
                     ' id by absolute value.
                     If Math.Abs(.defCsys) > 0 AndAlso Math.Abs(.defCsys) <> 1 AndAlso Math.Abs(.defCsys) <> 2 Then
+                        If num.Csys = 0 Then
+                            Return "座標系設定ID:" & .id.ToString & "の入力CID:" & Math.Abs(.defCsys).ToString & "は座標系データにありません。"
+                        End If
                         For k As Integer = 1 To num.Csys
                             If Math.Abs(.defCsys) = Cs(k).id Then Exit For
                             ' The error is returned only after the last stored system fails to
@@ -356,6 +365,9 @@ Partial Module MdInput
                     ' outCsys is compared as stored, since negative values are rejected while
                     ' reading.
                     If .outCsys <> 0 AndAlso .outCsys <> 1 AndAlso .outCsys <> 2 Then
+                        If num.Csys = 0 Then
+                            Return "座標系設定ID:" & .id.ToString & "の出力CID:" & .outCsys.ToString & "は座標系データにありません。"
+                        End If
                         For k As Integer = 1 To num.Csys
                             If .outCsys = Cs(k).id Then Exit For
                             If k = num.Csys Then
@@ -384,9 +396,8 @@ Partial Module MdInput
                                     If k <> 0 Then
                                         ' A non-positive entry closes a range that starts one past
                                         ' the previous entry. p = {3, -6} assigns 3 and then 4 to
-                                        ' 6. The start is Abs(p(k-1) + 1), so for {3, -6, -9} the
-                                        ' second range starts at Abs(-6 + 1) = 5 and runs 5 to 9.
-                                        iStart = Math.Abs(.p(k - 1) + 1)
+                                        ' 6, and {3, -6, -9} then assigns 7 to 9.
+                                        iStart = Math.Abs(.p(k - 1)) + 1
                                     Else
                                         ' A non-positive first entry has no previous value, so it
                                         ' stands for the single ID Abs(p(0)).
