@@ -182,16 +182,16 @@ Partial Module MdInput
                                     'パラメータの入力チェック
                                     If Integer.TryParse(str(i), iId) Then
                                     Else
-                                        GetFileWorkSys = numRow.ToString & "行目のワークプレーンデータの" & strParam(i - 3) & "をチェックして下さい。" & vbLf &
-                                                            strParam(i - 3) & "には整数を入力して下さい。"
+                                        GetFileWorkSys = numRow.ToString & "行目のワークプレーンデータの" & strParam(i - 2) & "をチェックして下さい。" & vbLf &
+                                                            strParam(i - 2) & "には整数を入力して下さい。"
                                         Exit Function
                                     End If
                                 Else
                                     'ワークプレーンデータの入力チェック
                                     If Double.TryParse(str(i), dColm) Then
                                     Else
-                                        GetFileWorkSys = numRow.ToString & "行目のワークプレーンデータの" & strColm(i - 3) & "をチェックして下さい。" & vbLf &
-                                                            strColm(i - 3) & "には実数を入力して下さい。"
+                                        GetFileWorkSys = numRow.ToString & "行目のワークプレーンデータの" & strColm(i - 2) & "をチェックして下さい。" & vbLf &
+                                                            strColm(i - 2) & "には実数を入力して下さい。"
                                         Exit Function
                                     End If
                                 End If
@@ -504,8 +504,12 @@ Partial Module MdInput
                 ''座標設定がある設定条件の座標参照元IDの入力をチェック
                 With Wp(iCount)
                     ' A WID of zero never matches. A WID with no matching plane returns an error
-                    ' on the last pass. With no planes read the loop does not run and nothing is
-                    ' rejected.
+                    ' on the last pass. With no planes read every WID is rejected.
+                    If num.WorkSys = 0 Then
+                        SetWorkSys = "ワークプレーン設定ID:" & .id.ToString &
+                            "の入力CID:" & .wid.ToString & "はワークプレーンデータにありません。"
+                        Exit Function
+                    End If
                     For i As Integer = 1 To num.WorkSys
                         If .wid <> 0 AndAlso .wid = Ws(i).id Then
                             Exit For
@@ -541,7 +545,7 @@ Partial Module MdInput
                             trgMax = trgMin
                         Else
                             If sCount <> 0 Then
-                                trgMin = Math.Abs(.c(sCount - 1) + 1)
+                                trgMin = Math.Abs(.c(sCount - 1)) + 1
                             Else
                                 trgMin = Math.Abs(.c(sCount))
                             End If
@@ -619,7 +623,7 @@ Partial Module MdInput
                 'レイヤーの場合は外部IDはWS,WS1はいらない
                 If Integer.TryParse(str(1), iId) Then
                     'レイヤーの登録数に達した場合はエラーメッセージを表示してメソッドを抜ける
-                    If num.WorkSys = 999 Then
+                    If num.LayerSys = 999 Then
                         GetFileLayerSys = numRow.ToString & "行目のレイヤデータをチェックして下さい。" & vbLf &
                                     "レイヤデータ数が制限" & 999 & "を超えています。"
                         Exit Function
