@@ -226,14 +226,14 @@ Partial Module MdInput
                                     Select Case i
                                         Case 1
                                             If Not ID > 0 Then
-                                                GetFileCupling = numRow.ToString & "行目の多点拘束データの" & strhead(i) & "をチェックして下さい。" & vbLf & strhead(i - 1) & "には1以上を入力して下さい。"
+                                                GetFileCupling = numRow.ToString & "行目の多点拘束データの" & strhead(i) & "をチェックして下さい。" & vbLf & strhead(i) & "には1以上を入力して下さい。"
                                                 Exit Function
                                             Else
                                                 ' A nonzero InIdx(ID).mp means an earlier row
                                                 ' already took this ID. Otherwise the ID is mapped
                                                 ' to this record's index.
                                                 If InIdx(ID).mp <> 0 Then
-                                                    GetFileCupling = numRow.ToString & "行目の多点拘束データの" & strhead(i) & "をチェックして下さい。" & vbLf & strhead(i - 1) & "が重複しています。"
+                                                    GetFileCupling = numRow.ToString & "行目の多点拘束データの" & strhead(i) & "をチェックして下さい。" & vbLf & strhead(i) & "が重複しています。"
                                                     Exit Function
                                                 Else
                                                     InIdx(ID).mp = num.Mpc
@@ -242,7 +242,7 @@ Partial Module MdInput
                                             End If
                                         Case 2
                                             If Not ID > 0 Then
-                                                GetFileCupling = numRow.ToString & "行目の多点拘束データの" & strhead(i) & "をチェックして下さい。" & vbLf & strhead(i - 1) & "には1以上を入力して下さい。"
+                                                GetFileCupling = numRow.ToString & "行目の多点拘束データの" & strhead(i) & "をチェックして下さい。" & vbLf & strhead(i) & "には1以上を入力して下さい。"
                                                 Exit Function
                                             Else
                                                 .mid = ID
@@ -251,7 +251,7 @@ Partial Module MdInput
                                             ' Zero is allowed for the scalar point, and it skips
                                             ' the scalar point check after the loop.
                                             If ID < 0 Then
-                                                GetFileCupling = numRow.ToString & "行目の多点拘束データの" & strhead(i) & "をチェックして下さい。" & vbLf & strhead(i - 1) & "には0以上を入力して下さい。"
+                                                GetFileCupling = numRow.ToString & "行目の多点拘束データの" & strhead(i) & "をチェックして下さい。" & vbLf & strhead(i) & "には0以上を入力して下さい。"
                                                 Exit Function
                                             Else
                                                 .sp = ID
@@ -268,7 +268,7 @@ Partial Module MdInput
                                             End If
                                     End Select
                                 Else
-                                    GetFileCupling = numRow.ToString & "行目の多点拘束データの" & strhead(i) & "をチェックして下さい。" & vbLf & strhead(i - 1) & "には整数を入力して下さい。"
+                                    GetFileCupling = numRow.ToString & "行目の多点拘束データの" & strhead(i) & "をチェックして下さい。" & vbLf & strhead(i) & "には整数を入力して下さい。"
                                     Exit Function
                                 End If
 
@@ -300,7 +300,7 @@ Partial Module MdInput
                                                 wk_p = wk_p + 1
                                             End If
                                         Else
-                                            GetFileCupling = numRow.ToString & "行目の多点拘束データの" & strPoints(.iType - 2) & "をチェックして下さい。" & vbLf & strhead(i - 1) & "には整数を入力して下さい。"
+                                            GetFileCupling = numRow.ToString & "行目の多点拘束データの" & strPoints(.iType - 2) & "をチェックして下さい。" & vbLf & "ジオメトリIDには整数を入力して下さい。"
                                             Exit Function
                                         End If
                                     Case 11
@@ -326,7 +326,7 @@ Partial Module MdInput
                                                         arrp(1) = ID
                                                     End If
                                                 Else
-                                                    GetFileCupling = numRow.ToString & "行目の多点拘束データの" & strPoints(1) & "をチェックして下さい。" & vbLf & strhead(i - 1) & "には整数を入力して下さい。"
+                                                    GetFileCupling = numRow.ToString & "行目の多点拘束データの" & strPoints(1) & "をチェックして下さい。" & vbLf & "ジオメトリIDには整数を入力して下さい。"
                                                     Exit Function
                                                 End If
                                         End Select
@@ -341,7 +341,7 @@ Partial Module MdInput
                                                         arrp(0) = ID
                                                     End If
                                                 Else
-                                                    GetFileCupling = numRow.ToString & "行目の多点拘束データの" & strPoints(0) & "をチェックして下さい。" & vbLf & strhead(i - 1) & "には整数を入力して下さい。"
+                                                    GetFileCupling = numRow.ToString & "行目の多点拘束データの" & strPoints(0) & "をチェックして下さい。" & vbLf & "ジオメトリIDには整数を入力して下さい。"
                                                     Exit Function
                                                 End If
 
@@ -369,13 +369,13 @@ Partial Module MdInput
                         If num.Mpc = 1 Then
 
                             If (i >= 0 And i <= 4) And Not i = 3 Then
-                                GetFileCupling = numRow.ToString & "行目の多点拘束データの" & strhead(i) & "をチェックして下さい。" & vbLf & "最初の" & strhead(i - 1) & "は必ず入力して下さい。"
+                                GetFileCupling = numRow.ToString & "行目の多点拘束データの" & strhead(i) & "をチェックして下さい。" & vbLf & "最初の" & strhead(i) & "は必ず入力して下さい。"
                                 Exit Function
                             End If
 
                             Select Case .iType
                                 Case 1
-                                    If i >= 5 And i <= 10 Then
+                                    If i = 3 Or (i >= 5 And i <= 10) Then
                                     Else
                                         GetFileCupling = numRow.ToString & "行目の多点拘束データの座標値をチェックして下さい。"
                                         Exit Function
@@ -401,7 +401,7 @@ Partial Module MdInput
                                 .iType = Mp(num.Mpc - 1).iType
 
                             Case 1
-                                GetFileCupling = numRow.ToString & "行目の多点拘束データの" & strhead(i) & "をチェックして下さい。" & vbLf & strhead(i - 1) & "は必ず入力して下さい。"
+                                GetFileCupling = numRow.ToString & "行目の多点拘束データの" & strhead(i) & "をチェックして下さい。" & vbLf & strhead(i) & "は必ず入力して下さい。"
                                 Exit Function
 
                             Case 2 : .mid = Mp(num.Mpc - 1).mid
