@@ -50,7 +50,7 @@ Partial Module MdInput
             With Vs(num.Support)
                 For i = 2 To str.Length() - 1
                     If str(i).Trim.Length() <> 0 Then
-                        If Double.TryParse(str(i), N) Then
+                        If Integer.TryParse(str(i), N) Then
                             If i = 2 Then
                                 msg = CheckComp(N)
                                 If msg.Length() <> 0 Then Return numRow.ToString & "行目のサポートデータの自由度をチェックして下さい。" & msg
@@ -62,12 +62,12 @@ Partial Module MdInput
                         End If
                     Else
                         ' The first support row must give the degree of freedom. A blank cell on a
-                        ' later row takes the value at index num.Support - 1 of Ms.
+                        ' later row takes the comp of the previous support.
                         If num.Support = 1 Then
                             Return numRow.ToString & "行目のサポートデータの自由度をチェックして下さい。" & vbLf &
                                    "最初の自由度は入力して下さい。"
                         Else
-                            If i = 2 Then .comp = Ms(num.Support - 1).p
+                            If i = 2 Then .comp = Vs(num.Support - 1).comp
                         End If
                     End If
                 Next
@@ -283,7 +283,7 @@ Partial Module MdInput
                                 ' The ID is never inherited from the previous row.
                                 Case 1
                                     Return numRow.ToString & "行目の拘束条件データの" & e(i) & "をチェックして下さい。" & vbLf &
-                                           e(i - 1) & "は必ず入力して下さい。"
+                                           e(i) & "は必ず入力して下さい。"
                                 Case 2
                                     .sid = Bc(num.Boundary - 1).sid
                                 Case 3
@@ -313,7 +313,7 @@ Partial Module MdInput
                                                         ' VB is case-insensitive, so Str here is the str
                                                         ' parameter. A fully blank triplet ends the row's
                                                         ' point list.
-                                                        If (Str(i).length() = 0 AndAlso Str(i + 1).length() = 0 AndAlso Str(i + 2).length = 0) Then
+                                                        If (Str(i).length() = 0 AndAlso (i + 1 >= Str.Length OrElse Str(i + 1).length() = 0) AndAlso (i + 2 >= Str.Length OrElse Str(i + 2).length = 0)) Then
                                                             Exit For
                                                         Else
                                                             ReDim Preserve _Xn(j), _Yn(j), _Zn(j)
