@@ -18,10 +18,9 @@ Partial Module MdInput
         Dim cntT As Integer = -1
         ' These indices survive between calls and point at the latest row of each group, so a
         ' blank cell can be filled from that row. lIdx_f1 is set by GRAV, FOR, MOM, DIS and ROT
-        ' rows. lIdx_f2 is set by PC and PB rows, lIdx_p1 by PREB rows, and lIdx_p2 by FOR, MOM,
+        ' rows. lIdx_f2 is set by PC and PB rows, and lIdx_p2 by PREB, PB and the FOR, MOM,
         ' DIS and ROT rows ending in N or B.
         Static lIdx_f1 As Integer = 0
-        Static lIdx_p1 As Integer = -1
         Static lIdx_p2 As Integer = -1
         Static lIdx_f2 As Integer = 0
         Dim wP() As Integer
@@ -37,7 +36,6 @@ Partial Module MdInput
             ' cleared so that a new input never copies from rows of an earlier one.
             If num.Load = 0 Then
                 lIdx_f1 = 0
-                lIdx_p1 = -1
                 lIdx_p2 = -1
                 lIdx_f2 = 0
             End If
@@ -57,12 +55,15 @@ Partial Module MdInput
                     iType = 7
                 Case "PRES"
                     iType = 5
-                Case "PREB", "FORN"
+                Case "PREB", "FORN", "MOMN", "DISN", "ROTN"
                     iType = 10
-                Case "FORP", "FORC", "PCFX", "PCFY", "PCFZ", "PCXE", "PCYE", "PCZE"
+                Case "FORP", "FORC", "FORS", "MOMP", "MOMC", "MOMS", "DISP", "DISC", "DISS", "ROTP", "ROTC", "ROTS",
+                     "PCFX", "PCFY", "PCFZ", "PCXE", "PCYE", "PCZE"
                     iType = 8
-                Case "FORB", "PBFX", "PBFY", "PBFZ", "PBXE", "PBYE", "PBZE"
+                Case "FORB", "MOMB", "DISB", "ROTB"
                     iType = 13
+                Case "PBFX", "PBFY", "PBFZ", "PBXE", "PBYE", "PBZE"
+                    iType = 12
             End Select
             ' Pads the row with blank cells up to index iType + 1 so that every column the type
             ' needs reaches the blank-copy branch below. For example, a GRAV row ending at column
@@ -89,8 +90,8 @@ Partial Module MdInput
                                   "idには1以上を入力して下さい。"
                     Exit Function
                 End If
-                If num.Load <> 1 Then
-                    For i As Integer = 1 To num.Load - 1
+                If num.Load <> 0 Then
+                    For i As Integer = 1 To num.Load
                         If intVal = Lo(i).id Then
                             GetFileLoad = numRow.ToString & "行目の静荷重データのidが重複しています。" & vbLf &
                                           "同じidは使用しないで下さい。"
@@ -120,11 +121,11 @@ Partial Module MdInput
             ' type shorter than two characters makes Substring throw, which ends in the message of
             ' the Catch block.
             Select Case str(4).trim.toupper.substring(0, 2)
-                Case "GR", "FO"
+                Case "GR", "FO", "PR"
                     lStr = strLoad
                 Case "MO"
                     lStr = strMoment
-                Case "TR"
+                Case "DI"
                     lStr = strTrans
                 Case "RO"
                     lStr = strRotate
@@ -420,7 +421,7 @@ Partial Module MdInput
                                     Select Case .Type
                                         Case "PREB"
                                             idx = j - 6
-                                            arId = lIdx_p1
+                                            arId = lIdx_p2
                                         Case "FORN", "FORB", "MOMN", "MOMB", "DISN", "DISB", "ROTN", "ROTB"
                                             idx = j - 9
                                             arId = lIdx_p2
@@ -433,6 +434,11 @@ Partial Module MdInput
                                         ' of the row held in arId. Columns before the first
                                         ' coordinate column give a negative idx and are skipped
                                         ' here.
+                                        If arId < 0 Then
+                                            GetFileLoad = numRow.ToString & "行目の静荷重データの座標値をチェックして下さい。" & vbLf &
+                                                                  "前の行より座標値数が多くなっています。ブランクには出来ません。"
+                                            Exit Function
+                                        End If
                                         cntT = Int(idx / 3)
                                         Select Case idx Mod 3
                                             Case 0
@@ -497,9 +503,8 @@ Partial Module MdInput
                     ' These indices are set only after every cell has been read. Blanks in this
                     ' row were therefore filled from earlier rows, and the next row will copy from
                     ' this one.
-                    Case "PREB"
-                        lIdx_p1 = num.Load
-                    Case "FORN", "FORB", "MOMN", "MOMB", "DISN", "DISB", "ROTN", "ROTB"
+                    Case "PREB", "FORN", "FORB", "MOMN", "MOMB", "DISN", "DISB", "ROTN", "ROTB",
+                         "PBFX", "PBFY", "PBFZ", "PBXE", "PBYE", "PBZE"
                         lIdx_p2 = num.Load
                 End Select
                 Select Case .Type
