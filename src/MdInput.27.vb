@@ -40,8 +40,8 @@ Partial Module MdInput
                     Exit Function
 
                 Else
-                    If num.Eigen <> 1 Then
-                        For i As Integer = 1 To num.Eigen - 1
+                    If num.Eigen <> 0 Then
+                        For i As Integer = 1 To num.Eigen
                             If intTemp = Eg(i).id Then
                                 GetFileEigen = "固有値解析データのidが重複しています。" &
                                                 "同じidは使用しないで下さい。"
@@ -157,8 +157,8 @@ Partial Module MdInput
                     Exit Function
 
                 Else
-                    If num.Dload <> 1 Then
-                        For i As Integer = 1 To num.Dload - 1
+                    If num.Dload <> 0 Then
+                        For i As Integer = 1 To num.Dload
                             If intTemp = Dl(i).id Then
                                 GetFileDload = "動解析データのidが重複しています。" &
                                                 ControlChars.Lf &
@@ -214,9 +214,9 @@ Partial Module MdInput
                                     Exit Function
                                 End If
                             Case 4
-                                If Double.TryParse(str(i), intTemp) = True Then
+                                If Integer.TryParse(str(i), intTemp) = True Then
                                     .tid = intTemp
-                                Else 'Double.TryParse
+                                Else 'Integer.TryParse
                                     GetFileDload = numRow.ToString & "行目の動解析データの" & buf(i - 2) & "をチェックして下さい。" &
                                         ControlChars.Lf &
                                         buf(i - 2) & "には整数を入力して下さい。"
@@ -238,14 +238,14 @@ Partial Module MdInput
                         End Select
                     Else
                         ' The first row has nothing to inherit from, so a blank value there is
-                        ' refused.
-                        If (num.Dload = 1) AndAlso (i >= 2) AndAlso (i <= 6) Then
+                        ' refused. The sheet column may stay blank.
+                        If (num.Dload = 1) AndAlso (i >= 2) AndAlso (i <= 5) Then
                             GetFileDload = numRow.ToString & "行目の動解析データの" & buf(i - 2) & "をチェックして下さい。" &
                                 ControlChars.Lf &
                                 "最初の" & buf(i - 2) & "は入力して下さい。"
                             Exit Function
                         Else
-                            If num.Dload <> 0 Then
+                            If num.Dload <> 1 Then
                                 Select Case i
                                     Case 2
                                         .sc1 = Dl(num.Dload - 1).sc1
@@ -322,8 +322,8 @@ Partial Module MdInput
                 ' end of short lines. Missing fields then come back blank.
                 RowText = cReadStream.ReadLine & Space(200)
 
-                ' Lines starting with $ are comment lines and are skipped.
-                If RowText.TrimStart.Substring(0, 1) = "$" Then
+                ' Blank lines, and lines starting with $ (comment lines), are skipped.
+                If RowText.Trim.Length = 0 OrElse RowText.TrimStart.Substring(0, 1) = "$" Then
                 ElseIf RowText.TrimStart.Substring(0, 7).ToUpper = "TABLED1" Then
                     ' Checked before the increment, so 99 tables are accepted and the 100th is
                     ' refused.
@@ -395,6 +395,11 @@ Row_2:
 
         Catch ex As Exception
             GetFileTableText = "応答加速度テーブルファイルの読込み中に予期しないエラーが発生しました。" & vbLf & ex.Message & vbLf & ex.StackTrace
+        Finally
+            If cReadStream IsNot Nothing Then
+                cReadStream.Close()
+                cReadStream = Nothing
+            End If
         End Try
     End Function
     ''' <summary>
