@@ -124,10 +124,9 @@ Partial Module MdInput
             Dim arrZ() As Double
 
             iCnt = 0
-            ' The counter is advanced only after the keyword and field count have passed, and the
-            ' entry at the new index is filled through the With block below.
-            num.CopyEsu += 1
-            With CopyEsu(num.CopyEsu)
+            ' The entry after the last counted one is filled through the With block below, and the
+            ' counter is advanced only after the whole row has been read.
+            With CopyEsu(num.CopyEsu + 1)
                 .iType = iType
 
                 'データ数分チェック
@@ -399,6 +398,7 @@ Partial Module MdInput
                 .y = arrY
                 .z = arrZ
             End With
+            num.CopyEsu += 1
 
             ' An empty string is the success value, and it is set only after the whole row has
             ' been parsed and stored.
