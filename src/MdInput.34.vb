@@ -107,10 +107,10 @@ Partial Module MdInput
                         End If
                 Case "CPIDSA"
                         iType = 41
-                        ' For CPIDSA only the group size is checked, with no minimum count. With 3
-                        ' fields the line passes with zero groups and every array stays unset.
-                        ' With 4 or 5 fields it fails.
-                        If (dataCnt - 3) Mod 3 <> 0 Then
+                        ' For CPIDSA the minimum count and the group size are checked in one test.
+                        ' At least one full group must follow the first and last IDs.
+                        ' With 3, 4 or 5 fields it fails.
+                        If dataCnt < 6 OrElse (dataCnt - 3) Mod 3 <> 0 Then
                             GetFileCopyIdSet = numRow.ToString & "行目のID設定のコピーデータをチェックして下さい。" + vbLf +
                                 "データ数は６＋３×ｎ入力して下さい。"
                             Exit Try
