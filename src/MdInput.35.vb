@@ -245,7 +245,7 @@ Partial Module MdInput
             Select Case num1
                 Case 0
                     With CopySua(num.CopySua)
-                        Dim str2() As String = {"繰り返し数", "IDの増分", "サーフェイスメッシュアプローチ"}
+                        Dim str2() As String = {"繰り返し数", "IDの増分", "サーフェイスメッシュアプローチ", "ポイント"}
 
                         For i = 3 To num2 - 1
                             If Not Integer.TryParse(str(i), i2) Then
