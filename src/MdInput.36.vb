@@ -60,17 +60,11 @@ Partial Module MdInput
                         idl = ida
                 End Select
             Next
-            ' An entry is added only after both ID checks pass, so a row rejected above leaves the
+            ' An entry is added only after every check passes, so a rejected row leaves the
             ' copy tables unchanged.
             Select Case str(0).trim.toupper
                 Case "CPMSOSI" : Err_No = 1
-                          num.CopySom += 1
-                          CopySom(num.CopySom).idf = idf
-                          CopySom(num.CopySom).idl = idl
                 Case "CPMSOAU" : Err_No = 2
-                          num.CopySop += 1
-                          CopySop(num.CopySop).idf = idf
-                          CopySop(num.CopySop).idl = idl
             End Select
             ' l is the index of the current group. It moves on only after the third field, so n, i
             ' and s stay the same length. For example, nData = 9 gives two groups, and each array
@@ -104,8 +98,8 @@ Partial Module MdInput
                     Select Case Err_No
                         ' iType 0 marks the count/increment/increment layout. GetFileCopyMass uses
                         ' 1 and 2 for its two layouts.
-                        Case 1 : With CopySom(num.CopySom) : .iType = 0 : .n = n : .inc = i : .incS = s : End With
-                        Case 2 : With CopySop(num.CopySop) : .iType = 0 : .n = n : .inc = i : .incS = s : End With
+                        Case 1 : num.CopySom += 1 : With CopySom(num.CopySom) : .idf = idf : .idl = idl : .iType = 0 : .n = n : .inc = i : .incS = s : End With
+                        Case 2 : num.CopySop += 1 : With CopySop(num.CopySop) : .idf = idf : .idl = idl : .iType = 0 : .n = n : .inc = i : .incS = s : End With
                     End Select
             End Select
             Return ""
@@ -167,10 +161,9 @@ Partial Module MdInput
                            "行目の節点質量のコピーデータをチェックして下さい。" & vbLf & str(0) & "は使用できません。"
             End Select
             Dim l As Integer = 0
-            ' The new entry's index is the incremented count, and the fields below are written
-            ' into that slot.
-            num.CopyMs += 1
-            With CopyMs(num.CopyMs)
+            ' The new entry is written into the slot after the current count, and the count is
+            ' raised only once every field has been read.
+            With CopyMs(num.CopyMs + 1)
                 For jj As Integer = 1 To 2
                     Select Case jj
                         Case 1, 2
@@ -262,6 +255,7 @@ Partial Module MdInput
                         .iType = 2 : .n = gc : .incM = inc : .incP = pgc
                 End Select
             End With
+            num.CopyMs += 1
             Return ""
         Catch ex As Exception
             Return "｢節点質量｣のコピーインプットデータの読込み中に予期しないエラーが発生しました。" & numRow.ToString & "行目をチェックして下さい。" & vbLf & ex.Message & vbLf & ex.StackTrace
