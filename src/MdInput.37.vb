@@ -87,8 +87,7 @@ ContinueErr:
             ' ints is the index of the group being filled. It only advances on the last field of a
             ' group, so every array built below ends up with one entry per group.
             ints = 0
-            num.CopyRe += 1
-            With CopyRe(num.CopyRe)
+            With CopyRe(num.CopyRe + 1)
                 ' The first five letters set MainType (N=1, P=2, C=3, S=4). A sixth letter sets
                 ' SubType on the same scale, and a five-letter code copies MainType. For example,
                 ' CPRENC gives MainType 1 and SubType 3.
@@ -387,6 +386,7 @@ ContinueErr:
                         .incC = incC2
                 End Select
             End With
+            num.CopyRe += 1
             Return ""
         Catch ex As Exception
             ' Any exception is caught here, such as a Nothing cell reaching .trim or an empty str
