@@ -34,6 +34,10 @@ Partial Module MdInput
                         tmpWk = numRow.ToString & "行目の入出力座標系のコピーデータをチェックして下さい。" &
                             ControlChars.Lf & "データ数は最低５つ入力して下さい。"
                         GoTo ExitTry
+                    ElseIf (endColumn - 3) Mod 3 <> 0 Then
+                        tmpWk = numRow.ToString & "行目の入出力座標系のコピーデータをチェックして下さい。" &
+                            ControlChars.Lf & "データ数は３＋３×ｎ入力して下さい。"
+                        GoTo ExitTry
                     End If
                 Case "CPLNNO"
                     If endColumn < 8 Then
@@ -186,7 +190,7 @@ Partial Module MdInput
                             .c = c
                         Next
 
-                        .axis = str(0).trim.toupper.substring(4, 1)
+                        .axis = str(0).trim.toupper.substring(5, 1)
 
 
                         .incL = incL
@@ -265,37 +269,6 @@ Partial Module MdInput
                             "入出力座標系IDの増分",
                             ""
                         }
-                        For i As Integer = 3 To endColumn - 1
-                            ' Every field here must be an integer. Only the repeat count at offset
-                            ' 0 must be at least 1; the two increments may be any integer.
-                            If Integer.TryParse(str(i), iTmp) Then
-                                If (i - 3) Mod 3 = 0 Then
-                                    If iTmp <= 0 Then
-                                        tmpWk = numRow.ToString & "行目の入出力座標系のコピーデータをチェックして下さい。" &
-                            ControlChars.Lf & itmName((i - 3) Mod 3) & "には1以上を入力して下さい。"
-                                        GoTo ExitTry
-                                    End If
-                                End If
-                            Else
-                                tmpWk = numRow.ToString & "行目の入出力座標系のコピーデータをチェックして下さい。" &
-                                    ControlChars.Lf & itmName((i - 3) Mod 3) & "には整数を入力して下さい。"
-                                GoTo ExitTry
-                            End If
-
-                            Select Case (i - 3) Mod 3
-                                Case = 0
-                                    ReDim Preserve n(index)
-                                    n(index) = iTmp
-                                Case = 1
-                                    ReDim Preserve incL(index)
-                                    incL(index) = iTmp
-                                Case = 2
-                                    ReDim Preserve incP(index)
-                                    incP(index) = iTmp
-                                    index += 1
-                            End Select
-                        Next
-
                         Select Case str(0).trim.toupper
                             Case "CPLNPO"
                                 ' These types (2 to 6 and 11 to 15) record which kind of entity
@@ -330,6 +303,37 @@ Partial Module MdInput
                                 .iType = 15
                                 itmName(2) = "静荷重IDの増分"
                         End Select
+
+                        For i As Integer = 3 To endColumn - 1
+                            ' Every field here must be an integer. Only the repeat count at offset
+                            ' 0 must be at least 1; the two increments may be any integer.
+                            If Integer.TryParse(str(i), iTmp) Then
+                                If (i - 3) Mod 3 = 0 Then
+                                    If iTmp <= 0 Then
+                                        tmpWk = numRow.ToString & "行目の入出力座標系のコピーデータをチェックして下さい。" &
+                            ControlChars.Lf & itmName((i - 3) Mod 3) & "には1以上を入力して下さい。"
+                                        GoTo ExitTry
+                                    End If
+                                End If
+                            Else
+                                tmpWk = numRow.ToString & "行目の入出力座標系のコピーデータをチェックして下さい。" &
+                                    ControlChars.Lf & itmName((i - 3) Mod 3) & "には整数を入力して下さい。"
+                                GoTo ExitTry
+                            End If
+
+                            Select Case (i - 3) Mod 3
+                                Case = 0
+                                    ReDim Preserve n(index)
+                                    n(index) = iTmp
+                                Case = 1
+                                    ReDim Preserve incL(index)
+                                    incL(index) = iTmp
+                                Case = 2
+                                    ReDim Preserve incP(index)
+                                    incP(index) = iTmp
+                                    index += 1
+                            End Select
+                        Next
 
                         .n = n
 
