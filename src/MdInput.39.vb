@@ -40,6 +40,10 @@ Partial Module MdInput
                         GetFileCopyWorkSys = numRow.ToString + "行目のワークプレーンのコピーデータをチェックして下さい。" &
                                             Chr(10) & "データ数は最低５つ入力して下さい。"
                         Exit Function
+                    ElseIf (lenS - 3) Mod 3 <> 0 Then
+                        GetFileCopyWorkSys = numRow.ToString + "行目のワークプレーンのコピーデータをチェックして下さい。" &
+                                            Chr(10) & "データ数は３＋３×ｎ入力して下さい。"
+                        Exit Function
                     End If
                 Case "CPWSN"
                     If lenS < 8 Then
