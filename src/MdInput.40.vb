@@ -346,6 +346,7 @@ Partial Module MdInput
                                     ReDim Preserve incP2(k)
                                     incP2(k) = incP1(k)
                                     k += 1
+                                    Continue For
                                 Else
                                     Return numRow.ToString & "行目の多点拘束のコピーデータをチェックして下さい。" & vbLf _
                                         & title((i - 3) Mod 5) & "には整数を入力して下さい。"
