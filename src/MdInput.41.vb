@@ -88,9 +88,15 @@ Partial Module MdInput
                     '１）データ数が最低5個あることをチェック
                     If (iNext < 5) Then
                         ' The minimum of 5 covers only the keyword, two IDs, a repeat count and an
-                        ' ID increment. This form has no group-size check.
+                        ' ID increment. The group-size check below completes each group.
                         strErrMsg = numRow.ToString + "行目の拘束条件のコピーデータをチェックして下さい。" & vbLf & _
                             "データ数は最低５つ入力して下さい。"
+                        Return strErrMsg
+                    End If
+                    '２）データ数が3+3*nであることをチェック
+                    If (iNext - 3) Mod 3 <> 0 Then
+                        strErrMsg = numRow.ToString + "行目の拘束条件のコピーデータをチェックして下さい。" & vbLf & _
+                                    "データ数は３＋３×ｎ入力して下さい。"
                         Return strErrMsg
                     End If
 
