@@ -99,13 +99,13 @@ Partial Module MdInput
                                             res = Integer.TryParse(str(i), k)
                                             If res = False Then 'int型に変換できない時のエラー
                                                 Return numRow.ToString + "行目の静荷重条件のコピーデータをチェックして下さい。" + vbLf & _
-                                                       ansChar2((i - 3) Mod 4) + "には整数を入力して下さい。"
+                                                       ansChar2((i - 3) Mod 5) + "には整数を入力して下さい。"
                                             ElseIf (i - 3) Mod 5 = 0 AndAlso k <= 0 Then
                                                 Return numRow.ToString + "行目の静荷重条件のコピーデータをチェックして下さい。" + vbLf & _
-                                                       ansChar2((i - 3) Mod 3) + "には1以上を入力して下さい。"
+                                                       ansChar2((i - 3) Mod 5) + "には1以上を入力して下さい。"
                                             ElseIf (i - 3) Mod 5 = 1 AndAlso k < 0 Then
                                                 Return numRow.ToString + "行目の静荷重条件のコピーデータをチェックして下さい。" + vbLf & _
-                                                       ansChar2((i - 3) Mod 3) + "には0以上を入力して下さい。"
+                                                       ansChar2((i - 3) Mod 5) + "には0以上を入力して下さい。"
                                             End If
                                         ' Positions 2 to 4 are coordinates. They are parsed as
                                         ' Double into j, leaving k at the group's last integer.
@@ -114,7 +114,7 @@ Partial Module MdInput
                                             res = Double.TryParse(str(i), j)
                                             If res = False Then 'double型に変換できない時のエラー
                                                 Return numRow.ToString + "行目の静荷重条件のコピーデータをチェックして下さい。" + vbLf & _
-                                                       ansChar2((i - 3) Mod 4) + "には実数を入力して下さい。"
+                                                       ansChar2((i - 3) Mod 5) + "には実数を入力して下さい。"
                                             End If
                                     End Select
                                     '表生成用配列作成
@@ -475,14 +475,14 @@ Partial Module MdInput
                                         ' them.
                                         If iIdx > 999 Then
                                             Return "節点入出力座標系データのIDは" + 999.ToString + "までになるように入力してください。" + vbLf + _
-                                            "ID:" + k.ToString + "、繰り返し回数n:" + .n(j).ToString + _
+                                            "ID:" + MdMain.Ln(k).id.ToString + "、繰り返し回数n:" + .n(j).ToString + _
                                                    "と増分値incb:" + .incL(j).ToString + "をチェックして下さい。"
                                         End If
                                         ' A non-zero InIdx entry means the ID is already in use.
                                         ' The first collision stops the whole step, and copies
                                         ' made earlier stay.
                                         If MdMain.InIdx(iIdx).Ln <> 0 Then
-                                            Return "節点入出力座標系データを繰り返しデータを使用して作成中にコピーID:" + k.ToString + _
+                                            Return "節点入出力座標系データを繰り返しデータを使用して作成中にコピーID:" + MdMain.Ln(k).id.ToString + _
                                                                  "が既存ID:" + iIdx.ToString + "データと重複しました。" + vbLf + _
                                                                  "最初のID:" + .idf.ToString + "と最後のID:" + .idl.ToString + "の形状の繰り返しデータの増分値をチェックして下さい。"
                                         End If
@@ -607,11 +607,11 @@ Partial Module MdInput
                                         iIdx = MdMain.Ws(k).id + (.incW(j) * ii)
                                         If iIdx > 999 Then
                                             Return "ワークプレーンデータのIDは" + 999.ToString + "までになるように入力してください。" + vbLf + _
-                                            "ID:" + k.ToString + "、繰り返し回数n:" + .n(j).ToString + _
+                                            "ID:" + MdMain.Ws(k).id.ToString + "、繰り返し回数n:" + .n(j).ToString + _
                                                    "と増分値incb:" + .incW(j).ToString + "をチェックして下さい。"
                                         End If
                                         If MdMain.InIdx(iIdx).Ws <> 0 Then
-                                            Return "ワークプレーンデータを繰り返しデータを使用して作成中にコピーID:" + k.ToString + _
+                                            Return "ワークプレーンデータを繰り返しデータを使用して作成中にコピーID:" + MdMain.Ws(k).id.ToString + _
                                                                  "が既存ID:" + iIdx.ToString + "データと重複しました。" + vbLf + _
                                                                  "最初のID:" + .idf.ToString + "と最後のID:" + .idl.ToString + "の形状の繰り返しデータの増分値をチェックして下さい。"
                                         End If
