@@ -51,21 +51,20 @@ Partial Module MdInput
                                     'タイプで対象のデータかを調べる
                                     If .iType = Wp(wst).iType Then
 
-                                        ' The same incW step moves both the ID and wid, because cw
-                                        ' is the same array. Example: ID 5, incW = 10, m = 2 gives
-                                        ' ID 25.
-                                        id = Wp(k).id + .incW(j) * m
+                                        ' The ID moves by inc while wid moves by incW. Example:
+                                        ' ID 5, inc = 10, m = 2 gives ID 25.
+                                        id = Wp(k).id + .inc(j) * m
                                         ' 999 is the highest work-plane ID, and this check runs
                                         ' before InIdx(id) is read below.
                                         If id > 999 Then
                                             Return "ワークプレーン設定データのIDは" & 999.ToString & "までになるように入力してください。" _
-                                                & vbLf & "ID:" & k.ToString & "、繰り返し回数n:" & .n(j).ToString & "と増分値incb:" & .incW(j).ToString & "をチェックして下さい。"
+                                                & vbLf & "ID:" & Wp(k).id.ToString & "、繰り返し回数n:" & .n(j).ToString & "と増分値incb:" & .inc(j).ToString & "をチェックして下さい。"
                                         End If
 
                                         ' A nonzero index means the ID is already taken, and zero
                                         ' marks a free ID.
                                         If InIdx(id).Wp Then
-                                            Return "ワークプレーン設定データを繰り返しデータを使用して作成中にコピーID:" & k.ToString & "が既存ID:" & id.ToString & "データと重複しました。" _
+                                            Return "ワークプレーン設定データを繰り返しデータを使用して作成中にコピーID:" & Wp(k).id.ToString & "が既存ID:" & id.ToString & "データと重複しました。" _
                                                 & vbLf & "最初のID:" & .idf.ToString & "と最後のID:" & .idl.ToString & "の形状の繰り返しデータの増分値をチェックして下さい。"
                                         End If
 
@@ -154,11 +153,11 @@ Partial Module MdInput
                                         id = Ly(k).id + .inc(j) * m
                                         If id > 999 Then
                                             Return "レイヤ設定データのIDは" & 999.ToString & "までになるように入力してください。" _
-                                                & vbLf & "ID:" & k.ToString & "、繰り返し回数n:" & .n(j).ToString & "をチェックして下さい。"
+                                                & vbLf & "ID:" & Ly(k).id.ToString & "、繰り返し回数n:" & .n(j).ToString & "をチェックして下さい。"
                                         End If
 
                                         If InIdx(id).Ly Then
-                                            Return "レイヤ設定データを繰り返しデータを使用して作成中にコピーID:" & k.ToString & "が既存ID:" & id.ToString & "データと重複しました。" _
+                                            Return "レイヤ設定データを繰り返しデータを使用して作成中にコピーID:" & Ly(k).id.ToString & "が既存ID:" & id.ToString & "データと重複しました。" _
                                                 & vbLf & "最初のID:" & .idf.ToString & "と最後のID:" & .idl.ToString & "の形状の繰り返しデータの増分値をチェックして下さい。"
                                         End If
 
@@ -256,7 +255,7 @@ Partial Module MdInput
                                         i += 1         'コピーデータが複数の場合も作成可能
                                         '加算値が既存点であるか確認
                                         If InIdx(wst).Po Then
-                                            Return "ポイントデータを繰り返しデータを使用して作成中にコピーID:" & k.ToString & "が既存ID:" & wst.ToString & "データと重複しました。" _
+                                            Return "ポイントデータを繰り返しデータを使用して作成中にコピーID:" & ID_Port(k).ToString & "が既存ID:" & wst.ToString & "データと重複しました。" _
                                                   & vbLf & "最初のID:" & .idf.ToString & "と最後のID:" & .idl.ToString & "の形状の繰り返しデータの増分値をチェックして下さい。"
                                         End If
                                         num.Point += 1
