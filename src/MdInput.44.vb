@@ -452,7 +452,7 @@ Partial Module MdInput
                                                         If Gm(bb).p3 <> 0 Then .p3 = Gm(bb).p3 + Int2(Ij) * mj
                                                     Case SGTYP.EE_SWEPT_BLEND
                                                         If Gm(bb).p2 <> 0 Then .p2 = Gm(bb).p2 + Int2(Ij) * mj
-                                                        If Gm(bb).p3 <> 0 Then .p3 = Gm(bb).p3 + Int2(Ij) * mj
+                                                        If Gm(bb).p3 <> 0 Then .p3 = Gm(bb).p3 + Int3(Ij) * mj
                                                     Case SGTYP.EE_SWEEP
                                                         ' For a sweep, p3 is a curve reference and moves by
                                                         ' incL.
@@ -635,6 +635,7 @@ Partial Module MdInput
                                                         ' t2 moves by incSo.
                                                         c1(0) = Gm(bb).sVe1(0) + Dbl1(Ij) * mj
                                                         c1(1) = Gm(bb).sVe1(1) + Dbl2(Ij) * mj
+                                                        c1(2) = Gm(bb).sVe1(2)
                                                         .sVe1 = c1
                                                         .t2 = Gm(bb).t2 + Int3(Ij) * mj
                                                         .Title = Gm(bb).Title
