@@ -55,7 +55,7 @@ Partial Module MdInput
                                         ' Only these types get their data copied. Any other type
                                         ' keeps just id and iType.
                                         Select Case .iType
-                                            Case 180, 182, 183, 184, 185, 187 To 190
+                                            Case 180 To 190
                                                 ' The copy definition's iType must fit the entity
                                                 ' kind: 0 for 182/183, 1 for 180/185, 2 for 187-190
                                                 ' and 3 for 184.
