@@ -49,11 +49,11 @@ Partial Module MdInput
                                         ' written.
                                         If IDs > 999 Then
                                             line = "拘束条件データのIDは" + 999.ToString + "までになるように入力してください。" + vbLf +
-                                                   "ID:" + ii.ToString + "、繰り返し回数n:" + .n(k).ToString + "と増分値incb:" + .incB(k).ToString + "をチェックして下さい。"
+                                                   "ID:" + Bc(ii).id.ToString + "、繰り返し回数n:" + .n(k).ToString + "と増分値incb:" + .incB(k).ToString + "をチェックして下さい。"
                                             Return line
                                             ''データが重複する場合
                                         ElseIf InIdx(IDs).Bc <> 0 Then
-                                            line = "拘束条件データのコピー中にコピーID:" + ii.ToString + "が既存ID:" + IDs.ToString + "データと重複しました。" + vbLf +
+                                            line = "拘束条件データのコピー中にコピーID:" + Bc(ii).id.ToString + "が既存ID:" + IDs.ToString + "データと重複しました。" + vbLf +
                                                    "最初のID:" + .idf.ToString + "と最後のID:" + .idl.ToString + "の形状の繰り返しデータの増分値をチェックして下さい。"
                                             Return line
                                         End If
@@ -167,11 +167,11 @@ Partial Module MdInput
                                         IDs = Lo(ii).id + .incL(k) * j
                                         If IDs > 999 Then
                                             line = "静解析データのIDは" + 999.ToString + "までになるように入力してください。" + vbLf +
-                                                   "ID:" + ii.ToString + "、繰り返し回数n:" + .n(k).ToString + "と増分値incb:" + .incL(k).ToString + "をチェックして下さい。"
+                                                   "ID:" + Lo(ii).id.ToString + "、繰り返し回数n:" + .n(k).ToString + "と増分値incb:" + .incL(k).ToString + "をチェックして下さい。"
                                             Return line
                                             ''データが重複する場合
                                         ElseIf InIdx(IDs).Lo <> 0 Then
-                                            line = "静解析データのコピー中にコピーID:" + ii.ToString + "が既存ID:" + IDs.ToString + "データと重複しました。" + vbLf +
+                                            line = "静解析データのコピー中にコピーID:" + Lo(ii).id.ToString + "が既存ID:" + IDs.ToString + "データと重複しました。" + vbLf +
                                                    "最初のID:" + .idf.ToString + "と最後のID:" + .idl.ToString + "の形状の繰り返しデータの増分値をチェックして下さい。"
                                             Return line
                                         End If
