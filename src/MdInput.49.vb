@@ -256,21 +256,21 @@ Partial Module MdInput
                                 ' ポイントID未定義エラー
                                 If .p1 <> 0 Then
                                     If MdMain.InIdx(.p1).Po = 0 And MdMain.InIdx(.p1).Gm = 0 Then
-                                        If MdMain.Gm(MdMain.InIdx(.p1).Gm).iType = 600 Or MdMain.Gm(MdMain.InIdx(.p1).Gm).iType = 601 Then
+                                        If MdMain.InIdx(.p1).Gm = 0 OrElse MdMain.Gm(MdMain.InIdx(.p1).Gm).iType = 600 Or MdMain.Gm(MdMain.InIdx(.p1).Gm).iType = 601 Then
                                             Return strCaption & CStr(.id) & "のポイントID:" & CStr(.p1) & "は存在しません。"
                                         End If
                                     End If
                                 End If
                                 If .p2 <> 0 Then
                                     If MdMain.InIdx(.p2).Po = 0 And MdMain.InIdx(.p2).Gm = 0 Then
-                                        If MdMain.Gm(MdMain.InIdx(.p2).Gm).iType = 600 Or MdMain.Gm(MdMain.InIdx(.p2).Gm).iType = 601 Then
+                                        If MdMain.InIdx(.p2).Gm = 0 OrElse MdMain.Gm(MdMain.InIdx(.p2).Gm).iType = 600 Or MdMain.Gm(MdMain.InIdx(.p2).Gm).iType = 601 Then
                                             Return strCaption & CStr(.id) & "のポイントID:" & CStr(.p2) & "は存在しません。"
                                         End If
                                     End If
                                 End If
                                 If .p3 <> 0 Then
                                     If MdMain.InIdx(.p3).Po = 0 And MdMain.InIdx(.p3).Gm = 0 Then
-                                        If MdMain.Gm(MdMain.InIdx(.p3).Gm).iType = 600 Or MdMain.Gm(MdMain.InIdx(.p3).Gm).iType = 601 Then
+                                        If MdMain.InIdx(.p3).Gm = 0 OrElse MdMain.Gm(MdMain.InIdx(.p3).Gm).iType = 600 Or MdMain.Gm(MdMain.InIdx(.p3).Gm).iType = 601 Then
                                             Return strCaption & CStr(.id) & "のポイントID:" & CStr(.p3) & "は存在しません。"
                                         End If
                                     End If
@@ -318,7 +318,7 @@ Partial Module MdInput
                                                     iEndId = iStartId
                                                 Else
                                                     If i01 <> 0 Then
-                                                        iStartId = Math.Abs(.lid(i01 - 1) + 1)
+                                                        iStartId = Math.Abs(.lid(i01 - 1)) + 1
                                                     Else
                                                         iStartId = Math.Abs(.lid(i01))
                                                     End If
@@ -429,7 +429,7 @@ Partial Module MdInput
                                         iEndId = iStartId
                                     Else
                                         If i01 <> 0 Then
-                                            iStartId = Math.Abs(.p(i01 - 1) + 1)
+                                            iStartId = Math.Abs(.p(i01 - 1)) + 1
                                         Else
                                             iStartId = Math.Abs(.p(i01))
                                         End If
@@ -472,7 +472,7 @@ Partial Module MdInput
                                         iEndId = iStartId
                                     Else
                                         If i01 <> 0 Then
-                                            iStartId = Math.Abs(.p(i01 - 1) + 1)
+                                            iStartId = Math.Abs(.p(i01 - 1)) + 1
                                         Else
                                             iStartId = Math.Abs(.p(i01))
                                         End If
@@ -494,7 +494,7 @@ Partial Module MdInput
                                             Case Is = 0, 10
                                                 strCaption = "ラインID:"
 
-                                            Case 20 To 49
+                                            Case 3, 20 To 49
                                                 strCaption = "カーブID:"
                                             Case 40 To 56
                                                 strCaption = "サークルID:"
@@ -519,7 +519,7 @@ Partial Module MdInput
                                         iEndId = iStartId
                                     Else
                                         If i01 <> 0 Then
-                                            iStartId = Math.Abs(.p(i01 - 1) + 1)
+                                            iStartId = Math.Abs(.p(i01 - 1)) + 1
                                         Else
                                             iStartId = Math.Abs(.p(i01))
                                         End If
@@ -567,7 +567,7 @@ Partial Module MdInput
                                         iEndId = iStartId
                                     Else
                                         If i01 <> 0 Then
-                                            iStartId = Math.Abs(.c(i01 - 1) + 1)
+                                            iStartId = Math.Abs(.c(i01 - 1)) + 1
                                         Else
                                             iStartId = Math.Abs(.c(i01))
                                         End If
@@ -587,7 +587,7 @@ Partial Module MdInput
                                             Case Is = 0, 1
                                                 strCaption = "ラインID:"
 
-                                            Case -19
+                                            Case 3, -19
                                                 strCaption = "カーブID:"
                                             Case 30 To 49
                                                 strCaption = "サークルID:"
@@ -613,7 +613,7 @@ Partial Module MdInput
                                         iEndId = iStartId
                                     Else
                                         If i01 <> 0 Then
-                                            iStartId = Math.Abs(.c(i01 - 1) + 1)
+                                            iStartId = Math.Abs(.c(i01 - 1)) + 1
                                         Else
                                             iStartId = Math.Abs(.c(i01))
                                         End If
