@@ -262,7 +262,7 @@ Partial Module MdInput
             With Po(num.Point)
                 ' Column 2 is X, 3 is Y and 4 is Z. title(i - 2) maps each column to its label in
                 ' the error text.
-                For i As Integer = 2 To str.Length - 1
+                For i As Integer = 2 To 4
                     If str(i).Trim.Length <> 0 Then
                         If Double.TryParse(str(i), val) Then
                             Select Case i
