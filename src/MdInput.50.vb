@@ -110,6 +110,8 @@ Partial Module MdInput
                             tLine = "SSO"
                         Case 600 To 699
                             tLine = "ID"
+                        Case Else
+                            tLine = ""
                     End Select
                     ' The key is the range prefix joined to .Type, padded to 8 characters. TYPE is
                     ' padded to 4 digits.
@@ -117,7 +119,7 @@ Partial Module MdInput
                     OutLine = "ID:" & Space(LenIdLine - .id.ToString.Length) & .id & " KEY:" & tLine & Space(8 - tLine.Length) & " TYPE:" & Space(4 - .iType.ToString.Length) & .iType & " Femap ID:"
                     If (.nfidxs <= 1) Then
                         OutLine = OutLine & Space(LenIdxLine - .fidx.ToString.Length) & .fidx
-                    Else
+                    ElseIf (Not IsNothing(.fidxs)) Then
                         ' Several Femap IDs are comma-separated, and each is padded to the same
                         ' width so the columns still line up.
                         For j = 0 To .nfidxs - 1
