@@ -225,9 +225,9 @@ Partial Module MdInput
                                 ixtx2 = 2
                             Case 1, 2, 4, 13, 15, 16, 17
                                 ixtx2 = 3
-                            Case 0, 3, 5, 8, 18
+                            Case 0, 3, 5, 9, 18
                                 ixtx2 = 4
-                            Case 6, 7, 9
+                            Case 6, 7, 8
                                 ixtx2 = 5
 
                         End Select
@@ -557,20 +557,20 @@ Partial Module MdInput
                                         .pid = Gm(ilpid).pid
                                     Case 3
                                         Select Case .iType
-                                            Case 0, 1, 2, 4, 5
+                                            Case 0, 1, 2, 4
                                                 .p1 = Gm(ilid).p1
                                             Case 3, 5 To 9
                                                 .t1 = Gm(illine).t1
                                         End Select
                                     Case 4
                                         Select Case .iType
-                                            Case 0, 5
+                                            Case 0
                                                 .p2 = Gm(ilnd).p2
                                             Case 1, 2, 4
                                                 .Leng = Gm(iedtc).Leng
-                                            Case 3, 6, 8
+                                            Case 3, 5, 6, 7
                                                 .p1 = Gm(ilid).p1
-                                            Case 9
+                                            Case 8, 9
                                                 .t2 = Gm(iemib).t2
                                         End Select
                                     Case 5
@@ -603,13 +603,13 @@ Partial Module MdInput
                                             Exit Function
                                         End If
                                     Case 13, 15 To 17
-                                        If i >= 4 AndAlso i <= 6 AndAlso iemic = 0 Then
+                                        If (i = 3 AndAlso illine = 0) Or (i >= 4 AndAlso i <= 6 AndAlso iemic = 0) Then
                                             GetFileLine = numRow.ToString & "行目のラインデータの" & strAry(i - 2) & "をチェックして下さい。" & vbLf & _
                                                             "最初の" & strAry(i - 2) & "は入力して下さい。"
                                             Exit Function
                                         End If
                                     Case 18
-                                        If i >= 5 AndAlso i <= 7 AndAlso iemic = 0 Then
+                                        If (i = 3 AndAlso illine = 0) Or (i = 4 AndAlso iemib = 0) Or (i >= 5 AndAlso i <= 7 AndAlso iemic = 0) Then
                                             GetFileLine = numRow.ToString & "行目のラインデータの" & strAry(i - 2) & "をチェックして下さい。" & vbLf & _
                                                             "最初の" & strAry(i - 2) & "は入力して下さい。"
                                             Exit Function
