@@ -182,6 +182,8 @@ Partial Module MdInput
                                     '実数
                                     If Not Double.TryParse(str(iCol), dParam) Then
                                         Select Case .iType
+                                            Case 20, 21
+                                                Return numRow.ToString & "行目のカーブデータの" & Param1(iCol - 2) & "をチェックして下さい。" & ControlChars.Lf & Param1(iCol - 2) & "には実数を入力して下さい。"
                                             Case 22
                                                 Return numRow.ToString & "行目のカーブデータの" & Param2(iCol - 2) & "をチェックして下さい。" & ControlChars.Lf & Param2(iCol - 2) & "には実数を入力して下さい。"
                                             Case 23, 24
@@ -244,6 +246,8 @@ Partial Module MdInput
                                     '実数
                                     If Not Double.TryParse(str(iCol), dParam) Then
                                         Select Case .iType
+                                            Case 30, 31
+                                                Return numRow.ToString & "行目のカーブデータの" & Param5(iCol - 2) & "をチェックして下さい。" & ControlChars.Lf & Param5(iCol - 2) & "には実数を入力して下さい。"
                                             Case 32
                                                 Return numRow.ToString & "行目のカーブデータの" & Param6(iCol - 2) & "をチェックして下さい。" & ControlChars.Lf & Param6(iCol - 2) & "には実数を入力して下さい。"
                                             Case 33, 34
@@ -321,9 +325,9 @@ Partial Module MdInput
                                                 Return numRow.ToString & "行目のカーブデータの" & Param1(iCol - 2) & "をチェックして下さい。" & ControlChars.Lf & "最初の" & Param1(iCol - 2) & "は入力して下さい。"
                                             End If
                                         Case 22 To 25
-                                            If iCol > 2 AndAlso iCol <= 8 Then
+                                            If iCol > 2 AndAlso iCol <= 4 Then
                                                 If ID2 = 0 Then
-                                                    Return numRow.ToString & "行目のカーブデータの" & Param6(iCol - 2) & "をチェックして下さい。" & ControlChars.Lf & "最初の" & Param6(iCol - 2) & "は入力して下さい。"
+                                                    Return numRow.ToString & "行目のカーブデータの" & Param2(iCol - 2) & "をチェックして下さい。" & ControlChars.Lf & "最初の" & Param2(iCol - 2) & "は入力して下さい。"
                                                 End If
                                             ElseIf iCol = 5 Then
                                                 Select Case .iType
