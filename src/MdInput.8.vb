@@ -31,9 +31,9 @@ Partial Module MdInput
         Dim s2 As String() = {"pid", "ポイント1", "ポイント2",
                               "ポイント3", "ライン分割数", "x", "y", "z"}
         Dim s3 As String() = {"pid", "ポイント1", "ポイント2",
-                              "ライン分割数", "x", "y", "z"}
+                              "-", "ライン分割数", "x", "y", "z"}
         Dim s4 As String() = {"pid", "ポイント1", "ポイント2",
-                              "ライン分割数", "x", "y", "z"}
+                              "-", "ライン分割数", "x", "y", "z"}
         Dim s5 As String() = {"pid", "ポイント1", "-",
                               "直径", "ライン分割数", "x", "y", "z"}
         Dim s6 As String() = {"pid", "ポイント1", "-",
@@ -61,7 +61,7 @@ Partial Module MdInput
         Dim s10 As String() = {"pid", "X座標1", "Y座標1", "Z座標1",
                                "X座標2", "Y座標2", "Z座標2", "半径", "ライン分割数", "x", "y", "z"}
         Dim s11 As String() = {"pid", "X座標1", "Y座標1", "Z座標1",
-                              "X座標2", "Y座標2", "Z座標2", "カーブ2", "ライン分割数", "x", "y", "z"}
+                              "カーブ2", "ライン分割数", "x", "y", "z"}
         Try
             '静的変数の初期化
             If CBool(FlagCrear) = True Then
@@ -160,6 +160,9 @@ Partial Module MdInput
                                 Case 56
                                     s1 = s11
                                 Case Else
+                                    Err = numRow.ToString + "行目のサークルデータをチェックして下さい。" & vbLf _
+                                        & "最初の文字の" & str(0) & "は使用出ません。"
+                                    Return Err
                             End Select
                         End If
                         .id = d1
