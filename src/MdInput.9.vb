@@ -205,13 +205,13 @@ Partial Module MdInput
                                             GetFileEditCurve = numRow.ToString() & "行目のカーブ編集データの" & vaName(i - 2) & "をチェックして下さい。"
                                             Exit Function
                                         End If
-                                        ' Trim is read as two decimal digits. For example, 21
-                                        ' passes (ones 1, tens 2). 13 fails on the ones digit, and
-                                        ' 42 fails because Int(42 / 10) = 4.
-                                        If iValue Mod 10 > 2 Then
+                                        ' Trim is read as two decimal digits of its absolute value.
+                                        ' For example, 21 and -21 pass (ones 1, tens 2). 13 fails on
+                                        ' the ones digit, and 42 fails because Int(42 / 10) = 4.
+                                        If Math.Abs(iValue) Mod 10 > 2 Then
                                             GetFileEditCurve = numRow.ToString() & "行目のカーブ編集データの" & vaName(i - 2) & "をチェックして下さい。" & vbLf & vaName(i - 2) & "の1桁目は0～2を入力して下さい。"
                                             Exit Function
-                                        ElseIf Int(iValue / 10) > 3 Then
+                                        ElseIf Int(Math.Abs(iValue) / 10) > 3 Then
                                             GetFileEditCurve = numRow.ToString() & "行目のカーブ編集データの" & vaName(i - 2) & "をチェックして下さい。" & vbLf & vaName(i - 2) & "の2桁は1～3を入力して下さい。"
                                             Exit Function
                                         End If
@@ -328,7 +328,7 @@ Partial Module MdInput
                                         Exit Function
                                     End If
                                     If (((.iType = 153 Or .iType = 154) AndAlso i = 2) Or ((.iType = 150 Or .iType = 152) And i <= 4) Or (.iType = 151 And i <= 3) _
-                                        Or ((.iType = 153 Or .iType = 154) And i <= 5) Or (.iType = 152 And i = 7) Or (.iType = 153 And i = 9) Or (.iType = 154 And i = 10) Or (.iType = 155 And i = 8)) Then
+                                        Or ((.iType = 153 Or .iType = 154) And i <= 5) Or (.iType = 152 And i = 7) Or (.iType = 153 And i = 9) Or (.iType = 154 And i = 10) Or (.iType = 155 And (i <= 3 Or i = 8))) Then
                                         If iValue < 0 Then
                                             GetFileEditCurve = numRow.ToString() & "行目のカーブ編集データの" & vaName(i - 2) & "をチェックして下さい。" & vbLf & vaName(i - 2) & "には0以上を入力して下さい。"
                                             Exit Function
@@ -340,10 +340,10 @@ Partial Module MdInput
                                         End If
                                         ' Same two-digit trim rule as the point-based variant,
                                         ' applied at column 7 of 155.
-                                        If iValue Mod 10 > 2 Then
+                                        If Math.Abs(iValue) Mod 10 > 2 Then
                                             GetFileEditCurve = numRow.ToString() & "行目のカーブ編集データの" & vaName(i - 2) & "をチェックして下さい。" & vbLf & vaName(i - 2) & "の1桁目は0～2を入力して下さい。"
                                             Exit Function
-                                        ElseIf Int(iValue / 10) > 3 Then
+                                        ElseIf Int(Math.Abs(iValue) / 10) > 3 Then
                                             GetFileEditCurve = numRow.ToString() & "行目のカーブ編集データの" & vaName(i - 2) & "をチェックして下さい。" & vbLf & vaName(i - 2) & "の2桁は1～3を入力して下さい。"
                                             Exit Function
                                         End If
@@ -461,7 +461,7 @@ Partial Module MdInput
                         End Select
                     Else
                         '必ず入力
-                        If .iType = 140 Or .iType = 141 Then
+                        If .iType = 140 Or .iType = 141 Or (.iType = 142 AndAlso i <= 4) Then
                             GetFileEditCurve = numRow.ToString() & "行目のカーブ編集データの" & vaName(i - 2) & "をチェックして下さい。" & vbLf & vaName(i - 2) & "は必ず入力して下さい。"
                             Exit Function
                         ElseIf .iType = 143 Then
@@ -583,6 +583,7 @@ Partial Module MdInput
                         LastPointCurve = LastCurve
                     Case 145, 155
                         LastPidCurve = LastCurve
+                        LastTrimCurve = LastCurve
                         LastPointCurve = LastCurve
                 End Select
 
