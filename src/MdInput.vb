@@ -21,6 +21,7 @@ Partial Module MdInput
         Dim flagCurve As Boolean = True     'True(CURV) flag
         Dim flagCircle As Boolean = True    'True(CIRC) flag
         Dim flagSpline As Boolean = True    'True(SPLI) flag
+        Dim flagEditCurve As Boolean = True 'True(EC) flag
         Dim flagSurface As Boolean = True   'True(SURF) flag
         Dim flagEditSurface As Boolean = True   'True(EDSU) flag
         Dim flagEditSolid As Boolean = True     'True(EDSO) flag
@@ -158,7 +159,7 @@ Partial Module MdInput
                         Case "FJ"
                             If strCom = "FJ" Then
                                 Main.FileBarPropJis = sBuf(1).Trim()
-                                If Main.FilePath.Length() <> 0 AndAlso Main.FilePath.Length() <> 0 Then Main.FileBarPropJis = Main.FilePath & "\" & System.IO.Path.GetFileName(Main.FileBarPropJis)
+                                If Main.FilePath.Length() <> 0 AndAlso Main.FileBarPropJis.Length() <> 0 Then Main.FileBarPropJis = Main.FilePath & "\" & System.IO.Path.GetFileName(Main.FileBarPropJis)
                                 If flagExec = True AndAlso File.Exists(Main.FileBarPropJis) = False Then
                                     Return "Excelファイル" & Main.FileBarPropJis & "は存在しません。"
                                 End If
@@ -446,7 +447,7 @@ Partial Module MdInput
                             "ECNTR", "ECNEX", "ECNJO", "ECNFI", "ECNCH", "ECNBR"}
                         CheckMessage = KeyCheck(LineCount, "カーブ編集", strCom, KeyWord)
                         If CheckMessage.Length() <> 0 Then Return CheckMessage
-                        CheckMessage = GetFileEditCurve(LineCount, sBuf, flagSpline)
+                        CheckMessage = GetFileEditCurve(LineCount, sBuf, flagEditCurve)
                         If CheckMessage.Length() <> 0 Then Return CheckMessage
                         '-------------------------------------------------------------------------
                         'Input data 15          SUrface data
