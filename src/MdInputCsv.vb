@@ -139,9 +139,9 @@ Partial Module MdInput
             'ModelLine
             For i = 1 To num.Geometry
                 With Gm(i)
-                    ' iType up to 10 is written as a line, and the curve loop below takes 10 to
-                    ' 19. An iType of exactly 10 therefore appears under both LINE and CURVE.
-                    If .iType <= 10 Then
+                    ' iType below 10 is written as a line, and the curve loop below takes 10 to
+                    ' 19. An iType of exactly 10 therefore appears only under CURVE.
+                    If .iType < 10 Then
                         Sw.WriteLine("LINE ID:" & .id & " pid:" & .pid & " p1:" & .p1 & " p2:" & .p2 & " dv:" & .dv & " x:" & .x & " y:" & .y & " z:" & .z)
                     End If
                 End With
