@@ -183,7 +183,7 @@ Partial Module MdOutput
                             sData = sData & " ," & Space(FmtL.ExpW)
                         End If
 
-                    ElseIf Not (.Type.Substring(0, 1) = "J" Or .Type.Substring(0, 1) = "U") AndAlso .di1 <> 0 Then
+                    ElseIf Not (Left(.Type, 1) = "J" Or Left(.Type, 1) = "U") AndAlso .di1 <> 0 Then
                         '断面リスト時
                         'di(1)-(6)
                         ' di(1)
