@@ -58,6 +58,7 @@ Partial Module MdOutput
 
                     End If
 
+                    Cmd = ""
                     Select Case .iType
                         Case 80                                         '円
                             Cmd = "SUBC  ,"
@@ -166,7 +167,7 @@ Partial Module MdOutput
 
                         Case 104                                    '楕円体リング
                             ' Ang is compared only with the last ellipsoid ring written.
-                            If Flg = True OrElse .Ang <> Gm(Gm_Elp).Ang Then
+                            If Flg = True OrElse Gm_Elp = 0 OrElse .Ang <> Gm(Gm_Elp).Ang Then
                                 Cmd = Cmd & " ," & FormDou(FmtL.DouW, FmtL.DouD, .Ang)
                             Else
                                 Cmd = Cmd & " ," & Space(FmtL.DouW)
@@ -194,13 +195,13 @@ Partial Module MdOutput
                             ' Width is written as an integer. CInt rounds halves to even, so 2.5
                             ' becomes 2 and 3.5 becomes 4. The comparison still uses the unrounded
                             ' value.
-                            If Flg = True OrElse .Width <> Gm(Gm_Box).Width Then
+                            If Flg = True OrElse Gm_Box = 0 OrElse .Width <> Gm(Gm_Box).Width Then
                                 Cmd = Cmd & " ," & FormInt(FmtL.IntW, CInt(.Width))
                             Else
                                 Cmd = Cmd & " ," & Space(FmtL.IntW)
                             End If
 
-                            If Flg = True OrElse .Hei <> Gm(Gm_Box).Hei Then
+                            If Flg = True OrElse Gm_Box = 0 OrElse .Hei <> Gm(Gm_Box).Hei Then
                                 Cmd = Cmd & " ," & FormDou(FmtL.DouW, FmtL.DouD, .Hei)
                             Else
                                 Cmd = Cmd & " ," & Space(FmtL.DouW)
@@ -212,12 +213,12 @@ Partial Module MdOutput
                         Case 107                                    '円柱
                             ' Rad is written through CInt, like Width, but it is compared with the
                             ' last cylinder before rounding.
-                            If Flg = True OrElse .Rad <> Gm(Gm_Cir).Rad Then
+                            If Flg = True OrElse Gm_Cir = 0 OrElse .Rad <> Gm(Gm_Cir).Rad Then
                                 Cmd = Cmd & " ," & FormInt(FmtL.IntW, CInt(.Rad))
                             Else
                                 Cmd = Cmd & " ," & Space(FmtL.IntW)
                             End If
-                            If Flg = True OrElse .RadT <> Gm(Gm_Cir).RadT Then
+                            If Flg = True OrElse Gm_Cir = 0 OrElse .RadT <> Gm(Gm_Cir).RadT Then
                                 Cmd = Cmd & " ," & FormDou(FmtL.DouW, FmtL.DouD, .RadT)
                             Else
                                 Cmd = Cmd & " ," & Space(FmtL.DouW)
@@ -236,13 +237,13 @@ Partial Module MdOutput
                             End If
 
                         Case 126                                    '平面
-                            If Flg = True OrElse .Width <> Gm(Gm_Box).Width Then
+                            If Flg = True OrElse Gm_Box = 0 OrElse .Width <> Gm(Gm_Box).Width Then
                                 Cmd = Cmd & " ," & FormInt(FmtL.IntW, CInt(.Width))
                             Else
                                 Cmd = Cmd & " ," & Space(FmtL.IntW)
                             End If
 
-                            If Flg = True OrElse .Hei <> Gm(Gm_Box).Hei Then
+                            If Flg = True OrElse Gm_Box = 0 OrElse .Hei <> Gm(Gm_Box).Hei Then
                                 Cmd = Cmd & " ," & FormDou(FmtL.DouW, FmtL.DouD, .Hei)
                             Else
                                 Cmd = Cmd & " ," & Space(FmtL.DouW)
@@ -269,6 +270,8 @@ Partial Module MdOutput
                                     iGm_Cen = iGm_Syl
                                 Case 120, 127
                                     Flg = True
+                                Case 91, 126
+                                    iGm_Cen = 0
                                 Case 105, 106
                             End Select
 
@@ -360,7 +363,7 @@ Partial Module MdOutput
                             Gm_Pls = LinPre
                             Gm_Elp = LinPre
                             iGm_Elp = LinPre
-                        Case 106
+                        Case 106, 126
                             Gm_Box = LinPre
                         Case 107
                             Gm_Pls = LinPre
@@ -446,6 +449,7 @@ Partial Module MdOutput
                         wfile.WriteLine("$　サーフェイス編集")
                         wfile.WriteLine("$----------------------------------------------------")
                     End If
+                    Cmd = ""
                     Select Case .iType
                         Case 160                                    'サーフェイス編集 円フィレット
                             Cmd = "ESUCI  ,"
@@ -455,7 +459,7 @@ Partial Module MdOutput
                         Case 162                                    '平行
                             Cmd = "ESUPA  ,"
                         Case 163                                    '座標変換
-                            Return ""
+                            Continue For
                         Case 166                                    'サーフェイス平滑化 平面
                             Cmd = "ESUPS  ,"
                         Case 167                                    '編集
