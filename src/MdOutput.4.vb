@@ -490,9 +490,9 @@ Partial Module MdOutput
 											Case 0
 												iLine03 = iLine00
 											Case 1, 2, 3
-												' The length tracker moves only on 211 records with
-												' iSub 1 to 3.
-												If .iType = 211 Then iLine04 = iLine00
+												' The length tracker moves on 210 and 211 records
+												' with iSub 1 to 3.
+												iLine04 = iLine00
 										End Select
 								End Select
 								'Add 2010.02.23　for 不具合移送（修正） end
