@@ -11,16 +11,16 @@ Partial Module MdOutput
 
         '指定桁数で四捨五入
         dval = CDbl(dval.ToString("0.".PadRight(id + 2, "0")))
-        strvals = Split(dval.ToString, ".")
+        strvals = Split(dval.ToString(System.Globalization.CultureInfo.InvariantCulture), ".")
 
         '整数部（スペースで幅より埋める）
         str = strvals(0).ToString.PadLeft(iw - id - 1, " ")
 
-        ' A whole number has no "." after Split, so ".0" plus id-1 spaces keeps the width at iw:
+        ' A whole number has no "." after Split, so ".0" plus id-1 spaces (only "." when id=0) keeps the width at iw:
         ' integer part iw-id-1, point, then id characters.
         If strvals.Length = 1 Then
             '小数部
-            str += ".0" + Space(id - 1)
+            str += Left(".0" + Space(id), id + 1)
         ElseIf strvals.Length = 2 Then
             '小数部
             str += "." + strvals(1).ToString.PadRight(id, " ")
@@ -62,7 +62,7 @@ Partial Module MdOutput
         If str = "" Then
             PadRightB = Space(n)
         Else
-            PadRightB = str + Space(n - LenB(str))
+            PadRightB = str + Space(Math.Max(n - LenB(str), 0))
         End If
 
     End Function
