@@ -44,7 +44,7 @@ Partial Module MdSprChange
                     'ﾒｯｼｭｻｰﾌｪｲｽ指定1分岐
                     Select Case .Cells(IdxRow, 5).value
                         Case 2, 3
-                            If .Cells(IdxRow, IdxCol).value = 1 Then
+                            If .Cells(IdxRow, 6).value = 1 Then
                                 bolEdit = True
                             Else
                                 bolEdit = False
