@@ -151,6 +151,7 @@ Partial Module MdSprChange
                     SprSetFocus(SprObj, IdxRow, 8, False)
                     '項目
                     sheet.cells(IdxRow, 6).CellType = cellType1
+                    sheet.cells(IdxRow, 7).CellType = cellType1
                     For i As Integer = 9 To 11
                         SprSetFocus(SprObj, IdxRow, i, True)
                         sheet.cells(IdxRow, i).CellType = cellType2
