@@ -281,7 +281,8 @@ Partial Module MdSprChange
                 Next 'i
 
                 ' Runs last, after all cell types for the row are set.
-                Call SprFormatSolidOpration(SprObj, IdxRow)
+                Dim OpMsg As String = SprFormatSolidOpration(SprObj, IdxRow)
+                If Not String.IsNullOrEmpty(OpMsg) Then Return OpMsg
             End With
 
             Return ""
