@@ -58,7 +58,7 @@ Partial Module MdSprChange
             ' Geometry entries of types 600 to 602 and 640 are accepted as points before the point
             ' count and point index are checked.
             If num.Geometry <> 0 Then
-                Select Case Gm(InIdx(iVal).Gm).iType
+                Select Case Gm(InIdx(Math.Abs(iVal)).Gm).iType
                     Case 600 To 602, 640
                         Return ""
                 End Select
@@ -92,7 +92,7 @@ Partial Module MdSprChange
         Try
             If num.Geometry <> 0 Then
                 ' Geometry types 610 to 618 and 641 count as curves.
-                Select Case Gm(InIdx(iVal).Gm).iType
+                Select Case Gm(InIdx(Math.Abs(iVal)).Gm).iType
                     Case 610 To 618, 641
                         Return ""
                 End Select
@@ -122,7 +122,7 @@ Partial Module MdSprChange
         Try
             If num.Geometry <> 0 Then
                 ' Geometry types 620 to 629 and 642 count as surfaces.
-                Select Case Gm(InIdx(iVal).Gm).iType
+                Select Case Gm(InIdx(Math.Abs(iVal)).Gm).iType
                     Case 620 To 629, 642
                         Return ""
                 End Select
@@ -152,7 +152,7 @@ Partial Module MdSprChange
         Try
             If num.Geometry <> 0 Then
                 ' Geometry types 630 to 634 and 643 count as solids.
-                Select Case Gm(InIdx(iVal).Gm).iType
+                Select Case Gm(InIdx(Math.Abs(iVal)).Gm).iType
                     Case 630 To 634, 643
                         Return ""
                 End Select
