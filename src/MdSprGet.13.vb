@@ -59,6 +59,7 @@ Partial Module MdSprGet
                         ' Every non-blank row gets the next layer number, starting at 1. It is the
                         ' index into Ly and the value recorded against the ID.
                         num.LayerId += 1 'レイヤNo
+                        Erase idList
 
                         For cc As Integer = 0 To .ColumnCount - 1
                             If .Cells(r, cc).Text.Length <> 0 Then
@@ -135,7 +136,7 @@ Partial Module MdSprGet
                                                 ' A negative value closes a range and must exceed
                                                 ' the value to its left. For example, 5 then -9 is
                                                 ' accepted, but 5 then -3 is rejected.
-                                                If Abs(id) <= idList(currentColCount - 1) Then
+                                                If Abs(id) <= Abs(idList(currentColCount - 1)) Then
                                                     SprTopLeftActive(SprObj, r, cc)
                                                     SprGetlayerId = .ColumnHeader.Cells(0, cc).Text & "には" & .ColumnHeader.Cells(0, cc - 1).Text & "より大きい値を入力して下さい。"
                                                     Exit Function
@@ -153,7 +154,7 @@ Partial Module MdSprGet
                                                 ' The range starts one past the previous entry. For
                                                 ' example, a previous 5 with -9 here checks IDs 6 to
                                                 ' 9, and a positive 7 alone checks only 7.
-                                                startNo = Abs(idList(currentColCount - 1) + 1)
+                                                startNo = Abs(idList(currentColCount - 1)) + 1
                                             End If
                                             endNo = Abs(id)
                                         End If
