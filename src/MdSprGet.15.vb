@@ -81,17 +81,17 @@ Partial Module MdSprGet
                                             SprGetLine = .ColumnHeader.Cells(0, Col).Text & Str(Row) & "には1以上を入力して下さい。"
                                             Exit Function
                                         End If
+                                        If intDat > 999999 Then
+                                            Call SprTopLeftActive(SprObj, Row, Col)
+                                            SprGetLine = "ラインIDが最大値を超えています。IDの最大値は" & 999999 & "です。"
+                                            Exit Function
+                                        End If
                                         ' InIdx is shared by all geometry kinds and holds 0 for an
                                         ' unused ID, so a line ID that matches any other geometry
                                         ' ID is rejected.
                                         If InIdx(intDat).Gm <> 0 Then
                                             Call SprTopLeftActive(SprObj, Row, Col)
                                             SprGetLine = "ラインIDが他のジオメトリIDと重複しています。" & "同じIDは使用しないで下さい。"
-                                            Exit Function
-                                        End If
-                                        If intDat > 999999 Then
-                                            Call SprTopLeftActive(SprObj, Row, Col)
-                                            SprGetLine = "ラインIDが最大値を超えています。IDの最大値は" & 999999 & "です。"
                                             Exit Function
                                         End If
                                         Gm(num.Geometry).id = intDat
@@ -164,6 +164,8 @@ Partial Module MdSprGet
                                         '※X座標1、Y座標1、Z座標1
                                         If Double.TryParse(.Cells(Row, Col).Text, dblDat) = False Then
                                             Call SprTopLeftActive(SprObj, Row, Col)
+                                            SprGetLine = .ColumnHeader.Cells(0, Col).Text & "には数値を入力して下さい。"
+                                            Exit Function
                                         End If
                                         Select Case .ColumnHeader.Cells(0, Col).Text
                                             Case "長さ/距離"
