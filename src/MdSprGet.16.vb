@@ -98,16 +98,16 @@ Partial Module MdSprGet
                                                 SprTopLeftActive(SprObj, CRow, Idx)
                                                 Return .ColumnHeader.Cells(0, Idx).Text & "には1以上を入力して下さい。"
                                             End If
+                                            If c > 999999 Then
+                                                SprTopLeftActive(SprObj, CRow, Idx)
+                                                Return "カーブIDが最大値を超えています。" & "IDの最大値は" & CStr(999999) & "です。"
+                                            End If
                                             ' InIdx(c).Gm is shared by all geometry, so a curve ID
                                             ' must differ from every geometry ID, not just other
                                             ' curves.
                                             If InIdx(c).Gm <> 0 Then
                                                 SprTopLeftActive(SprObj, CRow, Idx)
                                                 Return "カーブIDが他のジオメトリIDと重複しています。同じIDは使用しないで下さい。" & "1"
-                                            End If
-                                            If c > 999999 Then
-                                                SprTopLeftActive(SprObj, CRow, Idx)
-                                                Return "カーブIDが最大値を超えています。" & "IDの最大値は" & CStr(999999) & "です。"
                                             End If
                                             Gm(num.Geometry).id = c
                                             ' Registers the ID so a later row with the same ID
