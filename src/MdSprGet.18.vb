@@ -20,19 +20,18 @@ Partial Module MdSprGet
 			'直前の行のジオメトリ番号
 			Dim Och As Integer = 0
 			'種類ごとに直前に読み込んだジオメトリ番号
-			Static an1 As Integer = 0
-			' These are Static, so they keep their values between calls of this function as well
-			' as between rows. Zero means no earlier row of that kind, and a blank cell that needs
-			' one is then reported as missing.
-			Static Tojr As Integer = 0
-			Static jg1 As Integer = 0
-			Static ell1 As Integer = 0
-			Static ip1 As Integer = 0
-			Static an2 As Integer = 0
-			Static sp1 As Integer = 0
-			Static Tojs As Integer = 0
-			Static jg2 As Integer = 0
-			Static ell2 As Integer = 0
+			Dim an1 As Integer = 0
+			' These keep their values between rows of one read of the sheet. Zero means no earlier
+			' row of that kind, and a blank cell that needs one is then reported as missing.
+			Dim Tojr As Integer = 0
+			Dim jg1 As Integer = 0
+			Dim ell1 As Integer = 0
+			Dim ip1 As Integer = 0
+			Dim an2 As Integer = 0
+			Dim sp1 As Integer = 0
+			Dim Tojs As Integer = 0
+			Dim jg2 As Integer = 0
+			Dim ell2 As Integer = 0
 
 			'シートオブジェクトを設定
 			Dim Ls As Object = SprObj
@@ -112,16 +111,16 @@ Partial Module MdSprGet
 										SprGetSpline = s14.ColumnHeader.Cells(0, cCol).Text & "には１以上を入力して下さい。"
 										Exit Function
 									End If
+									If WdInt > 999999 Then
+										SprTopLeftActive(SprObj, cNo, cCol) '該当するセルをアクティブにする
+										SprGetSpline = "スプラインIDが最大値を超えています。IDの最大値は" & 999999 & "です。"
+										Exit Function
+									End If
 									' A nonzero InIdx(...).Gm means another geometry row already
 									' holds this ID.
 									If InIdx(WdInt).Gm <> 0 Then '既に存在するかチェック
 										SprTopLeftActive(SprObj, cNo, cCol) '該当するセルをアクティブにする
 										SprGetSpline = "スプラインIDが他のジオメトリIDと重複しています。同じIDは使用しないで下さい。1"
-										Exit Function
-									End If
-									If WdInt > 999999 Then
-										SprTopLeftActive(SprObj, cNo, cCol) '該当するセルをアクティブにする
-										SprGetSpline = "スプラインIDが最大値を超えています。IDの最大値は" & 999999 & "です。"
 										Exit Function
 									End If
 									Gm(num.Geometry).id = WdInt
@@ -259,6 +258,10 @@ Partial Module MdSprGet
 												Case 62, 72
 													'NOTE：円弧の作図位置（0:円弧 1:扇形 2:弦）をチェックする
 													fMsg = CellCheckEllLoc(SprObj, cNo, cCol, WdInt)
+													If fMsg.Length <> 0 Then
+														SprGetSpline = fMsg
+														Exit Function
+													End If
 													Gm(num.Geometry).DradL = WdInt
 												Case 66, 76
 													Gm(num.Geometry).Fact = WdDbl
@@ -641,11 +644,6 @@ Partial Module MdSprGet
 													End If
 												End If
 											End If
-											If Gm(ip1).sPox.Length < jg_nCnt Then
-												SprTopLeftActive(SprObj, cNo, cCol) '該当するセルをアクティブにする
-												SprGetSpline = s14.ColumnHeader.Cells(1, cCol).Text & "は必ず入力して下さい。" & ip1.ToString & "行目より座標値数が多くなっています。"
-												Exit Function
-											End If
 											If ip1 = 0 Then
 												SprTopLeftActive(SprObj, cNo, cCol) '該当するセルをアクティブにする
 												SprGetSpline = s14.ColumnHeader.Cells(1, cCol).Text & "は必ず入力して下さい。"
@@ -655,6 +653,11 @@ Partial Module MdSprGet
 											' index from the last 70/71 row (ip1), with the index
 											' taken from the header as above.
 											jg_nCnt = CInt(Right(s14.ColumnHeader.Cells(1, cCol).Text, 1)) - 1
+											If Gm(ip1).sPox.Length <= jg_nCnt Then
+												SprTopLeftActive(SprObj, cNo, cCol) '該当するセルをアクティブにする
+												SprGetSpline = s14.ColumnHeader.Cells(1, cCol).Text & "は必ず入力して下さい。" & ip1.ToString & "行目より座標値数が多くなっています。"
+												Exit Function
+											End If
 											Select Case Left(s14.ColumnHeader.Cells(1, cCol).Text, 1)
 												Case "X"
 													ReDim Preserve jg_nSpoX(jg_nCnt)
