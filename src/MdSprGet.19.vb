@@ -130,15 +130,6 @@ Partial Module MdSprGet
 
                                 End If
 
-                                ' 重複ﾁｪｯｸ
-                                If InIdx(e_id).Gm <> 0 Then
-                                    ' 基準位置
-                                    Call SprTopLeftActive(SprObj, row, col)
-                                    SprGetEditCurve = "カーブ編集IDが他のジオメトリIDと重複しています。同じIDは使用しないで下さい。1"
-                                    ' EXCELのエラーメッセージと合わせる
-                                    Exit Function
-                                End If
-
                                 ' 最大値ﾁｪｯｸ
                                 If e_id > 999999 Then
                                     ' 基準位置
@@ -149,6 +140,15 @@ Partial Module MdSprGet
 
                                     Exit Function
 
+                                End If
+
+                                ' 重複ﾁｪｯｸ
+                                If InIdx(e_id).Gm <> 0 Then
+                                    ' 基準位置
+                                    Call SprTopLeftActive(SprObj, row, col)
+                                    SprGetEditCurve = "カーブ編集IDが他のジオメトリIDと重複しています。同じIDは使用しないで下さい。1"
+                                    ' EXCELのエラーメッセージと合わせる
+                                    Exit Function
                                 End If
 
                                 Gm(num.Geometry).id = e_id
@@ -407,13 +407,12 @@ P1:
 
                             Case "トリム"
                                 If GmTrim = 0 Then
-                                    If Sht.ColumnHeader.Cells(0, col).Text = "" Then
-                                        Call SprTopLeftActive(SprObj, row, col)
-                                        SprGetEditCurve = Sht.ColumnHeader.Cells(0, col).Text & "を選択してください。"
-                                        Exit Function
-                                    End If
+                                    Call SprTopLeftActive(SprObj, row, col)
+                                    SprGetEditCurve = Sht.ColumnHeader.Cells(0, col).Text & "を選択してください。"
+                                    Exit Function
+                                Else
+                                    Gm(num.Geometry).iTrim = Gm(GmTrim).iTrim
                                 End If
-                                Gm(num.Geometry).iTrim = Gm(GmTrim).iTrim
 
                             Case "分割数"
                                 ' Before any 143–145/153–155 row GmDv is still 0, so this and the
