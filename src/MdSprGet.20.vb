@@ -133,6 +133,11 @@ Partial Module MdSprGet
                                                 ErrStr = .ColumnHeader.Cells(0, Max).Text & "には1以上を入力して下さい。"
                                                 Return ErrStr
                                             End If
+                                            If id > 999999 Then
+                                                SprTopLeftActive(SprObj, i, Max)
+                                                ErrStr = "サーフェイスIDが最大値を超えています。IDの最大値は" & 999999 & "です。"
+                                                Return ErrStr
+                                            End If
                                             ' InIdx maps a geometry ID to its record index, so
                                             ' this also catches IDs from earlier rows and from
                                             ' geometry already loaded.
@@ -140,11 +145,6 @@ Partial Module MdSprGet
                                                 '重複
                                                 SprTopLeftActive(SprObj, i, Max)
                                                 ErrStr = "サーフェイスIDが他のジオメトリIDと重複しています。同じIDは使用しないで下さい。1"
-                                                Return ErrStr
-                                            End If
-                                            If id > 999999 Then
-                                                SprTopLeftActive(SprObj, i, Max)
-                                                ErrStr = "サーフェイスIDが最大値を超えています。IDの最大値は" & 999999 & "です。"
                                                 Return ErrStr
                                             End If
 
@@ -479,15 +479,15 @@ Partial Module MdSprGet
                                             Case "－" & vbLf & "高さ" & vbLf & "上面半径"
                                                 Select Case Gm(num.Geometry).iType
                                                     Case 105
-                                                    ' For type 104, a blank in this column also copies
-                                                    ' Ang from the last type-104 record, just as the
-                                                    ' column before does.
+                                                    ' For type 104, a blank in this column copies Ang
+                                                    ' from the last type-104 record when this row has
+                                                    ' no angle of its own yet.
                                                     Case 104
                                                         If ID2 = 0 Then
                                                             SprTopLeftActive(SprObj, i, Max)
                                                             ErrStr = "最初の" & .ColumnHeader.Cells(0, Max).Text & "は必ず入力して下さい。"
                                                             Return ErrStr
-                                                        Else
+                                                        ElseIf Gm(num.Geometry).Ang = 0 Then
                                                             Gm(num.Geometry).Ang = Gm(ID2).Ang
                                                         End If
                                                     Case 106, 126
