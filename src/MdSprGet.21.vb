@@ -100,11 +100,16 @@ Partial Module MdSprGet
                                                 SprGetEditSurface = ACSheet.ColumnHeader.Cells(0, c).Text & "には整数を入力して下さい。"
                                                 Exit Function
                                             End If
-                                            ' The checks run in order: integer, positive, unused,
-                                            ' then at most 999999. The first failure is reported.
+                                            ' The checks run in order: integer, positive, at most
+                                            ' 999999, then unused. The first failure is reported.
                                             If id <= 0 Then
                                                 Call SprTopLeftActive(SprObj, r, c) 'セルアクティブ、画面位置の制御
                                                 SprGetEditSurface = ACSheet.ColumnHeader.Cells(0, c).Text & "には1以上を入力して下さい。"
+                                                Exit Function
+                                            End If
+                                            If id > 999999 Then
+                                                Call SprTopLeftActive(SprObj, r, c) 'セルアクティブ、画面位置の制御
+                                                SprGetEditSurface = "IDが最大値を超えています。IDの最大値は" & CStr(999999) & "です。"
                                                 Exit Function
                                             End If
                                             ' InIdx maps an ID to its Gm index, and 0 means the ID
@@ -114,11 +119,6 @@ Partial Module MdSprGet
                                             If InIdx(id).Gm <> 0 Then
                                                 Call SprTopLeftActive(SprObj, r, c) 'セルアクティブ、画面位置の制御
                                                 SprGetEditSurface = "IDが他のジオメトリIDと重複しています。同じIDは使用しないで下さい。1"
-                                                Exit Function
-                                            End If
-                                            If id > 999999 Then
-                                                Call SprTopLeftActive(SprObj, r, c) 'セルアクティブ、画面位置の制御
-                                                SprGetEditSurface = "IDが最大値を超えています。IDの最大値は" & CStr(999999) & "です。"
                                                 Exit Function
                                             End If
                                             Gm(num.Geometry).id = id
@@ -336,7 +336,7 @@ Partial Module MdSprGet
                                                         SprGetEditSurface = ACSheet.ColumnHeader.Cells(0, c).Text & "は必ず入力して下さい。"
                                                         Exit Function
                                                     End If
-                                                    Gm(num.Geometry).p1 = Gm(idr).p1
+                                                    Gm(num.Geometry).p1 = Gm(prev_srdv).p1
 
                                                 Case "分割"
                                                     If prev_ssdv = 0 Then
@@ -344,7 +344,7 @@ Partial Module MdSprGet
                                                         SprGetEditSurface = ACSheet.ColumnHeader.Cells(0, c).Text & "は必ず入力して下さい。"
                                                         Exit Function
                                                     End If
-                                                    Gm(num.Geometry).DradL = Gm(idr).DradL
+                                                    Gm(num.Geometry).DradL = Gm(prev_ssdv).DradL
 
                                                 Case "削除1"
                                                     Select Case Gm(num.Geometry).iType
