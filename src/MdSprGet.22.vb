@@ -123,7 +123,7 @@ Partial Module MdSprGet
                                                 End If
                                             End If
 
-                                            If ai_Point <= 0 Then
+                                            If Not (Key2 = "深さ/角度P1/X" AndAlso gm(num.Geometry).iDepthMode = 0) AndAlso ai_Point <= 0 Then
                                                 MdSprChange.SprTopLeftActive(SprObj, i, j)
                                                 Return "ポイントIDには1以上を入力して下さい。"
                                             End If
@@ -156,12 +156,12 @@ Partial Module MdSprGet
                                             ElseIf ai_Point <= 0 Then
                                                 MdSprChange.SprTopLeftActive(SprObj, i, j)
                                                 Return Key1 & "には1以上を入力して下さい。"
-                                            ElseIf inidx(ai_Point).Gm Then
-                                                MdSprChange.SprTopLeftActive(SprObj, i, j)
-                                                Return "ソリッドIDが他のジオメトリIDと重複しています。同じIDは使用しないで下さい。"
                                             ElseIf ai_Point > 999999 Then
                                                 MdSprChange.SprTopLeftActive(SprObj, i, j)
                                                 Return "ソリッドIDが最大値を超えています。IDの最大値は" & 999999 & "です。"
+                                            ElseIf inidx(ai_Point).Gm Then
+                                                MdSprChange.SprTopLeftActive(SprObj, i, j)
+                                                Return "ソリッドIDが他のジオメトリIDと重複しています。同じIDは使用しないで下さい。"
                                             Else
                                                 gm(num.Geometry).id = ai_Point
                                                 ' Registering the ID here is what lets later rows
@@ -373,7 +373,7 @@ Partial Module MdSprGet
                                             Return "0.0より大きい値を入力してください。"
                                         End If
                                     Case 3
-                                        If D1(2) < 0 Then
+                                        If D1(1) < 0 Then
                                             Return "0.0より以上の値を入力してください。"
                                         End If
                                 End Select
