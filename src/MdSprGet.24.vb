@@ -24,13 +24,13 @@ Partial Module MdSprGet
         Dim Std As String
         Dim nid As Integer
         Dim lid() As Integer
-        ' Static, so these four record indices keep their values between calls and nothing here
-        ' resets them. A blank inheritable cell in the first row of a later call can therefore
-        ' copy from a record set during an earlier call.
-        Static Prev_flag As Integer
-        Static Rota_flag As Integer
-        Static Dir_flag As Integer
-        Static Curv_flag As Integer
+        ' Declared with Dim, so these four record indices start at zero on every call. A blank
+        ' inheritable cell in the first row of a call therefore has no source record and is
+        ' reported as required.
+        Dim Prev_flag As Integer
+        Dim Rota_flag As Integer
+        Dim Dir_flag As Integer
+        Dim Curv_flag As Integer
 
         Try
             ' ｢ソリッド分割｣シートをアクティブにする
@@ -104,14 +104,14 @@ Partial Module MdSprGet
                                                     ' entry is then set to this record's index, so later
                                                     ' rows with the same ID are rejected. Because zero
                                                     ' means free, record indices start at 1.
-                                                    If InIdx(id).Gm <> 0 Then
+                                                    If id > 999999 Then
                                                         SprTopLeftActive(SprObj, i, j)
-                                                        SprGetSliceSolid = "IDが他のジオメトリIDと重複しています。同じIDは使用しないで下さい。"
+                                                        SprGetSliceSolid = "IDが最大値を超えています。IDの最大値は" & CStr(999999) & "です。"
                                                         Exit Function
                                                     Else
-                                                        If id > 999999 Then
+                                                        If InIdx(id).Gm <> 0 Then
                                                             SprTopLeftActive(SprObj, i, j)
-                                                            SprGetSliceSolid = "IDが最大値を超えています。IDの最大値は" & CStr(999999) & "です。"
+                                                            SprGetSliceSolid = "IDが他のジオメトリIDと重複しています。同じIDは使用しないで下さい。"
                                                             Exit Function
                                                         Else
                                                             Gm(num.Geometry).id = id  'IDのセット
@@ -313,12 +313,12 @@ Partial Module MdSprGet
                                             Gm(num.Geometry).iRota = Gm(Rota_flag).iRota
                                         End If
                                     Else
-                                        If (.ColumnHeader.Cells(0, j).Text & Space(2)).substring(0, 2) = "ID" Then
+                                        If .ColumnHeader.Cells(0, j).Text <> "ID" AndAlso (.ColumnHeader.Cells(0, j).Text & Space(2)).substring(0, 2) = "ID" Then
                                             ' A blank column whose header starts with "ID" ends
                                             ' the column scan for this row without an error, so
                                             ' every column to its right is left unread. The plain
-                                            ' "ID" header also matches, so a blank main ID cell
-                                            ' ends the scan too.
+                                            ' "ID" header is excluded, so a blank main ID cell
+                                            ' is reported as missing.
                                             Exit For
                                         Else
                                             SprTopLeftActive(SprObj, i, j)
