@@ -120,18 +120,18 @@ Partial Module MdSprGet
                                             SprGetCurveMesh = sBuf & "には1以上を入力して下さい。"
                                             Exit Function
                                         End If
+                                        If idBuf > 999999 Then
+                                            SprTopLeftActive(SprObj, row, col)
+                                            SprGetCurveMesh = "IDが最大値を超えています。" & _
+                                                "IDの最大値は" & 999999 & "です。"
+                                            Exit Function
+                                        End If
                                         ' A nonzero InIdx entry means an earlier row already holds
                                         ' this ID.
                                         If InIdx(idBuf).Cum <> 0 Then
                                             SprTopLeftActive(SprObj, row, col)
                                             SprGetCurveMesh = "IDが他のカーブメッシュIDと重複しています。" & _
                                                 "同じIDは使用しないで下さい。"
-                                            Exit Function
-                                        End If
-                                        If idBuf > 999999 Then
-                                            SprTopLeftActive(SprObj, row, col)
-                                            SprGetCurveMesh = "IDが最大値を超えています。" & _
-                                                "IDの最大値は" & 999999 & "です。"
                                             Exit Function
                                         End If
                                         Cum(num.CurveMesh).id = idBuf
@@ -160,7 +160,7 @@ Partial Module MdSprGet
 
                                     Case "IDの増分"
                                         'IDの増分
-                                        If idBuf < 0 Then
+                                        If idBuf < 1 Then
                                             SprTopLeftActive(SprObj, row, col)
                                             SprGetCurveMesh = sBuf & "には1以上を入力して下さい。"
                                             Exit Function
