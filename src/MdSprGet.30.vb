@@ -99,17 +99,17 @@ Partial Module MdSprGet
                                                 ans = chkstr & "には1以上を入力して下さい。"
                                                 GoTo Exit_SprGetSolidMeshSize
                                             End If
+                                            ' Accepted IDs run from 1 to 999999.
+                                            If rtn > 999999 Then
+                                                Call SprTopLeftActive(SprObj, i, j)
+                                                ans = "IDが最大値を超えています。IDの最大値は" & 999999 & "です。"
+                                                GoTo Exit_SprGetSolidMeshSize
+                                            End If
                                             ' A nonzero entry means an earlier row has already
                                             ' taken this ID.
                                             If InIdx(rtn).Som <> 0 Then
                                                 Call SprTopLeftActive(SprObj, i, j)
                                                 ans = "IDが他のソリッドメッシサイズIDと重複しています。同じIDは使用しないで下さい。"
-                                                GoTo Exit_SprGetSolidMeshSize
-                                            End If
-                                            ' Accepted IDs run from 1 to 999999.
-                                            If rtn > 999999 Then
-                                                Call SprTopLeftActive(SprObj, i, j)
-                                                ans = "IDが最大値を超えています。IDの最大値は" & 999999 & "です。"
                                                 GoTo Exit_SprGetSolidMeshSize
                                             End If
                                             Som(num.SolidMeshSize).id = rtn
@@ -251,10 +251,20 @@ Partial Module MdSprGet
                                             ' is nonzero, matching the rule that ignores them when
                                             ' idf is 0.
                                             If Not Som(num.SolidMeshSize).idf = 0 Then
+                                                If Som(htab).idl < Som(num.SolidMeshSize).idf Then
+                                                    Call SprTopLeftActive(SprObj, i, j)
+                                                    ans = chkstr & "には" & Som(num.SolidMeshSize).idf & "以上を入力して下さい。"
+                                                    GoTo Exit_SprGetSolidMeshSize
+                                                End If
                                                 Som(num.SolidMeshSize).idl = Som(htab).idl
                                             End If
                                         Case "IDの増分"
                                             If Not Som(num.SolidMeshSize).idf = 0 Then
+                                                If Som(htab).inc < 1 Then
+                                                    Call SprTopLeftActive(SprObj, i, j)
+                                                    ans = chkstr & "には1以上を入力して下さい。"
+                                                    GoTo Exit_SprGetSolidMeshSize
+                                                End If
                                                 Som(num.SolidMeshSize).inc = Som(htab).inc
                                             End If
                                         Case "要素タイプ"
