@@ -94,13 +94,13 @@ Partial Module MdSprGet
                                                     SprTopLeftActive(SprObj, row, col)
                                                     SprGetSolidAutoMesh = name & "には1以上を入力して下さい。"
                                                     Exit Function
-                                                ElseIf InIdx(idx).Sop <> 0 Then
-                                                    SprTopLeftActive(SprObj, row, col)
-                                                    SprGetSolidAutoMesh = "IDが他のソリッドオートメッシュIDと重複しています。同じIDは使用しないで下さい。"
-                                                    Exit Function
                                                 ElseIf idx > 999999 Then
                                                     SprTopLeftActive(SprObj, row, col)
                                                     SprGetSolidAutoMesh = "IDが最大値を超えています。IDの最大値は" & 999999 & "です。"
+                                                    Exit Function
+                                                ElseIf InIdx(idx).Sop <> 0 Then
+                                                    SprTopLeftActive(SprObj, row, col)
+                                                    SprGetSolidAutoMesh = "IDが他のソリッドオートメッシュIDと重複しています。同じIDは使用しないで下さい。"
                                                     Exit Function
                                                 End If
                                                 Sop(num.SolidAutoMesh).id = idx
