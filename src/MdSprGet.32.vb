@@ -53,7 +53,7 @@ Partial Module MdSprGet
 
                     If num.Mass = 0 Then
                         For C = 0 To .ColumnCount - 1
-                            If C < 3 And C > 5 Then
+                            If C < 3 Then
                                 If .Cells(R, C).Text.Length = 0 Then
 
                                     ' アクティブ位置を設定
@@ -261,8 +261,8 @@ Partial Module MdSprGet
                                 ' ポイントID
                                 Case "ポイントID"
                                     ' The previous point ID is copied only when the row's type is
-                                    ' 0.
-                                    If Ms(num.Mass).iType = 0 Then Ms(num.Mass).p = Ms(num.Mass - 1).p
+                                    ' 2.
+                                    If Ms(num.Mass).iType = 2 Then Ms(num.Mass).p = Ms(num.Mass - 1).p
 
                                 ' 節点
                                 Case "X座標"
