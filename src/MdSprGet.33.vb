@@ -53,7 +53,7 @@ Partial Module MdSprGet
                     ' when nothing above can fill blanks. Columns 0–2 are therefore required, and
                     ' columns 3–4 as well for ELAS or RBE3 rows.
                     If num.Rigid = 0 Then
-                        If .Cells(row, 0).text.substring(0, 4) = "ELAS" Or .Cells(row, 0).text.substring(0, 4) = "RBE3" Then
+                        If (.Cells(row, 0).text & Space(4)).substring(0, 4) = "ELAS" Or (.Cells(row, 0).text & Space(4)).substring(0, 4) = "RBE3" Then
                             For col = 3 To 4
                                 If .Cells(row, col).Text.Length = 0 Then
                                     SprTopLeftActive(SprObj, row, col)
