@@ -58,35 +58,31 @@ Partial Module MdSprGet
                             Next k
                         End If
 
-                        ' Only row index 5 is checked here. When no earlier record has set ID
-                        ' slot 0 and the type is 2 to 4, columns 5 and 6 must be filled.
-                        If (i = 5) Then
-                            If (CpMpc(i - 5) = 0) Then
-                                If (.Cells(i, 0).value >= 2) Then
-                                    If (.Cells(i, 0).value <= 4) Then
-                                        For k As Integer = 5 To 6
-                                            If .Cells(i, k).Text.Length = 0 Then
-                                                SprTopLeftActive(SprObj, i, k)
-                                                Return "最初の行の" & .ColumnHeader.Cells(1, k).Text & "は必ず入力して下さい。"
-                                            End If
-                                        Next
-                                    End If
-                                End If
-                            End If
-                        End If
-                        ' The group index is (i - 7) \ 3, so rows 7 to 9 use group 0 and row
-                        ' 10 uses group 1. A type 1 row with no earlier source for its group
-                        ' must fill columns 7 to 12.
-                        If (i >= 7) Then
-                            If (CpComp(Int((i - 7) / 3)) = 0) Then
-                                If (.Cells(i, 0).value = 1) Then
-                                    For k As Integer = 7 To 12
-                                        If .Cells(i, k).Text.Length = 0 Then
+                        ' When the type is 2 to 4, each of columns 5 and 6 whose ID slot no
+                        ' earlier record has set must be filled.
+                        If (CpMpc(0) = 0 OrElse CpMpc(1) = 0) Then
+                            If (.Cells(i, 0).value >= 2) Then
+                                If (.Cells(i, 0).value <= 4) Then
+                                    For k As Integer = 5 To 6
+                                        If CpMpc(k - 5) = 0 AndAlso .Cells(i, k).Text.Length = 0 Then
                                             SprTopLeftActive(SprObj, i, k)
                                             Return "最初の行の" & .ColumnHeader.Cells(1, k).Text & "は必ず入力して下さい。"
                                         End If
                                     Next
                                 End If
+                            End If
+                        End If
+                        ' The group index is (k - 7) \ 3, so columns 7 to 9 use group 0 and
+                        ' columns 10 to 12 use group 1. A type 1 row must fill the columns of
+                        ' each group that has no earlier source.
+                        If (CpComp(0) = 0 OrElse CpComp(1) = 0) Then
+                            If (.Cells(i, 0).value = 1) Then
+                                For k As Integer = 7 To 12
+                                    If CpComp((k - 7) \ 3) = 0 AndAlso .Cells(i, k).Text.Length = 0 Then
+                                        SprTopLeftActive(SprObj, i, k)
+                                        Return "最初の行の" & .ColumnHeader.Cells(1, k).Text & "は必ず入力して下さい。"
+                                    End If
+                                Next
                             End If
                         End If
 
