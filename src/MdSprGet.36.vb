@@ -217,7 +217,6 @@ Partial Module MdSprGet
                                                 Case "Z座標"
                                                     Zdata(nDataCnt) = Ldata
                                                     nDataCnt = nDataCnt + 1
-                                                    nYouso = num.Boundary
                                             End Select
                                         ElseIf Bc(num.Boundary).iType >= 2 AndAlso Bc(num.Boundary).iType <= 4 Then
                                             If Not Integer.TryParse(.Cells(i, j).Text, Idata) Then
@@ -260,9 +259,9 @@ Partial Module MdSprGet
                                     Select Case .ColumnHeader.Cells(0, j).Text
                                         Case "TYPE"
                                             ' The axis letter is inherited only when the inherited
-                                            ' code is 0.
+                                            ' code is an axis code, -1 or below.
                                             Bc(num.Boundary).iType = Bc(num.Boundary - 1).iType
-                                            If Bc(num.Boundary).iType = 0 Then
+                                            If Bc(num.Boundary).iType <= -1 Then
                                                 Bc(num.Boundary).axis = Bc(num.Boundary - 1).axis
                                             End If
                                         ' ID is never inherited, because each row needs its own
@@ -294,7 +293,7 @@ Partial Module MdSprGet
                                                             End If
 
                                                         End If
-                                                        If (nDataCnt < Bc(nYouso).x.Length - 1) Then
+                                                        If (nDataCnt > Bc(nYouso).x.Length - 1) Then
                                                             SprTopLeftActive(SprObj, i, j)
                                                             SprGetBoundary = "前の行がブランクの場合は必ず入力して下さい。"
                                                             Exit Function
@@ -310,7 +309,6 @@ Partial Module MdSprGet
                                                     Case "Z座標"
                                                         Zdata(nDataCnt) = Bc(nYouso).z(nDataCnt)
                                                         nDataCnt = nDataCnt + 1
-                                                        nYouso = num.Boundary
                                                 End Select
                                             Else
                                                 ' For the other types, the first blank cell ends the
@@ -330,6 +328,7 @@ Partial Module MdSprGet
                             Bc(num.Boundary).x = Xdata
                             Bc(num.Boundary).y = Ydata
                             Bc(num.Boundary).z = Zdata
+                            nYouso = num.Boundary
 
                         ElseIf Bc(num.Boundary).iType >= 2 AndAlso Bc(num.Boundary).iType <= 4 Then
                             ' Point, curve and surface rows need at least one id. The cursor goes
