@@ -118,9 +118,13 @@ Partial Module MdSprGet
                                                 InIdx(ii).Ba = num.Bar
                                             Case "MID"
                                                 ' The MID must match a material ID. A match exits
-                                                ' early, and reaching the last material without one
-                                                ' is an error. When num.Material is 0 the loop body
-                                                ' never runs and the MID is accepted as it is.
+                                                ' early, and reaching the last material without one,
+                                                ' or having no material at all, is an error.
+                                                If num.Material = 0 Then
+                                                    SprTopLeftActive(SprObj, Row, Col)
+                                                    SprGetPBar = "梁プロパティのMIDが｢マテリアル｣シートに入力されていません。"
+                                                    Exit Function
+                                                End If
                                                 For ik = 1 To num.Material
                                                     If ii = Ma(ik).id Then
                                                         Exit For
@@ -136,6 +140,11 @@ Partial Module MdSprGet
                                         Ba(num.Bar).Title = .Cells(Row, Col).Text.trim
                                     Case "TYPE"
                                         Ba(num.Bar).Type = .Cells(Row, Col).Text.trim
+                                        If Ba(num.Bar).Type.Length = 0 Then
+                                            SprTopLeftActive(SprObj, Row, Col)
+                                            SprGetPBar = .ColumnHeader.Cells(0, Col).Text & "は必ず入力して下さい。"
+                                            Exit Function
+                                        End If
                                         If Ba(num.Bar).Type.Substring(0, 1) = "J" Or Ba(num.Bar).Type.Substring(0, 1) = "U" Then
                                             ' A type starting with J or U hands its values to
                                             ' SetBarValue and skips the rest of the row. i stays
@@ -279,8 +288,12 @@ Partial Module MdSprGet
                                         ' value.
                                         Ba(num.Bar).mid = Ba(num.Bar - 1).mid
                                     End If
+                                ElseIf .ColumnHeader.Cells(0, Col).Text = "TYPE" Then
+                                    SprTopLeftActive(SprObj, Row, Col)
+                                    SprGetPBar = .ColumnHeader.Cells(0, Col).Text & "は必ず入力して下さい。"
+                                    Exit Function
                                 Else
-                                    Select Case Ba(num.Bar).Type.Substring(0, 1)
+                                    Select Case VB.Left(Ba(num.Bar).Type, 1)
                                         Case "J", "U"
 
                                         Case Else
