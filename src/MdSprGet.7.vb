@@ -109,8 +109,12 @@ Partial Module MdSprGet
                                             InIdx(iPid).So = num.Solid
                                         Case "MID"
                                             ' Scans materials 1 to num.Material; the error is
-                                            ' returned only when the last material is reached
-                                            ' without a match.
+                                            ' returned when no material is registered or the last
+                                            ' material is reached without a match.
+                                            If num.Material = 0 Then
+                                                Call SprTopLeftActive(SprObj, i, x)
+                                                Return ("ソリッドプロパティのMIDが｢マテリアル｣シートに入力されていません。")
+                                            End If
                                             For j = 1 To num.Material
                                                 If iPid = Ma(j).id Then Exit For
                                                 If j = num.Material Then
