@@ -37,6 +37,7 @@ Partial Module MdSprGet
                     Dim tnum As Integer = 0
                     Dim fnum As Integer = 0
                     Dim ffnum As Integer = 0
+                    Erase varNodeX, varNodeY, varNodeZ
                     For ii As Integer = 0 To .ColumnCount - 1
                         ' Only focusable cells decide whether a row is blank. Text in other cells
                         ' is ignored for this check.
@@ -171,7 +172,7 @@ Partial Module MdSprGet
                                             Call SprTopLeftActive(SprObj, row, ii)
                                             SprGetLocalId = .ColumnHeader.Cells(0, ii).Text & "には1以上を入力して下さい。"
                                             Exit Function
-                                        ElseIf stSt < 0 AndAlso Math.Abs(stSt) <= varNodeMesh(ii - 6) Then
+                                        ElseIf stSt < 0 AndAlso Math.Abs(stSt) <= Math.Abs(varNodeMesh(pnum - 1)) Then
                                             Call SprTopLeftActive(SprObj, row, ii)
                                             SprGetLocalId = .ColumnHeader.Cells(0, ii).Text & "には" & .ColumnHeader.Cells(0, ii - 1).Text & "より大きい値を入力して下さい。"
                                             Exit Function
@@ -186,7 +187,7 @@ Partial Module MdSprGet
                                             endSt = endPo
                                         Else
                                             If pnum <> 0 Then
-                                                endPo = Math.Abs(varNodeMesh(pnum - 1) + 1)
+                                                endPo = Math.Abs(varNodeMesh(pnum - 1)) + 1
                                             Else
                                                 endPo = Math.Abs(varNodeMesh(pnum))
                                             End If
@@ -323,8 +324,8 @@ Partial Module MdSprGet
                                 Select Case .ColumnHeader.Cells(0, ii).Text
                                     Case "TYPE"
                                         MdMain.Ln(MdMain.num.LocalId).iType = MdMain.Ln(MdMain.num.LocalId - 1).iType
-                                        ' The axis is inherited only when the inherited type is 0.
-                                        If MdMain.Ln(MdMain.num.LocalId).iType = 0 Then
+                                        ' The axis is inherited only when the inherited type is negative.
+                                        If MdMain.Ln(MdMain.num.LocalId).iType < 0 Then
                                             MdMain.Ln(MdMain.num.LocalId).axis = MdMain.Ln(MdMain.num.LocalId - 1).axis
                                         End If
                                     Case "ID"
