@@ -190,8 +190,8 @@ Partial Module MdSprGet
             For i As Integer = 1 To num.Boundary
                 If Main.Sid = Bc(i).sid Then Exit For
                 If i = num.Boundary Then
-                    ' Row 7 is selected on whichever sheet is active at this point; this path does
-                    ' not switch sheets.
+                    ' The analysis set sheet is made active before row 7 is selected.
+                    SprObj.ActiveSheetIndex = MdSprInit.GetSheetIndex(SprObj, "解析セット")
                     SprObj.ActiveSheet.SetActiveCell(7, 0)
                     Return "拘束(SID)が｢拘束条件｣シートに入力れていません。"
                 End If
@@ -205,6 +205,7 @@ Partial Module MdSprGet
                 For i As Integer = 1 To num.Mpc
                     If Main.Mid = Mp(i).mid Then Exit For
                     If i = num.Mpc Then
+                        SprObj.ActiveSheetIndex = MdSprInit.GetSheetIndex(SprObj, "解析セット")
                         SprObj.ActiveSheet.SetActiveCell(8, 0)
                         ' The message starts with the row header text of row 8 on the active
                         ' sheet. Changing that header changes the message.
