@@ -81,12 +81,12 @@ Partial Module MdSprInit
                 ' Every column gets the integer type first; the columns set after this override
                 ' it.
                 .Columns(-1).CellType = NumerT
-                For i = 3 To 5
+                For i = 3 To .ColumnCount - 5
                     .Columns(i).CellType = GenerT
                 Next
 
-                ' Only the last three columns (Y axis X/Y/Z) take decimals; the division-count
-                ' column before them stays an integer.
+                ' Of the trailing columns, only the last three (Y axis X/Y/Z) take decimals; the
+                ' division-count column before them stays an integer.
                 .Columns(.ColumnCount - 3).CellType = GenerT
                 .Columns(.ColumnCount - 2).CellType = GenerT
                 .Columns(.ColumnCount - 1).CellType = GenerT
