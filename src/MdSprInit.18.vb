@@ -110,7 +110,7 @@ Partial Module MdSprInit
 
                         Dim typString() As String
 
-                        typString = {"POCU", "POCUNE", "POCUCE", "POCUX1", "POCUX2", "POCUY1", "POCUY2", "POCUZ1", "POSUZ2", "POSU", "POSO", "CUN", "CUP", "CUCN", "CUCP", "CUNE", "CUSUN", "CUSUP", "CUSON", "CUSOP", "SUN", "SUP", "SUNE", "SUCU", "SUSUN", "SUSUP", "SUSUC", "SUSON", "SUSOP", "SUSOC", "SON", "SOP", "SONE", "SOCU", "SOSU", "SAPO", "SACU", "SASU", "SASO"}
+                        typString = {"POCU", "POCUNE", "POCUCE", "POCUX1", "POCUX2", "POCUY1", "POCUY2", "POCUZ1", "POCUZ2", "POSU", "POSO", "CUN", "CUP", "CUCN", "CUCP", "CUNE", "CUSUN", "CUSUP", "CUSON", "CUSOP", "SUN", "SUP", "SUNE", "SUCU", "SUSUN", "SUSUP", "SUSUC", "SUSON", "SUSOP", "SUSOC", "SON", "SOP", "SONE", "SOCU", "SOSU", "SAPO", "SACU", "SASU", "SASO"}
 
                         .Items = typString
 
