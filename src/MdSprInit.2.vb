@@ -60,7 +60,7 @@ Partial Module MdSprInit
 					For i = 0 To rowHTxt.Length - 1
 						.RowHeader.Cells(i, 0).Text = rowHTxt(i)
 						.RowHeader.Cells(i, 1).Text = rowHTxt2(i)
-						If i <= 12 Then
+						If i <= 11 Then
 							.AddRowHeaderSpanCell(i, 0, 1, 2)
 						End If
 					Next
