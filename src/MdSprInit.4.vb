@@ -57,7 +57,7 @@ Partial Module MdSprInit
                     ' This width applies to every column, and the widths set on columns 2 and 5
                     ' afterwards override it.
                     .Columns(-1).Width = 60
-                    .Columns(1).CellType = txtType
+                    .Columns(2).CellType = txtType
 
                     .Columns(2).Width = 190
                     '要素タイプ
