@@ -137,7 +137,7 @@ Partial Module MdSprInit
                 .Cells(2, 2).CanFocus = False
                 .Cells(2, 2).BackColor = Btn.ButtonColor
 
-                .AddSpanCell(11, 1, 6, 1)
+                .AddSpanCell(11, 1, 5, 1)
                 For i As Integer = 11 To 15
                     .Cells(i, 1).HorizontalAlignment = FarPoint.Win.Spread.CellHorizontalAlignment.Left
                     .Cells(i, 1).CanFocus = False
