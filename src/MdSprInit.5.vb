@@ -103,7 +103,7 @@ Partial Module MdSprInit
                     .Columns(4).Width = 130
                     .Columns(4).HorizontalAlignment = CellHorizontalAlignment.Left
 
-                    For ii As Integer = 4 To 19
+                    For ii As Integer = 4 To .ColumnCount - 1
                         .Columns(ii).CellType = wCellText
                     Next
 
