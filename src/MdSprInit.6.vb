@@ -59,7 +59,7 @@ Partial Module MdSprInit
 
                 .Columns(1).CellType = cellclsNum
                 .Columns(-1).Width = 60
-                .Columns(1).CellType = celclsTxt
+                .Columns(2).CellType = celclsTxt
                 .Columns(2).Width = 190
                 .Columns(4).Width = 85
 
