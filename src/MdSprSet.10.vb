@@ -64,8 +64,8 @@ Partial Module MdSprSet
     '　戻値：スプレッド設定エラーメッセージ（エラーなし:空白）
     '-------------------------------------------------------------------------------
     Public Function SprSetMass(ByVal SprObj As Object) As String
-        ' Fills the nodal mass sheet. When vFlag.WorkId is False, a value equal to the one on the
-        ' previous written row is left blank.
+        ' Fills the nodal mass sheet. When vFlag.NodeMass is False, a value equal to the one on
+        ' the previous written row is left blank.
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
@@ -87,28 +87,28 @@ Partial Module MdSprSet
                             iRow = iRow + 1
                             ' k holds the Ms index of the previous written row and is 0 before the
                             ' first one, so the first row compares with Ms(0).
-                            If vFlag.WorkId = True OrElse i = 1 OrElse .iType <> Ms(k).iType Then
+                            If vFlag.NodeMass = True OrElse i = 1 OrElse .iType <> Ms(k).iType Then
                                 ModelDatMain.SetValue(iRow, 0, .iType)
                             End If
                             ModelDatMain.SetValue(iRow, 1, .id)
-                            If vFlag.WorkId = True OrElse iRow = 0 OrElse .Mass <> Ms(k).Mass Then
+                            If vFlag.NodeMass = True OrElse iRow = 0 OrElse .Mass <> Ms(k).Mass Then
                                 ModelDatMain.SetValue(iRow, 2, .Mass)
                             End If
-                            ' A zero offset is shown only when vFlag.WorkId is True. A nonzero
-                            ' offset that repeats the previous row is left blank.
-                            If vFlag.WorkId = True OrElse (.Offx <> 0 AndAlso .Offx <> Ms(k).Offx) Then
+                            ' An offset that repeats the previous row is left blank; on the first
+                            ' row, Ms(0) makes a zero offset blank.
+                            If vFlag.NodeMass = True OrElse .Offx <> Ms(k).Offx Then
                                 ModelDatMain.SetValue(iRow, 3, .Offx)
                             End If
-                            If vFlag.WorkId = True OrElse (.Offy <> 0 AndAlso .Offy <> Ms(k).Offy) Then
+                            If vFlag.NodeMass = True OrElse .Offy <> Ms(k).Offy Then
                                 ModelDatMain.SetValue(iRow, 4, .Offy)
                             End If
-                            If vFlag.WorkId = True OrElse (.Offz <> 0 AndAlso .Offz <> Ms(k).Offz) Then
+                            If vFlag.NodeMass = True OrElse .Offz <> Ms(k).Offz Then
                                 ModelDatMain.SetValue(iRow, 5, .Offz)
                             End If
                             ' Column 6 is used only by type 2, and columns 7 to 9 only by type 1.
                             ' Coordinates are always written and never blanked on repeats.
                             If .iType = 2 Then
-                                If vFlag.WorkId = True OrElse iRow = 0 OrElse .p <> Ms(k).p Then
+                                If vFlag.NodeMass = True OrElse iRow = 0 OrElse .p <> Ms(k).p Then
                                     ModelDatMain.SetValue(iRow, 6, .p)
                                 End If
                             ElseIf .iType = 1 Then
@@ -328,7 +328,7 @@ Partial Module MdSprSet
                                 ' records the last row index where column 5+l was filled, and 0
                                 ' means none yet, so the first such row always shows its value.
                                 If SprObj.ActiveSheet.cells(iRow, 5 + l).CanFocus Then
-                                    If vFlag.Cupling = True OrElse m(l) = 0 OrElse .p(l) <> Mp(k).p(l) Then
+                                    If vFlag.Cupling = True OrElse m(l) = 0 OrElse .p(l) <> Mp(m(l)).p(l) Then
                                         ModelDatMain.SetValue(iRow, 5 + l, .p(l))
                                     End If
                                     m(l) = j
@@ -339,13 +339,13 @@ Partial Module MdSprSet
                                 ' uses 7 to 9 and group 1 uses 10 to 12. o(l) tracks each group
                                 ' the same way m(l) tracks each point.
                                 If SprObj.ActiveSheet.cells(iRow, 7 + l * 3).CanFocus Then
-                                    If vFlag.Cupling = True OrElse o(l) = 0 OrElse .x(l) <> Mp(k).x(l) Then
+                                    If vFlag.Cupling = True OrElse o(l) = 0 OrElse .x(l) <> Mp(o(l)).x(l) Then
                                         ModelDatMain.SetValue(iRow, 7 + l * 3, .x(l))
                                     End If
-                                    If vFlag.Cupling = True OrElse o(l) = 0 OrElse .y(l) <> Mp(k).y(l) Then
+                                    If vFlag.Cupling = True OrElse o(l) = 0 OrElse .y(l) <> Mp(o(l)).y(l) Then
                                         ModelDatMain.SetValue(iRow, 8 + l * 3, .y(l))
                                     End If
-                                    If vFlag.Cupling = True OrElse o(l) = 0 OrElse .z(l) <> Mp(k).z(l) Then
+                                    If vFlag.Cupling = True OrElse o(l) = 0 OrElse .z(l) <> Mp(o(l)).z(l) Then
                                         ModelDatMain.SetValue(iRow, 9 + l * 3, .z(l))
                                     End If
                                     o(l) = j
