@@ -71,7 +71,7 @@ Partial Module MdSprSet
 									Case "Z"
 										DataClass.SetValue(nRow, 0, -3)
 								End Select
-								If vFlag.Boundary = True OrElse ix = 1 OrElse .coord <> Bc(icntP).coord Then
+								If vFlag.Boundary = True OrElse nRow = 0 OrElse .coord <> Bc(icntP).coord Then
 									DataClass.SetValue(nRow, 4, .coord)
 								End If
 							Else
@@ -101,7 +101,7 @@ Partial Module MdSprSet
 							'iType(-1 〜 -3, 1 〜 4)
 							Select Case .iType
 								Case -3 To -1
-									If vFlag.Boundary = True OrElse nRow = 0 OrElse .sid <> Bc(icntX).coord Then
+									If vFlag.Boundary = True OrElse nRow = 0 OrElse .coord <> Bc(icntX).coord Then
 										DataClass.SetValue(nRow, 4, .coord)
 									End If
 									' icntX keeps the last axis constraint so the next one
@@ -116,13 +116,13 @@ Partial Module MdSprSet
 									For iIdx = 0 To UBound(.x)
 										' nextIcntP is the previous type 1 constraint; 0 means
 										' none yet, so every value is written.
-										If vFlag.Boundary = True OrElse nextIcntP = 0 OrElse (.x.Length <= Bc(nextIcntP).x.Length AndAlso .x(iIdx) <> Bc(nextIcntP).x(iIdx)) Then
+										If vFlag.Boundary = True OrElse nextIcntP = 0 OrElse (.x.Length > Bc(nextIcntP).x.Length OrElse .x(iIdx) <> Bc(nextIcntP).x(iIdx)) Then
 											DataClass.SetValue(nRow, 5 + iIdx * 3, .x(iIdx))
 										End If
-										If vFlag.Boundary = True OrElse nextIcntP = 0 OrElse (.y.Length <= Bc(nextIcntP).y.Length AndAlso .y(iIdx) <> Bc(nextIcntP).y(iIdx)) Then
+										If vFlag.Boundary = True OrElse nextIcntP = 0 OrElse (.y.Length > Bc(nextIcntP).y.Length OrElse .y(iIdx) <> Bc(nextIcntP).y(iIdx)) Then
 											DataClass.SetValue(nRow, 6 + iIdx * 3, .y(iIdx))
 										End If
-										If vFlag.Boundary = True OrElse nextIcntP = 0 OrElse (.z.Length <= Bc(nextIcntP).z.Length AndAlso .z(iIdx) <> Bc(nextIcntP).z(iIdx)) Then
+										If vFlag.Boundary = True OrElse nextIcntP = 0 OrElse (.z.Length > Bc(nextIcntP).z.Length OrElse .z(iIdx) <> Bc(nextIcntP).z(iIdx)) Then
 											DataClass.SetValue(nRow, 7 + iIdx * 3, .z(iIdx))
 										End If
 									Next iIdx
