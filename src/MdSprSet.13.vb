@@ -113,9 +113,9 @@ Partial Module MdSprSet
                                         If BfName.Length <> 0 Then Return BfName
                                     End If
                                 End If
-                                If vFlag.Dload OrElse wr = 0 OrElse .Cond <> Dl(k).Cond Then
-                                    pDefine.SetValue(wr, 7, .Cond)
-                                End If
+                            End If
+                            If vFlag.Dload OrElse wr = 0 OrElse .Cond <> Dl(k).Cond Then
+                                pDefine.SetValue(wr, 7, .Cond)
                             End If
                         End With
                         k = j
