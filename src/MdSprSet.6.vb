@@ -520,6 +520,7 @@ Partial Module MdSprSet
                                         k = iGm
                                     Case 161
                                         k = iGm
+                                        n = iGm
                                     Case 162
                                         j = iGm
                                         m = iGm
@@ -626,6 +627,7 @@ Partial Module MdSprSet
 
                                         spreadModel.SetValue(Idx, 6, .iShape)
                                         SprRtn = SprFormatSolidShape(SprObj, Idx)
+                                        If SprRtn.Length <> 0 Then SprSetSolid = SprRtn : Exit Function
 
                                         spreadModel.SetValue(Idx, 8, .c1(0))
                                         ' Shapes 0, 1 and 3 fill columns 8 to 10, shape 2 fills 8
@@ -687,6 +689,7 @@ Partial Module MdSprSet
 
                                 PregGm = iGm
                                 SprRtn = SprFormatSolidOpration(SprObj, Idx)
+                                If SprRtn.Length <> 0 Then SprSetSolid = SprRtn : Exit Function
                             End If
                         End With
                     End If
