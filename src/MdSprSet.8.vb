@@ -524,10 +524,10 @@ Partial Module MdSprSet
                 sheetData.SetValue(rowCnt, 1, .id)                 '属性番号
                 sheetData.SetValue(rowCnt, 2, .idf)                '個別設定
                 If .idf <> 0 Then
-                  If vFlag.SurfaceMeshSize OrElse old_num = 0 OrElse .idl <> Som(old_num).idl Then
+                  If vFlag.SolidMeshSize OrElse old_num = 0 OrElse .idl <> Som(old_num).idl Then
                     sheetData.SetValue(rowCnt, 3, .idl)            '要素ＩＤ1 レイヤ
                   End If
-                  If vFlag.SurfaceMeshSize OrElse old_num = 0 OrElse .inc <> Som(old_num).inc Then
+                  If vFlag.SolidMeshSize OrElse old_num = 0 OrElse .inc <> Som(old_num).inc Then
                     sheetData.SetValue(rowCnt, 4, .inc)            '要素ＩＤ2 色
                   End If
                 End If
