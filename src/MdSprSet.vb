@@ -11,12 +11,14 @@ Partial Module MdSprSet
     Public Function SprSetInputAll(SprObj As Object) As String
         ' Any exception becomes a returned message with the stack trace, so callers must check the
         ' string rather than catch.
+        Dim Suspended As Boolean = False
         Try
             '変数宣言
             Dim Msg As String = ""
 
             'スプレッド変更中開始
             SprObj.SuspendLayout()
+            Suspended = True
 
             '解析セット
             Msg = SprSetAnalysis(SprObj)
@@ -195,14 +197,14 @@ Partial Module MdSprSet
             'シート最初へ戻す
             SprObj.ActiveSheetIndex = 0
 
-            'スプレッド変更終了
-            SprObj.ResumeLayout(True)
-
             ' An empty string tells the caller that every section was displayed.
             Return ""
         Catch ex As Exception
             Return "シートに表示中に予期しないエラーが発生しました。" & vbLf &
                     ex.Message & vbLf & ex.StackTrace
+        Finally
+            'スプレッド変更終了
+            If Suspended Then SprObj.ResumeLayout(True)
         End Try
     End Function
 
