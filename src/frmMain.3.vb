@@ -80,12 +80,12 @@ Partial Public Class frmMain
         '　引数：
         '　戻値：
         '-------------------------------------------------------------------------------
+        Dim tempFileName As String = ""
         Try
             Dim strMsg As String = ""
             ' Starts as one empty entry and grows only if the sheet dialog returns more names. For
             ' text input or a single sheet the loop below therefore runs once, with intSheetMax 0.
             Dim SelSheetName(0) As String
-            Dim tempFileName As String
             Dim nInputSheet As Integer
             Dim InputSheetName() As String
             Dim strBuf As String
@@ -148,6 +148,10 @@ Partial Public Class frmMain
                         ' input.
                         tempFileName = Path.GetTempFileName
                         strMsg = GetInputSheetName(.FileName, nInputSheet, InputSheetName)
+                        If strMsg.Length <> 0 AndAlso nInputSheet = 0 Then
+                            FileOpenExec = strMsg
+                            Exit Function
+                        End If
                         ' nInputSheet counts only the sheets GetInputSheetName accepted. None ends
                         ' with a message, one is taken without asking, and more open the selection
                         ' dialog.
@@ -205,6 +209,9 @@ Partial Public Class frmMain
                         FileOpenExec = strMsg
                         Exit Function
                     End If
+                Else
+                    FileOpenExec = ""
+                    Exit Function
                 End If
                 If strMsg.Length = 0 Then
                     If flagExec = True Then
@@ -221,6 +228,7 @@ Partial Public Class frmMain
                         ' Femap model from whatever the grid holds.
                         For intSheet As Integer = 0 To intSheetMax
                             If intSheet <> 0 Then
+                                File.Delete(tempFileName)
                                 tempFileName = Path.GetTempFileName
                                 strMsg = GetExcelCsv(.FileName, SelSheetName(intSheet), tempFileName)
                                 If strMsg.Length <> 0 Then
@@ -271,6 +279,10 @@ Partial Public Class frmMain
                                 femap = CreateObject("femap.model")
                                 rc = femap.feAppVisible(True)
                                 strMsg = FemapCreatModel()
+                                If strMsg.Length <> 0 Then
+                                    FileOpenExec = strMsg
+                                    Exit Function
+                                End If
                                 If intSheet <> intSheetMax Then
                                     femap.feFileClose(False)
                                 End If
@@ -300,6 +312,7 @@ Partial Public Class frmMain
             MessageBox.Show("予期しないエラーが発生しました。" & vbLf & ex.Message & vbLf & ex.StackTrace, _
                         "エラー", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
+            If tempFileName.Length <> 0 Then File.Delete(tempFileName)
         End Try
         FileOpenExec = ""
     End Function
@@ -493,6 +506,7 @@ Partial Public Class frmMain
                 AppActivate("Femap")
             End If
         Catch ex As Exception
+            Me.Show()
             ' Visual Basic gives argument errors number 5. These end the handler without any
             ' message, including AppActivate not finding a window titled Femap.
             If Err.Number <> 5 Then
