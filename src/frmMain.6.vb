@@ -96,7 +96,7 @@ Partial Public Class frmMain
 
                 End If
 
-                SprInput.SetViewportLeftColumn(iRow, iColNext)
+                SprInput.SetViewportLeftColumn(0, iColNext)
             End With
         End If
 
