@@ -32,6 +32,7 @@ Partial Public Class frmMain
                 FolderName2 = Dlg.Folder2    'テキスト取得
                 strFolder = Dlg.Ext1
             Else
+                Dlg.Dispose()
                 Exit Sub
             End If
             Dlg.Dispose()
@@ -68,6 +69,9 @@ Partial Public Class frmMain
             ' Only files directly in FolderName1 that match the pattern in strFolder are listed. A
             ' file present only in FolderName2 is never compared.
             For Each Fn As String In System.IO.Directory.GetFiles(FolderName1, strFolder)
+                If String.Compare(System.IO.Path.GetFileName(Fn), "Z-CUI_Check_ALL.bat", True) = 0 OrElse String.Compare(System.IO.Path.GetFileName(Fn), "Z-CUI_Check.lst", True) = 0 Then
+                    Continue For
+                End If
                 MaxDataCount = MaxDataCount + 1
                 SortStr(MaxDataCount) = System.IO.Path.GetFileName(Fn)
                 ' MaxSortLength is the largest LenB of the names; each fc line passes it plus 2 to
