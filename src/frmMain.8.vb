@@ -77,6 +77,7 @@ Partial Public Class frmMain
                     tmp = New StreamWriter(fileTmp, False, System.Text.Encoding.GetEncoding(932))
                 Catch ex As Exception
                     EditInput = "テンポラリファイルのオープンに失敗しました。"
+                    File.Delete(fileTmp)
                     Exit Function
                 End Try
 
@@ -171,6 +172,9 @@ Partial Public Class frmMain
                         inp.Close()
                         tmp = Nothing
                     End If
+                    If (EditInput IsNot Nothing) Then
+                        File.Delete(fileTmp)
+                    End If
                 End Try
 
                 ' The original file is overwritten only when a path or file-name line was
@@ -180,6 +184,7 @@ Partial Public Class frmMain
                     File.Copy(fileTmp, itemPath, True)
                     numFile += 1
                 End If
+                File.Delete(fileTmp)
 
             Next itemPath
 
