@@ -62,7 +62,7 @@ Partial Module MdSprChange
                 End If
             End With
             ' Runs after column 4 is set up, because the direction list reads column 4's value.
-            SprFormatSolidDepthMode(SprObj, IdxRow)
+            SprFormatSolidOpration = SprFormatSolidDepthMode(SprObj, IdxRow)
         Catch ex As Exception
             ' Any failure comes back as a non-empty message with the stack trace.
             SprFormatSolidOpration = "｢ソリッド｣シートのフォーカス設定で予期しないエラーが発生しました。" & vbLf & ex.Message & vbLf & ex.StackTrace
@@ -116,7 +116,7 @@ Partial Module MdSprChange
                     End Select
                 End If
             End With
-            SprFormatSolidDirMode(SprObj, IdxRow)
+            SprFormatSolidDepthMode = SprFormatSolidDirMode(SprObj, IdxRow)
         Catch ex As Exception
             SprFormatSolidDepthMode = "｢ソリッド｣シートのフォーカス設定で予期しないエラーが発生しました。" & vbLf & ex.Message & vbLf & ex.StackTrace
         End Try
