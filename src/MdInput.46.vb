@@ -92,7 +92,6 @@ Partial Module MdInput
                                                         ' CopyId(n) is written out in full because inside
                                                         ' this With block .iType means the new geometry.
                                                         If MdMain.CopyId(n).iType <> 0 Then
-                                                            MsgBox(.iType)
                                                             Return "ID設定データのコピー中にエラーが発生しました。" & vbLf & "コピーID:" & idf & "～" & me0 & "のID" & n1 & "は座標値の増分で入力されています。"
                                                         End If
                                                     Case 611, _
