@@ -181,7 +181,7 @@ Partial Module MdSprGet
                                             max = min
                                         Else
                                             If c - 3 <> 0 Then
-                                                min = Math.Abs(iCode(code - 1) + 1)
+                                                min = Math.Abs(iCode(code - 1)) + 1
                                             Else
                                                 min = Math.Abs(iCode(code - 1))
                                             End If
