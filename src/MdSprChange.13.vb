@@ -65,12 +65,16 @@ Partial Module MdSprChange
                     Next i
 
                 Case "NO", "PO", "CU", "SU", "SO", "MA", "RI", "MP", "BU", "ST"
-                    ' X,Y,Z軸入力欄クリア、Type : Num(0桁)
+                    ' X,Y,Z軸入力欄クリア、Type : NO(座標)はGeneral、他はNum(0桁)
                     SprSetFocus(SprObj, IdxRow, 4, False)    ' 位置
                     For i = 5 To y.ColumnCount - 1
                         SprSetFocus(SprObj, IdxRow, i, True)
 
-                        y.Cells(IdxRow, i).CellType = MySprCellNum
+                        If SprCombo = "NO" Then
+                            y.Cells(IdxRow, i).CellType = MySprCellGeneral
+                        Else
+                            y.Cells(IdxRow, i).CellType = MySprCellNum
+                        End If
                     Next i
             End Select
 
