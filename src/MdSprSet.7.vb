@@ -205,6 +205,7 @@ PrfEnd:
                                                 SprMod.SetValue(DspRow, 6, .Leng)
                                             End If
                                             RtnCode = SprFormatSliceSolidDirmode(SprObj, DspRow)
+                                            If RtnCode.Length Then GoTo PrfEnd
                                     End Select
                                     '水平状態の場合
                                     Select Case .iType
