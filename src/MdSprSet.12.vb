@@ -58,7 +58,8 @@ Partial Module MdSprSet
                             Row = Row + 1
                             ' 種類
                             DataModel.SetValue(Row, 0, .iType)
-                            Call SprFormatLoad(SprObj, Row)
+                            SprSetLoad = SprFormatLoad(SprObj, Row)
+                            If SprSetLoad.Length <> 0 Then Exit Function
                             ' 節点荷重
                             If (vFlag.Load = True OrElse Row = 0 _
                                 OrElse (.id <> Lo(Row_Pre).id)) Then
