@@ -65,19 +65,19 @@ Partial Module MdSprSet
                                             ' Column 2 is left blank when the show-all flag is off
                                             ' and the value equals the last operation of the same
                                             ' type. Types 181 and 185 to 190 never fill column 2.
-                                            If Not vFlag.SliceSolid AndAlso DspRow <> 0 AndAlso TmpTolGmIdx <> 0 AndAlso .Tol = Gm(TmpTolGmIdx).Tol Then Exit Select
+                                            If Not vFlag.EditSolid AndAlso DspRow <> 0 AndAlso TmpTolGmIdx <> 0 AndAlso .Tol = Gm(TmpTolGmIdx).Tol Then Exit Select
                                             SprMod.SetValue(DspRow, 2, .Tol)
 
                                         Case 182
-                                            If Not vFlag.SliceSolid AndAlso DspRow <> 0 AndAlso TmpRadGmIdx <> 0 AndAlso .Rad = Gm(TmpRadGmIdx).Rad Then Exit Select
+                                            If Not vFlag.EditSolid AndAlso DspRow <> 0 AndAlso TmpRadGmIdx <> 0 AndAlso .Rad = Gm(TmpRadGmIdx).Rad Then Exit Select
                                             SprMod.SetValue(DspRow, 2, .Rad)
 
                                         Case 183
-                                            If Not vFlag.SliceSolid AndAlso DspRow <> 0 AndAlso TmpLengGmIdx <> 0 AndAlso .Leng = Gm(TmpLengGmIdx).Leng Then Exit Select
+                                            If Not vFlag.EditSolid AndAlso DspRow <> 0 AndAlso TmpLengGmIdx <> 0 AndAlso .Leng = Gm(TmpLengGmIdx).Leng Then Exit Select
                                             SprMod.SetValue(DspRow, 2, .Leng)
 
                                         Case 184
-                                            If Not vFlag.SliceSolid AndAlso DspRow <> 0 AndAlso TmpThicGmIdx <> 0 AndAlso .Thic = Gm(TmpThicGmIdx).Thic Then Exit Select
+                                            If Not vFlag.EditSolid AndAlso DspRow <> 0 AndAlso TmpThicGmIdx <> 0 AndAlso .Thic = Gm(TmpThicGmIdx).Thic Then Exit Select
                                             SprMod.SetValue(DspRow, 2, .Thic)
 
                                     End Select
