@@ -66,6 +66,7 @@ Partial Module MdSprGet
                             Next
                         End If
                         num.WorkId = num.WorkId + 1
+                        Erase iCode
 
                         For c As Integer = 0 To .ColumnCount - 1 Step 1 'c:列
                             If .Cells(r, c).Text.Length <> 0 Then
@@ -154,7 +155,7 @@ Partial Module MdSprGet
                                                 ' A negative entry marks the end of a range, so its
                                                 ' magnitude must be larger than the value stored for
                                                 ' the previous range column in iCode.
-                                                If inVal < 0 AndAlso Math.Abs(inVal) <= iCode(code - 1) Then
+                                                If inVal < 0 AndAlso Math.Abs(inVal) <= Math.Abs(iCode(code - 1)) Then
                                                     'エラー処理
                                                     MdSprChange.SprTopLeftActive(SprObj, r, c)
                                                     Msg = .ColumnHeader.Cells(0, c).Text & "には" & .ColumnHeader.Cells(0, c - 1).Text & "より大きい値を入力して下さい。"
