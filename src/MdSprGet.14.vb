@@ -86,15 +86,15 @@ Partial Module MdSprGet
 
                                         SprGetPoint = sprActSheet.ColumnHeader.Cells(0, ColIdx).Text & "には1以上を入力して下さい。"
                                         Exit Function
-                                    ElseIf MdMain.InIdx(TmpIdx).Po <> 0 Then
-                                        SprTopLeftActive(SprObj, RowIdx, ColIdx)
-
-                                        SprGetPoint = "ポイントIDが重複しています。同じIDは使用しないで下さい。"
-                                        Exit Function
                                     ElseIf TmpIdx > 999999 Then
                                         SprTopLeftActive(SprObj, RowIdx, ColIdx)
 
                                         SprGetPoint = "ポイントIDが最大値を超えています。IDの最大値は" & 999999 & "です。"
+                                        Exit Function
+                                    ElseIf MdMain.InIdx(TmpIdx).Po <> 0 Then
+                                        SprTopLeftActive(SprObj, RowIdx, ColIdx)
+
+                                        SprGetPoint = "ポイントIDが重複しています。同じIDは使用しないで下さい。"
                                         Exit Function
                                     End If
 
