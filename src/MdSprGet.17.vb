@@ -112,13 +112,13 @@ Partial Module MdSprGet
                                                     SprGetCircle = .ColumnHeader.Cells(0, ColNum).Text & "には1以上を入力して下さい。"
                                                     Exit Function
                                                 Else
-                                                    If InIdx(c).Gm <> 0 Then
-                                                        Call SprTopLeftActive(SprObj, RowNum, ColNum)
-                                                        SprGetCircle = "サークルIDが他のジオメトリIDと重複しています。同じIDは使用しないで下さい。1"
-                                                        Exit Function
-                                                    ElseIf c > 999999 Then
+                                                    If c > 999999 Then
                                                         Call SprTopLeftActive(SprObj, RowNum, ColNum)
                                                         SprGetCircle = "サークルIDが最大値を超えています。IDの最大値は" & 999999 & "です。"
+                                                        Exit Function
+                                                    ElseIf InIdx(c).Gm <> 0 Then
+                                                        Call SprTopLeftActive(SprObj, RowNum, ColNum)
+                                                        SprGetCircle = "サークルIDが他のジオメトリIDと重複しています。同じIDは使用しないで下さい。1"
                                                         Exit Function
                                                     End If
                                                     Gm(num.Geometry).id = c
