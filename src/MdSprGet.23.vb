@@ -72,8 +72,8 @@ Partial Module MdSprGet
                                             ' two IDs.
                                             Gm(num.Geometry).iType = .Cells(intGyou, intRetu).Value()
 
-                                        ' Checks run in order: integer, at least 1, not used by
-                                        ' another geometry, then at most 999999. The first one
+                                        ' Checks run in order: integer, at least 1, at most
+                                        ' 999999, then not used by another geometry. The first one
                                         ' that fails returns its message.
                                         Case "ID"
                                             ' キーID
@@ -88,13 +88,13 @@ Partial Module MdSprGet
                                                 SprTopLeftActive(SprObj, intGyou, intRetu)
                                                 Return .ColumnHeader.Cells(0, intRetu).Text & "には1以上を入力して下さい。"
 
+                                            ElseIf IntValue > 999999 Then
+                                                SprTopLeftActive(SprObj, intGyou, intRetu)
+                                                Return "IDが最大値を超えています。IDの最大値は" & 999999 & "です。"
                                             ElseIf InIdx(IntValue).Gm <> 0 Then
                                                 SprTopLeftActive(SprObj, intGyou, intRetu)
                                                 Return "IDが他のジオメトリIDと重複しています。同じIDは使用しないで下さい。"
 
-                                            ElseIf IntValue > 999999 Then
-                                                SprTopLeftActive(SprObj, intGyou, intRetu)
-                                                Return "IDが最大値を超えています。IDの最大値は" & 999999 & "です。"
                                             End If
 
                                             Gm(num.Geometry).id = IntValue
