@@ -104,17 +104,15 @@ Partial Module MdSprGet
                                             Else
                                                 ' InIdx maps an ID to its Sua index, so a nonzero
                                                 ' entry means an earlier row already took this ID.
-                                                ' The duplicate test runs before the 999999 limit
-                                                ' test.
-                                                If InIdx(W_int).Sua <> 0 Then
-                                                    Call SprTopLeftActive(SprObj, RowIdx, ColIdx)
-                                                    SprGetSurfaceMeshApproach = "IDが他のサーフェイスメッシュアプローチIDと重複しています。" _
-                                                                              & "同じIDは使用しないで下さい。"
-                                                    Exit Function
-                                                ElseIf W_int > 999999 Then
+                                                If W_int > 999999 Then
                                                     Call SprTopLeftActive(SprObj, RowIdx, ColIdx)
                                                     SprGetSurfaceMeshApproach = "IDが最大値を超えています。IDの最大値は" _
                                                                               & 999999 & "です。"
+                                                    Exit Function
+                                                ElseIf InIdx(W_int).Sua <> 0 Then
+                                                    Call SprTopLeftActive(SprObj, RowIdx, ColIdx)
+                                                    SprGetSurfaceMeshApproach = "IDが他のサーフェイスメッシュアプローチIDと重複しています。" _
+                                                                              & "同じIDは使用しないで下さい。"
                                                     Exit Function
                                                 Else
                                                     Sua(num.SurfMeshAppr).id = W_int
