@@ -91,13 +91,13 @@ Partial Module MdSprGet
                                             If iWk < 1 Then
                                                 SprTopLeftActive(SprObj, R, C)
                                                 Return strWK & "には1以上を入力して下さい。" 'Fall Throughしない
-                                            ElseIf InIdx(iWk).Sum <> 0 Then
+                                            ElseIf iWk > 999999 Then
                                                 SprTopLeftActive(SprObj, R, C)
-                                                Return "IDが他のサーフェイスメッシサイズIDと重複しています。同じIDは使用しないで下さい。" 'Fall Throughしない
+                                                Return "IDが最大値を超えています。" & "IDの最大値は" & CStr(999999) & "です。" 'Fall Throughしない
                                             Else
-                                                If iWk > 999999 Then
+                                                If InIdx(iWk).Sum <> 0 Then
                                                     SprTopLeftActive(SprObj, R, C)
-                                                    Return "IDが最大値を超えています。" & "IDの最大値は" & CStr(999999) & "です。" 'Fall Throughしない
+                                                    Return "IDが他のサーフェイスメッシサイズIDと重複しています。同じIDは使用しないで下さい。" 'Fall Throughしない
                                                 End If
 
                                                 Sum(num.SurfMeshSize).id = iWk
