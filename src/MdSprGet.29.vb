@@ -101,15 +101,15 @@ Partial Module MdSprGet
                                         SprTopLeftActive(SprObj, r, c)
                                         Return "" & strT & "には1以上を入力して下さい。"
                                     End If
+                                    If intData > 999999 Then
+                                        SprTopLeftActive(SprObj, r, c)
+                                        Return "IDが最大値を超えています。IDの最大値は" & 999999 & "です。"
+                                    End If
                                     ' A nonzero entry means an earlier row already registered this
                                     ' ID.
                                     If InIdx(intData).Sup <> 0 Then
                                         SprTopLeftActive(SprObj, r, c)
                                         Return "IDが他のサーフェイスオートメッシュIDと重複しています。同じIDは使用しないで下さい。"
-                                    End If
-                                    If intData > 999999 Then
-                                        SprTopLeftActive(SprObj, r, c)
-                                        Return "IDが最大値を超えています。IDの最大値は" & 999999 & "です。"
                                     End If
                                     Sup(num.SurfAutoMesh).id = intData
                                     ' Registers the ID against this row's index so a later row
