@@ -113,9 +113,13 @@ Partial Module MdSprGet
                                             InIdx(ItemNo).Sh = num.Shell
 
                                         Case "MID"
-                                            ' The error is raised only after the last material is
-                                            ' compared without a match. With num.Material = 0 the
-                                            ' loop is skipped and the MID is stored unchecked.
+                                            ' The error is raised after the last material is
+                                            ' compared without a match, or when no material is
+                                            ' registered.
+                                            If num.Material = 0 Then
+                                                Call SprTopLeftActive(SprObj, i, j)
+                                                Return "板プロパティのMIDが｢マテリアル｣シートに入力されていません。"
+                                            End If
                                             For m As Integer = 1 To num.Material
                                                 If ItemNo = Ma(m).id Then
                                                     Exit For
