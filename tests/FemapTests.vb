@@ -97,6 +97,7 @@ Public Class FemapTests
     Public Sub OpenAndRunBuildsTheFile()
         Dim dir = NewFolder()
         Dim frm = SheetTests.NewForm()
+        Assert.Empty(Ui.Click(frm.MnuFileOpenExec))   ' the file dialog cancelled: nothing is checked or run
         Assert.Equal({"Femapの処理を終了しました。"}, Ui.Click(frm.MnuFileOpenExec, Ui.FileName(ModelIn(dir, "frame.inp"))))
         Assert.Equal("PORTAL FRAME", Main.Title.Trim())
         Assert.True(File.Exists(Path.Combine(dir, "frame.dat")))

@@ -57,6 +57,9 @@ Public Class SheetTests
         Assert.Equal(8, Cum(InIdx(80).Cum).numElem)
         Assert.Equal({1000.0, 0.0, 0.0}, {Lo(InIdx(5).Lo).x(0), Lo(InIdx(5).Lo).y(0), Lo(InIdx(5).Lo).z(0)})   ' MOMN at the FORN's point
         Assert.Equal({0.0, 1000.0, 0.0}, {Lo(InIdx(6).Lo).x(0), Lo(InIdx(6).Lo).y(0), Lo(InIdx(6).Lo).z(0)})   ' DISN at its own
+        Assert.Equal({100.0, 200.0, 100.0, 300.0, 400.0, 300.0}, {90, 91, 92, 93, 94, 95}.Select(Function(id) Gm(InIdx(id).Gm).Width))  ' SUNP and SUPP
+        Assert.Equal(5.0, Bc(InIdx(5).Bc).coord)   ' BCY under a BCY at 1.0
+        Assert.Equal(1, Ms(InIdx(3).Ms).p)   ' NMP at the point of the NMP above
     End Sub
 
     <Fact>
