@@ -57,7 +57,7 @@ Partial Module MdInput
                 ElseIf 99999 < id Then
                     Return numRow.ToString & "行目のサーフェイスメッシュアプローチデータのIDをチェックして下さい。" & vbLf &
                         "idが制限" & CStr(99999) & "を超えています。"
-                ElseIf id <= 0 Then '--#010 
+                ElseIf id <= 0 Then
                     Return numRow.ToString & "行目のサーフェイスメッシュアプローチデータのIDをチェックして下さい。" & vbLf &
                         "idには1以上を入力して下さい。"
                 ElseIf InIdx(id).Sua Then
@@ -80,7 +80,7 @@ Partial Module MdInput
                         .id = id
                         ' A nonzero entry marks this id as taken. The duplicate test above depends
                         ' on it.
-                        InIdx(id).Sua = num.SurfMeshAppr '--#014
+                        InIdx(id).Sua = num.SurfMeshAppr
                     End With
                 End If
             Else
@@ -128,7 +128,7 @@ Partial Module MdInput
                                 sName(i - LengY) & "をチェックして下さい。" & sName(i - LengY) &
                                 "には整数を入力して下さい。"
                         End If
-                    Else '--#017↓
+                    Else
                         ' A blank field takes the value from the last accepted row. When idp is
                         ' still 0, that row is slot 0. Column 5 comes before the P columns, so
                         ' .Approach is already known when the P columns are checked.
@@ -159,8 +159,8 @@ Partial Module MdInput
                                             Return numRow.ToString & "行目のサーフェイスメッシュアプローチデータの" & sName(i - LengY) & "をチェックして下さい。" & sName(i - LengY) & "には必ず入力して下さい。"
                                         End If
                                 End Select
-                        End Select '--#017↑
-                    End If '--#010,019
+                        End Select
+                    End If
                 Next
 
                 ' The last ID may have been taken from the previous row, so the order of the two
@@ -190,7 +190,7 @@ Partial Module MdInput
                 .p = p
                 ' idp moves only after the row passes every check, so a rejected row is never used
                 ' as the source for later blank fields.
-                idp = num.SurfMeshAppr '--#017
+                idp = num.SurfMeshAppr
             End With
             Return ""
             '-エラー捕捉------↓
@@ -245,7 +245,7 @@ Partial Module MdInput
             Next
             '****id 
             If Integer.TryParse(str(1), id) Then
-                If 99999 = num.SurfMeshSize Then '--#017
+                If 99999 = num.SurfMeshSize Then
                     Return numRow.ToString & "行目のサーフェイスメッシュサイズデータをチェックして下さい。" & vbLf &
                             "メッシュサイズ数が制限" & CStr(99999) & "を超えています。"
                 ElseIf 99999 < id Then
@@ -271,7 +271,7 @@ Partial Module MdInput
                                     "最初の文字の" & str(0) & "は使用出ません。"
                         End Select
                         .id = id
-                        InIdx(id).Sum = num.SurfMeshSize '--#014
+                        InIdx(id).Sum = num.SurfMeshSize
                     End With
                 End If
             Else
@@ -354,7 +354,7 @@ Partial Module MdInput
                         ' For the first row after a reset, a blank first ID is an error. A blank
                         ' last ID or increment is an error only when the first ID is nonzero.
                         ' Other blank fields keep the value already in the slot.
-                        If idp = 0 Then '--#017↓
+                        If idp = 0 Then
                             If i = 2 Then
                                 Return numRow.ToString & "行目のサーフェイスメッシュサイズデータの" & _
                                             sName(i - LengY) & "をチェックして下さい。" & sName(i - LengY) &
@@ -397,14 +397,14 @@ Partial Module MdInput
                                     .GrowthFactor = Sum(idp).GrowthFactor
                                 Case 13
                                     .RefineRatio = Sum(idp).RefineRatio
-                            End Select '--#017↑
+                            End Select
                         End If
                     End If
 ' Reaching this label simply moves on to the next column.
 Quit:
                 Next
                 ' Set after all columns are read, so the next row copies from this one.
-                idp = num.SurfMeshSize '--#017
+                idp = num.SurfMeshSize
             End With
             Return ""
             '-エラー捕捉------↓
