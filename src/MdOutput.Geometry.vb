@@ -22,7 +22,7 @@ Partial Module MdOutput
             GmPre = 0
             Cmd = ""
             Flg = True
-            For iLin = 1 To 999999
+            For iLin = 1 To MAX_INDEX
                 If InIdx(iLin).Gm = 0 Then Continue For
                 LinPre = InIdx(iLin).Gm
 
@@ -182,7 +182,7 @@ Partial Module MdOutput
 
             Cmd = ""
             Flg = True
-            For iLin = 1 To 999999
+            For iLin = 1 To MAX_INDEX
                 If InIdx(iLin).Gm = 0 Then Continue For
                 LinPre = InIdx(iLin).Gm
 
@@ -308,7 +308,7 @@ Partial Module MdOutput
 
             Cmd = ""
             Flg = True
-            For iLin = 1 To 999999
+            For iLin = 1 To MAX_INDEX
                 If InIdx(iLin).Gm = 0 Then Continue For
                 LinPre = InIdx(iLin).Gm
 
@@ -451,7 +451,7 @@ Partial Module MdOutput
 
             Cmd = ""
             Flg = True
-            For iLin = 1 To 999999
+            For iLin = 1 To MAX_INDEX
                 If InIdx(iLin).Gm = 0 Then Continue For
                 LinPre = InIdx(iLin).Gm
 
@@ -642,7 +642,7 @@ Partial Module MdOutput
 
             Cmd = ""
             Flg = True
-            For iLin = 1 To 999999
+            For iLin = 1 To MAX_INDEX
                 If InIdx(iLin).Gm = 0 Then Continue For
                 LinPre = InIdx(iLin).Gm
 
@@ -754,7 +754,7 @@ Partial Module MdOutput
             If num.Geometry = 0 Then Return ""
 
             Flg = True
-            For iLin = 1 To 999999
+            For iLin = 1 To MAX_INDEX
                 If InIdx(iLin).Gm = 0 Then Continue For
                 LinPre = InIdx(iLin).Gm
 

@@ -31,7 +31,7 @@ Partial Module MdOutput
                 ' Every index from 1 to 999999 is visited whatever num.Load is. Rows come out in
                 ' ascending ilo order, and InIdx must cover that whole range. A zero entry means
                 ' no load at that index.
-                For ilo = 1 To 999999
+                For ilo = 1 To MAX_INDEX
                     If InIdx(ilo).Lo <> 0 Then
                         iel = InIdx(ilo).Lo
                         With Lo(iel)
@@ -330,7 +330,7 @@ Partial Module MdOutput
                 Dim s As String = ""
                 Dim wFirst As Boolean = True
 
-                For ilo = 1 To 999999
+                For ilo = 1 To MAX_INDEX
                     If InIdx(ilo).Eg <> 0 Then
                         ie = InIdx(ilo).Eg
                         With Eg(ie)
@@ -381,7 +381,7 @@ Partial Module MdOutput
                     If CondLength < LenB(Dl(i).Cond.Trim) Then CondLength = LenB(Dl(i).Cond.Trim)
                 Next
 
-                For ilo = 1 To 999999
+                For ilo = 1 To MAX_INDEX
                     If InIdx(ilo).Dl <> 0 Then
                         idl = InIdx(ilo).Dl
                         With Dl(idl)
@@ -474,7 +474,7 @@ Partial Module MdOutput
                     If TitleLength < LenB(Vi(i).Title.Trim) Then TitleLength = LenB(Vi(i).Title.Trim) 'タイトルの最大長
                 Next
 
-                For ilo = 1 To 999999
+                For ilo = 1 To MAX_INDEX
                     If InIdx(ilo).Vi <> 0 Then
                         iv = InIdx(ilo).Vi
                         With Vi(iv)

@@ -34,7 +34,7 @@ Partial Module MdOutput
             Next
 
             'ID順でソート
-            For id As Integer = 1 To 999999
+            For id As Integer = 1 To MAX_INDEX
                 If InIdx(id).Ba = 0 Then Continue For
 
                 gid1 = InIdx(id).Ba
@@ -258,7 +258,7 @@ Partial Module MdOutput
             Next
 
             'ID順でソート
-            For id As Integer = 1 To 999999
+            For id As Integer = 1 To MAX_INDEX
                 ' Uses the same ID-order scan as the bars, with 0 in InIdx meaning no solid has
                 ' that ID.
                 If InIdx(id).So = 0 Then Continue For
@@ -328,7 +328,7 @@ Partial Module MdOutput
             If num.Point = 0 Then Return ""
 
             'ID順でソート
-            For id As Integer = 1 To 999999
+            For id As Integer = 1 To MAX_INDEX
                 ' An ID whose Gm entry has iType 600, 601, 602 or 640 is skipped. The test runs
                 ' before the Po check, so Gm is read for every ID, at index 0 when no Gm is mapped
                 ' to it.

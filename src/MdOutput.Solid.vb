@@ -46,7 +46,7 @@ Partial Module MdOutput
 				' Records go out in InIdx order, not Gm order, and slots whose Gm is 0 are
 				' skipped. The blank-when-repeated columns compare against the previous record
 				' written here, so reordering InIdx changes which fields print.
-				For LopCtr = 1 To 999999
+				For LopCtr = 1 To MAX_INDEX
 					If (InIdx(LopCtr).Gm <> 0) Then
 						iLine = InIdx(LopCtr).Gm
 
@@ -209,7 +209,7 @@ Partial Module MdOutput
 
 				' Each edit type reads only the fields its case needs. All four trackers start at
 				' 0 by VB default.
-				For LopCtr = 1 To 999999
+				For LopCtr = 1 To MAX_INDEX
 					If (InIdx(LopCtr).Gm <> 0) Then
 						iLine = InIdx(LopCtr).Gm
 
@@ -337,7 +337,7 @@ Partial Module MdOutput
 				cols = ""
 				FirstDat = True
 
-				For LopCtr = 1 To 999999
+				For LopCtr = 1 To MAX_INDEX
 					If (InIdx(LopCtr).Gm <> 0) Then
 						iLine = InIdx(LopCtr).Gm
 

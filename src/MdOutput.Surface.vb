@@ -38,7 +38,7 @@ Partial Module MdOutput
             Flg = True
             ' InIdx is read at every index up to 999999, so it must accept that range. An
             ' out-of-range read throws and ends in the error return.
-            For iLin = 1 To 999999
+            For iLin = 1 To MAX_INDEX
                 ' A zero entry has no geometry and is skipped without touching any of the
                 ' previous-entry references.
                 If InIdx(iLin).Gm = 0 Then Continue For
@@ -436,7 +436,7 @@ Partial Module MdOutput
             GmPre = 0
             Cmd = ""
             Flg = True
-            For iLin = 1 To 999999
+            For iLin = 1 To MAX_INDEX
                 If InIdx(iLin).Gm = 0 Then Continue For
                 LinPre = InIdx(iLin).Gm
 

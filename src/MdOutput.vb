@@ -324,7 +324,7 @@ Partial Module MdOutput
 
             ' Rows are written in InIdx order, not Ma order, and only for InIdx entries whose Ma
             ' is non-zero. This loop reads up to InIdx(999999).
-            For i = 1 To 999999
+            For i = 1 To MAX_INDEX
                 If InIdx(i).Ma <> 0 Then
                     mat = InIdx(i).Ma
                     d = Ma(mat)
@@ -412,7 +412,7 @@ Partial Module MdOutput
             Next
 
             ' Rows are written in InIdx order, and only for entries whose Sh is non-zero.
-            For i = 1 To 999999
+            For i = 1 To MAX_INDEX
                 If InIdx(i).Sh <> 0 Then
                     iSh = InIdx(i).Sh
                     d = Sh(iSh)

@@ -112,9 +112,9 @@ Partial Module MdSprGet
                                                     SprGetCircle = .ColumnHeader.Cells(0, ColNum).Text & "には1以上を入力して下さい。"
                                                     Exit Function
                                                 Else
-                                                    If c > 999999 Then
+                                                    If c > MAX_INDEX Then
                                                         Call SprTopLeftActive(SprObj, RowNum, ColNum)
-                                                        SprGetCircle = "サークルIDが最大値を超えています。IDの最大値は" & 999999 & "です。"
+                                                        SprGetCircle = "サークルIDが最大値を超えています。IDの最大値は" & MAX_INDEX & "です。"
                                                         Exit Function
                                                     ElseIf InIdx(c).Gm <> 0 Then
                                                         Call SprTopLeftActive(SprObj, RowNum, ColNum)

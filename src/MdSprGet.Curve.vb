@@ -98,9 +98,9 @@ Partial Module MdSprGet
                                                 SprTopLeftActive(SprObj, CRow, Idx)
                                                 Return .ColumnHeader.Cells(0, Idx).Text & "には1以上を入力して下さい。"
                                             End If
-                                            If c > 999999 Then
+                                            If c > MAX_INDEX Then
                                                 SprTopLeftActive(SprObj, CRow, Idx)
-                                                Return "カーブIDが最大値を超えています。" & "IDの最大値は" & CStr(999999) & "です。"
+                                                Return "カーブIDが最大値を超えています。" & "IDの最大値は" & MAX_INDEX & "です。"
                                             End If
                                             ' InIdx(c).Gm is shared by all geometry, so a curve ID
                                             ' must differ from every geometry ID, not just other

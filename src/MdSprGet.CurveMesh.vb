@@ -120,10 +120,10 @@ Partial Module MdSprGet
                                             SprGetCurveMesh = sBuf & "には1以上を入力して下さい。"
                                             Exit Function
                                         End If
-                                        If idBuf > 999999 Then
+                                        If idBuf > MAX_INDEX Then
                                             SprTopLeftActive(SprObj, row, col)
                                             SprGetCurveMesh = "IDが最大値を超えています。" & _
-                                                "IDの最大値は" & 999999 & "です。"
+                                                "IDの最大値は" & MAX_INDEX & "です。"
                                             Exit Function
                                         End If
                                         ' A nonzero InIdx entry means an earlier row already holds

@@ -131,12 +131,12 @@ Partial Module MdSprGet
                                 End If
 
                                 ' 最大値ﾁｪｯｸ
-                                If e_id > 999999 Then
+                                If e_id > MAX_INDEX Then
                                     ' 基準位置
                                     Call SprTopLeftActive(SprObj, row, col)
 
                                     SprGetEditCurve = "カーブ編集IDが最大値を超えています。" _
-                                       & "IDの最大値は" & 999999 & "です。"
+                                       & "IDの最大値は" & MAX_INDEX & "です。"
 
                                     Exit Function
 

@@ -88,9 +88,9 @@ Partial Module MdSprGet
                                                 SprTopLeftActive(SprObj, intGyou, intRetu)
                                                 Return .ColumnHeader.Cells(0, intRetu).Text & "には1以上を入力して下さい。"
 
-                                            ElseIf IntValue > 999999 Then
+                                            ElseIf IntValue > MAX_INDEX Then
                                                 SprTopLeftActive(SprObj, intGyou, intRetu)
-                                                Return "IDが最大値を超えています。IDの最大値は" & 999999 & "です。"
+                                                Return "IDが最大値を超えています。IDの最大値は" & MAX_INDEX & "です。"
                                             ElseIf InIdx(IntValue).Gm <> 0 Then
                                                 SprTopLeftActive(SprObj, intGyou, intRetu)
                                                 Return "IDが他のジオメトリIDと重複しています。同じIDは使用しないで下さい。"

@@ -107,9 +107,9 @@ Partial Module MdSprGet
                                                 SprGetEditSurface = ACSheet.ColumnHeader.Cells(0, c).Text & "には1以上を入力して下さい。"
                                                 Exit Function
                                             End If
-                                            If id > 999999 Then
+                                            If id > MAX_INDEX Then
                                                 Call SprTopLeftActive(SprObj, r, c) 'セルアクティブ、画面位置の制御
-                                                SprGetEditSurface = "IDが最大値を超えています。IDの最大値は" & CStr(999999) & "です。"
+                                                SprGetEditSurface = "IDが最大値を超えています。IDの最大値は" & MAX_INDEX & "です。"
                                                 Exit Function
                                             End If
                                             ' InIdx maps an ID to its Gm index, and 0 means the ID

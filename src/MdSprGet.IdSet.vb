@@ -107,9 +107,9 @@ Partial Module MdSprGet
                                                 ' values, and r counts from 0.
                                                 msg = .ColumnHeader.Cells(0, c).Text & Str(r) & "には1以上を入力して下さい。"
                                                 Return msg
-                                            ElseIf iID > 999999 Then
+                                            ElseIf iID > MAX_INDEX Then
                                                 SprTopLeftActive(SprObj, r, c)
-                                                msg = "IDが最大値を超えています。IDの最大値は" & 999999 & "です。"
+                                                msg = "IDが最大値を超えています。IDの最大値は" & MAX_INDEX & "です。"
                                                 Return msg
                                             End If
 

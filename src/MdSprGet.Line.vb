@@ -81,9 +81,9 @@ Partial Module MdSprGet
                                             SprGetLine = .ColumnHeader.Cells(0, Col).Text & Str(Row) & "には1以上を入力して下さい。"
                                             Exit Function
                                         End If
-                                        If intDat > 999999 Then
+                                        If intDat > MAX_INDEX Then
                                             Call SprTopLeftActive(SprObj, Row, Col)
-                                            SprGetLine = "ラインIDが最大値を超えています。IDの最大値は" & 999999 & "です。"
+                                            SprGetLine = "ラインIDが最大値を超えています。IDの最大値は" & MAX_INDEX & "です。"
                                             Exit Function
                                         End If
                                         ' InIdx is shared by all geometry kinds and holds 0 for an

@@ -86,10 +86,10 @@ Partial Module MdSprGet
 
                                         SprGetPoint = sprActSheet.ColumnHeader.Cells(0, ColIdx).Text & "には1以上を入力して下さい。"
                                         Exit Function
-                                    ElseIf TmpIdx > 999999 Then
+                                    ElseIf TmpIdx > MAX_INDEX Then
                                         SprTopLeftActive(SprObj, RowIdx, ColIdx)
 
-                                        SprGetPoint = "ポイントIDが最大値を超えています。IDの最大値は" & 999999 & "です。"
+                                        SprGetPoint = "ポイントIDが最大値を超えています。IDの最大値は" & MAX_INDEX & "です。"
                                         Exit Function
                                     ElseIf MdMain.InIdx(TmpIdx).Po <> 0 Then
                                         SprTopLeftActive(SprObj, RowIdx, ColIdx)

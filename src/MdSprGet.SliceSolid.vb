@@ -104,9 +104,9 @@ Partial Module MdSprGet
                                                     ' entry is then set to this record's index, so later
                                                     ' rows with the same ID are rejected. Because zero
                                                     ' means free, record indices start at 1.
-                                                    If id > 999999 Then
+                                                    If id > MAX_INDEX Then
                                                         SprTopLeftActive(SprObj, i, j)
-                                                        SprGetSliceSolid = "IDが最大値を超えています。IDの最大値は" & CStr(999999) & "です。"
+                                                        SprGetSliceSolid = "IDが最大値を超えています。IDの最大値は" & MAX_INDEX & "です。"
                                                         Exit Function
                                                     Else
                                                         If InIdx(id).Gm <> 0 Then

@@ -156,9 +156,9 @@ Partial Module MdSprGet
                                             ElseIf ai_Point <= 0 Then
                                                 MdSprChange.SprTopLeftActive(SprObj, i, j)
                                                 Return Key1 & "には1以上を入力して下さい。"
-                                            ElseIf ai_Point > 999999 Then
+                                            ElseIf ai_Point > MAX_INDEX Then
                                                 MdSprChange.SprTopLeftActive(SprObj, i, j)
-                                                Return "ソリッドIDが最大値を超えています。IDの最大値は" & 999999 & "です。"
+                                                Return "ソリッドIDが最大値を超えています。IDの最大値は" & MAX_INDEX & "です。"
                                             ElseIf inidx(ai_Point).Gm Then
                                                 MdSprChange.SprTopLeftActive(SprObj, i, j)
                                                 Return "ソリッドIDが他のジオメトリIDと重複しています。同じIDは使用しないで下さい。"

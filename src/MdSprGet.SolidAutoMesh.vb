@@ -94,9 +94,9 @@ Partial Module MdSprGet
                                                     SprTopLeftActive(SprObj, row, col)
                                                     SprGetSolidAutoMesh = name & "には1以上を入力して下さい。"
                                                     Exit Function
-                                                ElseIf idx > 999999 Then
+                                                ElseIf idx > MAX_INDEX Then
                                                     SprTopLeftActive(SprObj, row, col)
-                                                    SprGetSolidAutoMesh = "IDが最大値を超えています。IDの最大値は" & 999999 & "です。"
+                                                    SprGetSolidAutoMesh = "IDが最大値を超えています。IDの最大値は" & MAX_INDEX & "です。"
                                                     Exit Function
                                                 ElseIf InIdx(idx).Sop <> 0 Then
                                                     SprTopLeftActive(SprObj, row, col)

@@ -100,9 +100,9 @@ Partial Module MdSprGet
                                                 GoTo Exit_SprGetSolidMeshSize
                                             End If
                                             ' Accepted IDs run from 1 to 999999.
-                                            If rtn > 999999 Then
+                                            If rtn > MAX_INDEX Then
                                                 Call SprTopLeftActive(SprObj, i, j)
-                                                ans = "IDが最大値を超えています。IDの最大値は" & 999999 & "です。"
+                                                ans = "IDが最大値を超えています。IDの最大値は" & MAX_INDEX & "です。"
                                                 GoTo Exit_SprGetSolidMeshSize
                                             End If
                                             ' A nonzero entry means an earlier row has already

@@ -111,9 +111,9 @@ Partial Module MdSprGet
 										SprGetSpline = s14.ColumnHeader.Cells(0, cCol).Text & "には１以上を入力して下さい。"
 										Exit Function
 									End If
-									If WdInt > 999999 Then
+									If WdInt > MAX_INDEX Then
 										SprTopLeftActive(SprObj, cNo, cCol) '該当するセルをアクティブにする
-										SprGetSpline = "スプラインIDが最大値を超えています。IDの最大値は" & 999999 & "です。"
+										SprGetSpline = "スプラインIDが最大値を超えています。IDの最大値は" & MAX_INDEX & "です。"
 										Exit Function
 									End If
 									' A nonzero InIdx(...).Gm means another geometry row already

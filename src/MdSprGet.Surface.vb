@@ -133,9 +133,9 @@ Partial Module MdSprGet
                                                 ErrStr = .ColumnHeader.Cells(0, Max).Text & "には1以上を入力して下さい。"
                                                 Return ErrStr
                                             End If
-                                            If id > 999999 Then
+                                            If id > MAX_INDEX Then
                                                 SprTopLeftActive(SprObj, i, Max)
-                                                ErrStr = "サーフェイスIDが最大値を超えています。IDの最大値は" & 999999 & "です。"
+                                                ErrStr = "サーフェイスIDが最大値を超えています。IDの最大値は" & MAX_INDEX & "です。"
                                                 Return ErrStr
                                             End If
                                             ' InIdx maps a geometry ID to its record index, so

@@ -101,9 +101,9 @@ Partial Module MdSprGet
                                         SprTopLeftActive(SprObj, r, c)
                                         Return "" & strT & "には1以上を入力して下さい。"
                                     End If
-                                    If intData > 999999 Then
+                                    If intData > MAX_INDEX Then
                                         SprTopLeftActive(SprObj, r, c)
-                                        Return "IDが最大値を超えています。IDの最大値は" & 999999 & "です。"
+                                        Return "IDが最大値を超えています。IDの最大値は" & MAX_INDEX & "です。"
                                     End If
                                     ' A nonzero entry means an earlier row already registered this
                                     ' ID.

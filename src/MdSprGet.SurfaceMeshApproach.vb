@@ -104,10 +104,10 @@ Partial Module MdSprGet
                                             Else
                                                 ' InIdx maps an ID to its Sua index, so a nonzero
                                                 ' entry means an earlier row already took this ID.
-                                                If W_int > 999999 Then
+                                                If W_int > MAX_INDEX Then
                                                     Call SprTopLeftActive(SprObj, RowIdx, ColIdx)
                                                     SprGetSurfaceMeshApproach = "IDが最大値を超えています。IDの最大値は" _
-                                                                              & 999999 & "です。"
+                                                                              & MAX_INDEX & "です。"
                                                     Exit Function
                                                 ElseIf InIdx(W_int).Sua <> 0 Then
                                                     Call SprTopLeftActive(SprObj, RowIdx, ColIdx)

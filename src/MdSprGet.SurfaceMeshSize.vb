@@ -91,9 +91,9 @@ Partial Module MdSprGet
                                             If iWk < 1 Then
                                                 SprTopLeftActive(SprObj, R, C)
                                                 Return strWK & "には1以上を入力して下さい。" 'Fall Throughしない
-                                            ElseIf iWk > 999999 Then
+                                            ElseIf iWk > MAX_INDEX Then
                                                 SprTopLeftActive(SprObj, R, C)
-                                                Return "IDが最大値を超えています。" & "IDの最大値は" & CStr(999999) & "です。" 'Fall Throughしない
+                                                Return "IDが最大値を超えています。" & "IDの最大値は" & MAX_INDEX & "です。" 'Fall Throughしない
                                             Else
                                                 If InIdx(iWk).Sum <> 0 Then
                                                     SprTopLeftActive(SprObj, R, C)

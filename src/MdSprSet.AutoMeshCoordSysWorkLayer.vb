@@ -44,7 +44,7 @@ Partial Module MdSprSet
                 ' InIdx is scanned by position, and a zero Sop index means there is no entry
                 ' there. Rows are packed from row 0 without gaps, so the sheet row and the InIdx
                 ' position usually differ.
-                For i As Integer = 1 To 999999
+                For i As Integer = 1 To MAX_INDEX
                     iSopIdx = InIdx(i).Sop
                     If iSopIdx = 0 Then
                         GoTo Continue_For
@@ -168,7 +168,7 @@ Continue_For:
                 cModel = .ActiveSheet.Models.Data
                 cModel.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
 
-                For i As Integer = 1 To 999999
+                For i As Integer = 1 To MAX_INDEX
                     CsysIdx = InIdx(i).Cs
                     If CsysIdx = 0 Then
                         GoTo Continue_For
@@ -281,7 +281,7 @@ Continue_For:
                 cModel = .ActiveSheet.Models.Data
                 cModel.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
 
-                For i As Integer = 1 To 999999
+                For i As Integer = 1 To MAX_INDEX
                     LclIdx = InIdx(i).Ln
                     If LclIdx = 0 Then
                         GoTo Continue_For
@@ -403,7 +403,7 @@ Continue_For:
                 cModel = .ActiveSheet.Models.Data
                 cModel.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
 
-                For i As Integer = 1 To 999999
+                For i As Integer = 1 To MAX_INDEX
                     WorkIdx = InIdx(i).Ws
                     If WorkIdx = 0 Then
                         GoTo Continue_For
@@ -515,7 +515,7 @@ Continue_For:
                 cModel = .ActiveSheet.Models.Data
                 cModel.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
 
-                For i As Integer = 1 To 999999
+                For i As Integer = 1 To MAX_INDEX
                     WorkIdx = InIdx(i).Wp
                     If WorkIdx = 0 Then
                         GoTo Continue_For
@@ -571,7 +571,7 @@ Continue_For:
                 cModel = .ActiveSheet.Models.Data
                 cModel.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
 
-                For i As Integer = 1 To 999999
+                For i As Integer = 1 To MAX_INDEX
                     LayIdx = InIdx(i).Ls
                     If LayIdx = 0 Then
                         GoTo Continue_For

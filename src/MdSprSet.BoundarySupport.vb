@@ -52,7 +52,7 @@ Partial Module MdSprSet
 				DataClass.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
 
 
-				For ix = 1 To 999999
+				For ix = 1 To MAX_INDEX
 					If (InIdx(ix).Bc <> 0) Then
 						cntP = InIdx(ix).Bc
 
@@ -167,7 +167,7 @@ Partial Module MdSprSet
 
 				DataClass.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
 
-				For ix = 1 To 999999
+				For ix = 1 To MAX_INDEX
 					If (InIdx(ix).Vs <> 0) Then
 						ns = InIdx(ix).Vs
 

@@ -82,7 +82,7 @@ Partial Module MdSprSet
                 ''''''''''''''''''''''''''''''''''''''''
                 '中でのﾓｰﾄﾞﾚｽの時、読み飛ばす(行インクリメントしない)
                 '形状でない時、読み飛ばす(行インクリメントしない)
-                For Idx = 1 To 999999
+                For Idx = 1 To MAX_INDEX
                     ' Entries with no Gm index are skipped without using a row, so the sheet rows
                     ' stay contiguous.
                     If InIdx(Idx).Gm <> 0 Then
@@ -318,7 +318,7 @@ Partial Module MdSprSet
                 ''''''''''''''''''''''''''''''''''''''''
                 '中でのﾓｰﾄﾞﾚｽの時、読み飛ばす(行インクリメントしない)
                 '形状でない時、読み飛ばす(行インクリメントしない)
-                For Idx = 1 To 999999
+                For Idx = 1 To MAX_INDEX
                     If InIdx(Idx).Gm <> 0 Then
                         iGmIndex = InIdx(Idx).Gm
                         With Gm(iGmIndex)

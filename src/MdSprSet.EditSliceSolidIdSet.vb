@@ -37,7 +37,7 @@ Partial Module MdSprSet
                 ' Every slot from 1 to 999999 is scanned. A Gm index of 0 marks an empty slot, so
                 ' index 0 is never a real operation. The Tmp trackers therefore use 0 to mean "no
                 ' earlier operation".
-                For Col = 1 To 999999
+                For Col = 1 To MAX_INDEX
 
                     If InIdx(Col).Gm <> 0 Then
                         '*プロパティ取得*
@@ -159,7 +159,7 @@ PrfEnd:
                 Dim TmpOperGmIdx As Integer = 0     '動作選択
                 Dim TmpRotaGmIdx As Integer = 0     '移動コピー移動方向
 
-                For Col = 1 To 999999
+                For Col = 1 To MAX_INDEX
 
                     If InIdx(Col).Gm <> 0 Then
                         '*プロパティ取得*
@@ -337,7 +337,7 @@ PrfEnd:
                 Dim TmpGmMSurfIDX As Integer       '自由曲面ＩＤＸ
                 Dim TmpGmCoordIDX As Integer       '座標比較ＩＤＸ
 
-                For Col = 1 To 999999
+                For Col = 1 To MAX_INDEX
 
                     If InIdx(Col).Gm <> 0 Then
                         '*プロパティ取得*

@@ -180,7 +180,7 @@ Partial Module MdSprSet
                 dataModel.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
 
                 ' Only slots with a nonzero Ma index produce a row, in slot order.
-                For iRow As Integer = 1 To 999999
+                For iRow As Integer = 1 To MAX_INDEX
                     If InIdx(iRow).Ma = 0 Then Continue For
                     Idx = InIdx(iRow).Ma
                     With Ma(Idx)

@@ -31,7 +31,7 @@ Partial Module MdSprSet
                 ModelDatMain.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
                 ' Every index up to 999999 is scanned. Entries with Ly = 0 are skipped, so no
                 ' blank rows appear between layers.
-                For i = 1 To 999999
+                For i = 1 To MAX_INDEX
                     If InIdx(i).Ly <> 0 Then
                         j = InIdx(i).Ly
                         With Ly(j)
@@ -80,7 +80,7 @@ Partial Module MdSprSet
                 .ActiveSheetIndex = GetSheetIndex(SprObj, "節点質量")
                 ModelDatMain = CType(.ActiveSheet.Models.Data, FarPoint.Win.Spread.Model.DefaultSheetDataModel)
                 ModelDatMain.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
-                For i = 1 To 999999
+                For i = 1 To MAX_INDEX
                     If InIdx(i).Ms <> 0 Then
                         j = InIdx(i).Ms
                         With Ms(j)
@@ -166,7 +166,7 @@ Partial Module MdSprSet
                 .ActiveSheetIndex = GetSheetIndex(SprObj, "剛体要素")
                 ModelDatMain = CType(.ActiveSheet.Models.Data, FarPoint.Win.Spread.Model.DefaultSheetDataModel)
                 ModelDatMain.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
-                For i = 1 To 999999
+                For i = 1 To MAX_INDEX
                     If InIdx(i).Rb <> 0 Then
                         j = InIdx(i).Rb
                         With Rb(j)
@@ -298,7 +298,7 @@ Partial Module MdSprSet
                 .ActiveSheetIndex = GetSheetIndex(SprObj, "多点拘束")
                 ModelDatMain = CType(.ActiveSheet.Models.Data, FarPoint.Win.Spread.Model.DefaultSheetDataModel)
                 ModelDatMain.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
-                For i = 1 To 999999
+                For i = 1 To MAX_INDEX
                     If InIdx(i).Mp <> 0 Then
                         j = InIdx(i).Mp
                         With Mp(j)

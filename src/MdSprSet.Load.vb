@@ -48,7 +48,7 @@ Partial Module MdSprSet
 
                 ' Rows follow InIdx order. An index whose Lo is 0 has no load case and adds no
                 ' row.
-                For LINo = 1 To 999999
+                For LINo = 1 To MAX_INDEX
                     If InIdx(LINo).Lo <> 0 Then
 
                         MLOKey = InIdx(LINo).Lo

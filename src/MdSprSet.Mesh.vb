@@ -41,7 +41,7 @@ Partial Module MdSprSet
         Call sheetData.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
 
         '全要素カーブメッシュの表示
-        For i As Integer = 1 To 999999
+        For i As Integer = 1 To MAX_INDEX
 
           'サーチ
           If InIdx(i).Cum <> 0 Then
@@ -156,7 +156,7 @@ Partial Module MdSprSet
         '全要素サーフェイスメッシュアプローチの表示
         Call sheetData.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
 
-        For i As Integer = 1 To 999999
+        For i As Integer = 1 To MAX_INDEX
 
           'サーチ
           If InIdx(i).Sua <> 0 Then
@@ -263,7 +263,7 @@ Partial Module MdSprSet
         '全要素サーフェイスメッシュサイズの表示
         Call sheetData.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
 
-        For i As Integer = 1 To 999999
+        For i As Integer = 1 To MAX_INDEX
 
           'サーチ
           If InIdx(i).Sum <> 0 Then
@@ -354,7 +354,7 @@ Partial Module MdSprSet
         '全要素サーフィスオートメッシュの表示
         Call sheetData.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
 
-        For i As Integer = 1 To 999999
+        For i As Integer = 1 To MAX_INDEX
 
           'サーチ
           If InIdx(i).Sup <> 0 Then
@@ -507,7 +507,7 @@ Partial Module MdSprSet
         '全要素ソリッドメッシュサイズの表示
         Call sheetData.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
 
-        For i As Integer = 1 To 999999
+        For i As Integer = 1 To MAX_INDEX
 
           'サーチ
           If InIdx(i).Som <> 0 Then

@@ -26,7 +26,7 @@ Partial Module MdSprSet
                 pDefine.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
 
                 '固有値解析DATA代入
-                For i = 1 To 999999
+                For i = 1 To MAX_INDEX
                     ' Rows follow InIdx order, not Eg order; an InIdx entry of 0 adds no row, so
                     ' wr only counts written rows.
                     If InIdx(i).Eg <> 0 Then
@@ -76,7 +76,7 @@ Partial Module MdSprSet
                 pDefine.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
 
                 '動解析DATA代入
-                For i = 1 To 999999
+                For i = 1 To MAX_INDEX
                     If InIdx(i).Dl <> 0 Then
                         j = InIdx(i).Dl
                         wr += 1

@@ -32,7 +32,7 @@ Partial Module MdSprSet
                 wData.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
 
                 '板要素追加
-                For j = 1 To 999999
+                For j = 1 To MAX_INDEX
 
                     '状態チェック
                     If InIdx(j).Sh = 0 Then GoTo Panel1_Next_Loop
@@ -123,7 +123,7 @@ Panel1_Next_Loop:
                 wData.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
 
                 ' 梁要素追加
-                For j = 1 To 999999
+                For j = 1 To MAX_INDEX
 
                     ' 状態チェック
                     If InIdx(j).Ba = 0 Then GoTo Panel1_Next_Loop
@@ -223,7 +223,7 @@ Panel1_Next_Loop:
                 wData.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
 
                 'ソリッド要素追加
-                For j = 1 To 999999
+                For j = 1 To MAX_INDEX
 
                     '状態チェック
                     If InIdx(j).So = 0 Then GoTo Panel1_Next_Loop
@@ -298,7 +298,7 @@ Panel1_Next_Loop:
                 wData.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
 
                 'ポイント追加
-                For j = 1 To 999999
+                For j = 1 To MAX_INDEX
 
                     '状態チェック
                     If InIdx(j).Po = 0 Then GoTo Panel1_Next_Loop
@@ -398,7 +398,7 @@ Panel1_Next_Loop:
                 wData.ClearData(0, 0, .ActiveSheet.RowCount, .ActiveSheet.ColumnCount)
 
                 'ライン追加
-                For j = 1 To 999999
+                For j = 1 To MAX_INDEX
 
                     '状態チェック
                     If InIdx(j).Gm = 0 Then GoTo Panel1_Next_Loop

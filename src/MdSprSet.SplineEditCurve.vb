@@ -46,7 +46,7 @@ Partial Module MdSprSet
             rmaxl = SprObj.ActiveSheet.ColumnCount
 
             j = -1
-            For i = 1 To 999999
+            For i = 1 To MAX_INDEX
 
                 ' An InIdx entry of 0 means no shape and is skipped, so pidx is never 0. Each
                 ' previous-curve index can therefore use 0 to mean that no earlier curve of its
@@ -567,7 +567,7 @@ Partial Module MdSprSet
                                 SprObj.ActiveSheet.ColumnCount)
 
             j = -1
-            For i = 1 To 999999
+            For i = 1 To MAX_INDEX
 
                 If InIdx(i).Gm = 0 Then Continue For
                 pidx = InIdx(i).Gm

@@ -47,7 +47,7 @@ Partial Module MdSprSet
                 Dim PregGm As Integer
                 ' Rows follow InIdx order from 1 to 999999. Entries whose Gm is 0 are skipped, and
                 ' only types 80 to 129 become rows on this sheet.
-                For i As Integer = 1 To 999999
+                For i As Integer = 1 To MAX_INDEX
                     If InIdx(i).Gm <> 0 Then
                         iGm = InIdx(i).Gm
                         With Gm(iGm)
@@ -350,7 +350,7 @@ Partial Module MdSprSet
                 Dim iGm As Integer
                 Dim PregGm As Integer
                 ' Rows follow InIdx order, and only types 160 to 179 become rows on this sheet.
-                For i As Integer = 1 To 999999
+                For i As Integer = 1 To MAX_INDEX
                     If InIdx(i).Gm <> 0 Then
                         iGm = InIdx(i).Gm
                         With Gm(iGm)
@@ -570,7 +570,7 @@ Partial Module MdSprSet
                 Dim iGm As Integer
                 Dim PregGm As Integer
                 ' Rows follow InIdx order, and only types 130 to 139 become rows on this sheet.
-                For i As Integer = 1 To 999999
+                For i As Integer = 1 To MAX_INDEX
                     If InIdx(i).Gm <> 0 Then
                         iGm = InIdx(i).Gm
                         With Gm(iGm)
