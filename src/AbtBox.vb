@@ -1,5 +1,3 @@
-Imports System.IO
-
 Public NotInheritable Class AbtBox
     '-------------------
     '   フォームロード時
@@ -7,13 +5,6 @@ Public NotInheritable Class AbtBox
     Private Sub AboutBox_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
             'アプリケーション・タイトルの表示
-            If My.Application.Info.Title <> "" Then
-                Dim aaa As String = My.Application.Info.Description & "[" & My.Application.Info.Title & "]"
-            Else
-                '  ファイル名の取得(拡張子なし)
-                Dim aaa As String = Path.GetFileNameWithoutExtension(My.Application.Info.AssemblyName)
-            End If
-
             ' If Title is empty, the caption is only the suffix.
             Me.Text = My.Application.Info.Title & "のバージョン情報"
             ' Two full-width spaces pad three-character captions to the width of "バージョン", so the
