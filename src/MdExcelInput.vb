@@ -778,29 +778,12 @@ Module MdExcelInput
                                     Case "MID"
                                         .mid = Rw(Ni)
                                     Case "TYPE"
-                                        ' The type is upper-cased so the shape match below and
+                                        ' The type is upper-cased so GetBarDimension's shape match and
                                         ' the "J", "U" and "INPUT" tests accept any letter
                                         ' case from the sheet. ToUpper is late-bound, so the
                                         ' TYPE cell must come back as text.
                                         .Type = Rw(Ni).ToUpper()
-
-                                        Select Case .Type
-                                            Case "ROD"
-                                                FlagDimension = 1
-                                            Case "TUBE", "BAR"
-                                                FlagDimension = 2
-                                            Case "HEXA"
-                                                FlagDimension = 3
-                                            Case "L", "CHAN", "T", "BOX", "CROSS", "H", "T1", "I1", "CHAN1", "Z", _
-                                                "CHAN2", "T2", "HAT"
-                                                FlagDimension = 4
-                                            Case "HAT1"
-                                                FlagDimension = 5
-                                            Case "I", "BOX1"
-                                                FlagDimension = 6
-                                            Case Else
-                                                FlagDimension = 0
-                                        End Select
+                                        FlagDimension = GetBarDimension(.Type)
                                     Case Else
                                         ' .Type must already hold a value when a section
                                         ' column is reached, so TYPE has to sit left of every
