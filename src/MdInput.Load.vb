@@ -418,16 +418,14 @@ Partial Module MdInput
                             Select Case .Type
                                 Case "PREB", "FORN", "FORB", "MOMN", "MOMB", "DISN", "DISB", "ROTN", "ROTB",
                                      "PBFX", "PBFY", "PBFZ", "PBXE", "PBYE", "PBZE"
+                                    arId = lIdx_p2
                                     Select Case .Type
                                         Case "PREB"
                                             idx = j - 6
-                                            arId = lIdx_p2
                                         Case "FORN", "FORB", "MOMN", "MOMB", "DISN", "DISB", "ROTN", "ROTB"
                                             idx = j - 9
-                                            arId = lIdx_p2
                                         Case "PBFX", "PBFY", "PBFZ", "PBXE", "PBYE", "PBZE"
                                             idx = j - 8
-                                            arId = lIdx_p2
                                     End Select
                                     If idx >= 0 Then
                                         ' A blank coordinate is taken from the same point and axis
