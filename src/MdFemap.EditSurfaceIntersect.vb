@@ -257,10 +257,7 @@ Partial Module MdFemap
                                                     ' point of the new curve and to differ at the other end,
                                                     ' so an original curve spanning the same two points is
                                                     ' not taken.
-                                                    If (ip1(0) = ipot1(0) AndAlso ip1(1) <> ipot1(1)) Or
-                                                        (ip1(0) = ipot1(1) AndAlso ip1(1) <> ipot1(0)) Or
-                                                        (ip1(1) = ipot1(1) AndAlso ip1(0) <> ipot1(0)) Or
-                                                        (ip1(1) = ipot1(0) AndAlso ip1(0) <> ipot1(1)) Then
+                                                    If SharesOneEndPoint(ip1, ipot1) Then
                                                         rBuf = FemapCurveSize(Curve2PointSub(ic, ic1), Cur1Dv(ic3, ic4))
                                                         If rBuf.Length <> 0 Then
                                                             FemapGeometryEditSufaceIntersect = "サーフェイス編集ID:" & .id & "で処理に失敗しました。" & ControlChars.Lf
@@ -281,10 +278,7 @@ Partial Module MdFemap
 
                                                     For ic4 = 0 To Cur2(ic3) - 1
                                                         rBuf = MdFemapModel.GetCurveEndPoint(Cur2sub(ic3, ic4), ip2, ipot1)
-                                                        If (ip1(0) = ipot1(0) AndAlso ip1(1) <> ipot1(1)) Or
-                                                            (ip1(0) = ipot1(1) AndAlso ip1(1) <> ipot1(0)) Or
-                                                            (ip1(1) = ipot1(1) AndAlso ip1(0) <> ipot1(0)) Or
-                                                            (ip1(1) = ipot1(0) AndAlso ip1(0) <> ipot1(1)) Then
+                                                        If SharesOneEndPoint(ip1, ipot1) Then
                                                             rBuf = FemapCurveSize(Curve2PointSub(ic, ic1), Cur2Dv(ic3, ic4))
                                                             If rBuf.Length <> 0 Then
                                                                 FemapGeometryEditSufaceIntersect = "サーフェイス編集ID:" & .id & "で処理に失敗しました。" & ControlChars.Lf
@@ -326,10 +320,7 @@ Partial Module MdFemap
                                         ' surface ic.
                                         For ic3 = 0 To Cur1(ic) - 1
                                             rBuf = MdFemapModel.GetCurveEndPoint(Cur1sub(ic, ic3), ip2, ipot1)
-                                            If (ip1(0) = ipot1(0) AndAlso ip1(1) <> ipot1(1)) Or
-                                                (ip1(0) = ipot1(1) AndAlso ip1(1) <> ipot1(0)) Or
-                                                (ip1(1) = ipot1(1) AndAlso ip1(0) <> ipot1(0)) Or
-                                                (ip1(1) = ipot1(0) AndAlso ip1(0) <> ipot1(1)) Then
+                                            If SharesOneEndPoint(ip1, ipot1) Then
                                                 rBuf = FemapCurveSize(Cus(ic, ic1), Cur1Dv(ic, ic3))
                                                 If rBuf.Length <> 0 Then
                                                     FemapGeometryEditSufaceIntersect = "サーフェイス編集ID:" & .id & "で処理に失敗しました。" & ControlChars.Lf
@@ -362,10 +353,7 @@ Partial Module MdFemap
                                     ElseIf ip1(0) < id_curve1 Or ip1(1) < id_curve1 Then
                                         For ic3 = 0 To Cur2(ic) - 1
                                             rBuf = MdFemapModel.GetCurveEndPoint(Cur2sub(ic, ic3), ip2, ipot1)
-                                            If (ip1(0) = ipot1(0) AndAlso ip1(1) <> ipot1(1)) Or
-                                                (ip1(0) = ipot1(1) AndAlso ip1(1) <> ipot1(0)) Or
-                                                (ip1(1) = ipot1(1) AndAlso ip1(0) <> ipot1(0)) Or
-                                                (ip1(1) = ipot1(0) AndAlso ip1(0) <> ipot1(1)) Then
+                                            If SharesOneEndPoint(ip1, ipot1) Then
                                                 rBuf = FemapCurveSize(Cus2(ic, ic1), Cur2Dv(ic, ic3))
                                                 If rBuf.Length <> 0 Then
                                                     FemapGeometryEditSufaceIntersect = "サーフェイス編集ID:" & .id & "で処理に失敗しました。" & ControlChars.Lf
@@ -674,6 +662,13 @@ Partial Module MdFemap
 
         End Try
 
+    End Function
+
+    ' True when the two curves, given by their end point IDs, share one end point and differ at
+    ' the other, so a curve spanning the same two points does not count.
+    Private Function SharesOneEndPoint(ByVal a() As Integer, ByVal b() As Integer) As Boolean
+        Return (a(0) = b(0) AndAlso a(1) <> b(1)) Or (a(0) = b(1) AndAlso a(1) <> b(0)) Or
+            (a(1) = b(1) AndAlso a(0) <> b(0)) Or (a(1) = b(0) AndAlso a(0) <> b(1))
     End Function
 
 End Module
