@@ -285,14 +285,15 @@ Partial Module MdInput
                         If j = 2 Then
                             flagC = True
                         End If
-                        ' END cells recorded in flagLid or flagLid2 are neither parsed nor stored.
+                        ' END cells recorded in flagLid or flagLid2 are neither parsed nor stored. Any
+                        ' other END in an integer column reads as 0, which the point kinds skip.
                         If flagLid = j Then
                         ElseIf flagLid2 = j Then
                         Else
                             If flagC = True Then
                                 If Integer.TryParse(str(j), actData) Then
-                                ElseIf j = 2 Then
-                                    GetFileSurface = numRow.ToString & "行目のサーフェイスデータのpidをチェックして下さい。" & Chr(10) & "idには整数を入力して下さい。"
+                                ElseIf j = 2 OrElse str(j).Trim.ToUpper <> "END" Then
+                                    GetFileSurface = numRow.ToString & "行目のサーフェイスデータの" & If(j - 2 < kwd.Length, kwd(j - 2), "id") & "をチェックして下さい。" & Chr(10) & "idには整数を入力して下さい。"
                                     Exit Function
                                 End If
                             Else

@@ -14,6 +14,7 @@ Public Class FileModelTests
     <InlineData("PO , 1 , 0 , 0 , 0" & vbCrLf & "PO , 1 , 1 , 0 , 0", "idが重複しています。")>
     <InlineData("BA , 22 , BOXB , 1 , BOX , 100.0 , , 6.0 , 6.0", "梁プロパティデータのdim2をチェックして下さい。")>
     <InlineData("LNPX , 1 , 0 , 1 , 0.0" & vbCrLf & "CPLNPX , 1 , 1 , 1 , 1 , 4000.0 , 1", "データ数は３＋３×ｎ入力して下さい。")>
+    <InlineData("SUBC , 10 , 0 , 1 , 2 , X , 4 , END , 4", "カーブ3をチェックして下さい。")>
     Public Sub RejectsBadLines(text As String, expected As String)
         Dim f = Path.GetTempFileName()
         File.WriteAllText(f, "AN , 0 , 1 , 3" & vbCrLf & "CN , 3" & vbCrLf & text & vbCrLf)
