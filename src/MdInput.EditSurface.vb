@@ -122,6 +122,8 @@ Partial Module MdInput
                             .iType = 162
                             Labsur = Labsur3
                         Case "SL"
+                            .iType = 163
+                            Labsur = {"pid", "削除", "サーフェイスID", "X座標1", "Y座標1", "Z座標1", "X座標2", "Y座標2", "Z座標2", "X座標3", "Y座標3", "Z座標3"}
                         Case "PS"
                             .iType = 166
                             Labsur = Labsur4
