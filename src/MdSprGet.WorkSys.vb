@@ -23,12 +23,12 @@ Partial Module MdSprGet
 			Dim YWk(2) As Double
 			Dim ZWk(2) As Double
 			Dim PoId(2) As Integer
-			' These four statics keep their values between calls and are not reset here, so a
-			' blank coordinate can be copied from a plane read in an earlier call.
-			Static lType As Integer = 0
-			Static lPoId As Integer = 0
-			Static i3D As Integer = 0
-			Static i2D As Integer = 0
+			' These four start at 0 on every read, so a blank coordinate is copied only from a
+			' plane read earlier on this sheet.
+			Dim lType As Integer = 0
+			Dim lPoId As Integer = 0
+			Dim i3D As Integer = 0
+			Dim i2D As Integer = 0
 			
 			Dim Ret As Boolean
 			

@@ -67,6 +67,15 @@ Public Class SheetTests
         Dim frm = Opened(FileModelTests.Data("minimal.inp"))
         frm.SprInput.Sheets(0).Cells(6, 0).Value = 0  ' 処理ステップ: analysis needs SID and a load
         Assert.Equal({"拘束(SID)は必ず入力して下さい。"}, Ui.Click(frm.MnuFileSave))
+        ' a blank coordinate of the first X plane, after a read whose first plane was an X plane
+        Dim model = Path.Combine(FemapTests.NewFolder(), "planes.inp")
+        Dim withPlanes = Sub(planes As String) File.WriteAllText(model, File.ReadAllText(FileModelTests.Data("minimal.inp")).Replace("END", planes & vbCrLf & "END"))
+        withPlanes("WSX , 1 , 0 , 100.0 , 0.0 , 0.0")
+        Assert.Empty(Ui.Click(Opened(model).MnuFileSave))  ' read, then the save dialog is cancelled
+        withPlanes("WSN , 1 , 0 , 0.0 , 0.0 , 0.0 , 1.0 , 0.0 , 0.0 , 0.0 , 1.0 , 0.0" & vbCrLf & "WSX , 2 , 0 , 5.0 , 0.0 , 0.0")
+        frm = Opened(model)
+        frm.SprInput.Sheets("ワークプレーン").Cells(1, 3).Text = ""
+        Assert.Equal({"原点ポイントは必ず入力して下さい。"}, Ui.Click(frm.MnuFileSave))
     End Sub
 
     <Fact>
