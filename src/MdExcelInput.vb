@@ -1491,8 +1491,10 @@ Module MdExcelInput
                 Return ("Excel形式インプットファイルの｢節点質量｣シートにデータがありません。")
             End If
 
-            ' This follows one title row; records start at index 1.
-            Irow = -1
+            ' Irow starts at -2 because this sheet has two header rows: row -1 holds the
+            ' column titles and row 0 holds the Y and Z tags of the untitled offset columns,
+            ' so the first record is the third sheet row.
+            Irow = -2
             ReDim ColumnTitle(adoTbl.Columns.Count - 1)
             ReDim ColumnData(adoTbl.Columns.Count - 1)
             num.Mass = 0
@@ -1501,7 +1503,7 @@ Module MdExcelInput
             For Each Rw In adoTbl.Rows
                 Irow = Irow + 1
 
-                If Irow = 0 Then                                        'タイトル項目
+                If Irow = -1 Then                                        'タイトル項目
                     For Ni = 1 To adoTbl.Columns.Count - 1
                         If VarType(Rw(Ni)) <> VariantType.Null Then            '第1項目がnullでない場合
                             ColumnTitle(Ni) = Rw(Ni)
@@ -1509,8 +1511,6 @@ Module MdExcelInput
                     Next
                 End If
 
-                ' This reads the same row 0 as the title loop, so ColumnData holds the same
-                ' texts as ColumnTitle.
                 If Irow = 0 Then                                        'スカラー項目
                     For Ni = 1 To adoTbl.Columns.Count - 1
                         If VarType(Rw(Ni)) <> VariantType.Null Then            '第1項目がnullでない場合
