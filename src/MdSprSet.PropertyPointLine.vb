@@ -594,7 +594,7 @@ QQQZ:
 
                         Select Case .iType
 
-                            Case 0 To 7, 9
+                            Case 0 To 7, 8
 
                                 ' 基準点参照
                                 PreLIdxP1 = PreLIdx

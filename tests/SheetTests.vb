@@ -60,6 +60,7 @@ Public Class SheetTests
         Assert.Equal({100.0, 200.0, 100.0, 300.0, 400.0, 300.0}, {90, 91, 92, 93, 94, 95}.Select(Function(id) Gm(InIdx(id).Gm).Width))  ' SUNP and SUPP
         Assert.Equal(5.0, Bc(InIdx(5).Bc).coord)   ' BCY under a BCY at 1.0
         Assert.Equal(1, Ms(InIdx(3).Ms).p)   ' NMP at the point of the NMP above
+        Assert.Equal(1, Gm(InIdx(14).Gm).p1)   ' LIPH at the point of the LIPP above the LICC at 3
     End Sub
 
     <Fact>
