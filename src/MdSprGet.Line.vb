@@ -298,12 +298,12 @@ Partial Module MdSprGet
                     ' Only these types become the source for カーブ1. A later row copies カーブ1 only
                     ' from the latest row of one of these types.
                     Select Case Gm(num.Geometry).iType
-                        Case 3, 5, 6, 7, 8, 9
+                        Case 3, 5, 6, 7, 8, 9, 13, 15, 16, 17, 18
                             Save_Cur1 = num.Geometry
                     End Select
 
                     Select Case Gm(num.Geometry).iType
-                        Case 8, 9
+                        Case 8, 9, 18
                             Save_Cur2 = num.Geometry
                     End Select
 

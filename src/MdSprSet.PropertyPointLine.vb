@@ -578,7 +578,7 @@ QQQZ:
 
                             ' These updates run after every column of this row is written, so the
                             ' comparisons above always see an earlier line.
-                            Case 3, 5, 6, 7, 8, 9
+                            Case 3, 5, 6, 7, 8, 9, 13, 15, 16, 17, 18
 
                                 ' 端Aオフセット
                                 PreLIdxX1 = PreLIdx
@@ -586,7 +586,7 @@ QQQZ:
 
                         Select Case .iType
 
-                            Case 8, 9
+                            Case 8, 9, 18
 
                                 ' 端Bオフセット
                                 PreLIdxX2 = PreLIdx

@@ -61,6 +61,8 @@ Public Class SheetTests
         Assert.Equal(5.0, Bc(InIdx(5).Bc).coord)   ' BCY under a BCY at 1.0
         Assert.Equal(1, Ms(InIdx(3).Ms).p)   ' NMP at the point of the NMP above
         Assert.Equal(1, Gm(InIdx(14).Gm).p1)   ' LIPH at the point of the LIPP above the LICC at 3
+        Dim lines = frm.SprInput.Sheets("ライン")
+        Assert.Equal({"1", "2"}, {lines.Cells(8, 3).Text, lines.Cells(11, 4).Text})   ' LICC offsets under an LINP at 3 and an LICN at 4
     End Sub
 
     <Fact>
