@@ -269,61 +269,61 @@ Partial Module MdInput
                         If dim99(2) <= dim99(4) + dim99(4) + dim99(5) Then Return numRow.ToString & "行目の梁プロパティデータをチェックして下さい。" & vbLf & "断面タイプ" & Ba(num.Bar).Type & "の寸法のDIM2がDIM4+DIM4+DIM5以下になっています。"
                         If dim99(3) <= dim99(4) + dim99(4) Then Return numRow.ToString & "行目の梁プロパティデータをチェックして下さい。" & vbLf & "断面タイプ" & Ba(num.Bar).Type & "の寸法のDIM3がDIM4+DIM4以下になっています。"
                 End Select
+            End If
 
-                '実行時の場合 JISの場合 梁を実行する　かつ　梁を実行中のみ有効
-                If flagExec Then
-                    If Ba(num.Bar).Type.Trim.ToUpper.Substring(0, 1) = "J" Then
-                        ' Only a second letter of L, I, C or H goes on to the lookup. Any other J
-                        ' type returns "" at once and skips the remaining steps.
-                        Select Case Ba(num.Bar).Type.Trim.ToUpper.Substring(1, 1)
-                            Case "L", "I", "C", "H"
-                            Case Else
-                                Return ""
-                        End Select
+            '実行時の場合 JISの場合 梁を実行する　かつ　梁を実行中のみ有効
+            If flagExec Then
+                If Ba(num.Bar).Type.Trim.ToUpper.Substring(0, 1) = "J" Then
+                    ' Only a second letter of L, I, C or H goes on to the lookup. Any other J
+                    ' type returns "" at once and skips the remaining steps.
+                    Select Case Ba(num.Bar).Type.Trim.ToUpper.Substring(1, 1)
+                        Case "L", "I", "C", "H"
+                        Case Else
+                            Return ""
+                    End Select
 
-                        ' The library file is read once. flagJisBarData stays True afterwards, so
-                        ' later J rows reuse the loaded data. A load error is returned as is,
-                        ' without the row number.
-                        If Not flagJisBarData Then
-                            Dim file As String = ""
-                            If Main.FileBarPropJis.Length <> 0 Then
-                                file = Main.FileBarPropJis
-                            Else
-                                file = FileBarPropJis
-                            End If
-                            buf = GetFileBarJisData(file)
-                            If buf.Length <> 0 Then Return buf
-                            flagJisBarData = True
+                    ' The library file is read once. flagJisBarData stays True afterwards, so
+                    ' later J rows reuse the loaded data. A load error is returned as is,
+                    ' without the row number.
+                    If Not flagJisBarData Then
+                        Dim file As String = ""
+                        If Main.FileBarPropJis.Length <> 0 Then
+                            file = Main.FileBarPropJis
+                        Else
+                            file = FileBarPropJis
                         End If
-                        ' SetBarValue fills the entry from the loaded data, and any message it
-                        ' returns is prefixed with the row number.
-                        buf = SetBarValue(num.Bar)
-                        If buf.Length <> 0 Then
-                            Return numRow.ToString & "行目の梁プロパティデータをチェックして下さい。" & vbLf & buf
+                        buf = GetFileBarJisData(file)
+                        If buf.Length <> 0 Then Return buf
+                        flagJisBarData = True
+                    End If
+                    ' SetBarValue fills the entry from the loaded data, and any message it
+                    ' returns is prefixed with the row number.
+                    buf = SetBarValue(num.Bar)
+                    If buf.Length <> 0 Then
+                        Return numRow.ToString & "行目の梁プロパティデータをチェックして下さい。" & vbLf & buf
+                    End If
+                ElseIf Ba(num.Bar).Type.Trim.ToUpper.Substring(0, 1) = "U" Then
+                    Select Case Ba(num.Bar).Type.Trim.ToUpper.Substring(1, 1)
+                        Case "L", "I", "C", "H"
+                        Case Else
+                            Return ""
+                    End Select
+                    ' The user file is loaded once in the same way, tracked by
+                    ' flagUserBarData.
+                    If Not flagUserBarData Then
+                        Dim file As String = ""
+                        If Main.FileBarPropJis.Length <> 0 Then
+                            file = Main.FileBarPropUser
+                        Else
+                            file = FileBarPropUser
                         End If
-                    ElseIf Ba(num.Bar).Type.Trim.ToUpper.Substring(0, 1) = "U" Then
-                        Select Case Ba(num.Bar).Type.Trim.ToUpper.Substring(1, 1)
-                            Case "L", "I", "C", "H"
-                            Case Else
-                                Return ""
-                        End Select
-                        ' The user file is loaded once in the same way, tracked by
-                        ' flagUserBarData.
-                        If Not flagUserBarData Then
-                            Dim file As String = ""
-                            If Main.FileBarPropJis.Length <> 0 Then
-                                file = Main.FileBarPropUser
-                            Else
-                                file = FileBarPropUser
-                            End If
-                            buf = GetFileBarUserData(file)
-                            If buf.Length <> 0 Then Return buf
-                            flagUserBarData = True
-                        End If
-                        buf = SetBarValue(num.Bar)
-                        If buf.Length <> 0 Then
-                            Return numRow.ToString & "行目の梁プロパティデータをチェックして下さい。" & vbLf & buf
-                        End If
+                        buf = GetFileBarUserData(file)
+                        If buf.Length <> 0 Then Return buf
+                        flagUserBarData = True
+                    End If
+                    buf = SetBarValue(num.Bar)
+                    If buf.Length <> 0 Then
+                        Return numRow.ToString & "行目の梁プロパティデータをチェックして下さい。" & vbLf & buf
                     End If
                 End If
             End If

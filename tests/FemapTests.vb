@@ -101,6 +101,10 @@ Public Class FemapTests
         Assert.Equal({"Femapの処理を終了しました。"}, Ui.Click(frm.MnuFileOpenExec, Ui.FileName(ModelIn(dir, "frame.inp"))))
         Assert.Equal("PORTAL FRAME", Main.Title.Trim())
         Assert.True(File.Exists(Path.Combine(dir, "frame.dat")))
+        ' a JIS section the workbook lacks is looked up by the reader and refused at its line
+        Dim jis = ModelIn(dir, "frame.inp")
+        File.WriteAllText(jis, File.ReadAllText(jis).Replace("BAR , 50.0 , 100.0", "JL99x99x9"))
+        Assert.Equal({"10行目の梁プロパティデータをチェックして下さい。" & vbLf & "断面タイプJL99x99x9はJIS梁部材データベースにありません。"}, Ui.Click(frm.MnuFileOpenExec, Ui.FileName(jis)))
     End Sub
 
     <Fact>
