@@ -312,7 +312,7 @@ Partial Module MdInput
                     ' flagUserBarData.
                     If Not flagUserBarData Then
                         Dim file As String = ""
-                        If Main.FileBarPropJis.Length <> 0 Then
+                        If Main.FileBarPropUser.Length <> 0 Then
                             file = Main.FileBarPropUser
                         Else
                             file = FileBarPropUser

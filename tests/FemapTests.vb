@@ -105,6 +105,10 @@ Public Class FemapTests
         Dim jis = ModelIn(dir, "frame.inp")
         File.WriteAllText(jis, File.ReadAllText(jis).Replace("BAR , 50.0 , 100.0", "JL99x99x9"))
         Assert.Equal({"10行目の梁プロパティデータをチェックして下さい。" & vbLf & "断面タイプJL99x99x9はJIS梁部材データベースにありません。"}, Ui.Click(frm.MnuFileOpenExec, Ui.FileName(jis)))
+        ' a user section, with the JIS workbook named in the file (FJ) and no user workbook (FU): the default one
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "部材合成_JIS.xlsx"), Path.Combine(dir, "jis.xlsx"))
+        File.WriteAllText(jis, File.ReadAllText(jis).Replace("JL99x99x9", "UL100x100x8").Replace("FE ,", "FJ , jis.xlsx" & vbLf & "FE ,"))
+        Assert.Equal({"Femapの処理を終了しました。"}, Ui.Click(frm.MnuFileOpenExec, Ui.FileName(jis)))
     End Sub
 
     <Fact>
