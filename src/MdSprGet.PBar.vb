@@ -157,6 +157,10 @@ Partial Module MdSprGet
                                             End If
                                             Exit For
                                         End If
+                                        ' Every PbarType after INPUT needs DIM1 at least, so i is 1
+                                        ' from here and a row with no DIM value is refused; the
+                                        ' first DIM read sets i to the full count.
+                                        If Array.IndexOf(PbarType, Ba(num.Bar).Type) > 0 Then i = 1
                                     Case Else
                                         ' Every other filled column must parse as a Double, using
                                         ' the current culture's number format.
@@ -297,17 +301,17 @@ Partial Module MdSprGet
                                         Case "J", "U"
 
                                         Case Else
-                                            ' While i is 0, no dimension has been read yet for
-                                            ' this row. None of these cases acts, so every empty
-                                            ' cell here is accepted.
+                                            ' i is 0 for an INPUT row or a TYPE not in PbarType.
+                                            ' None of these cases acts, so every empty cell here
+                                            ' is accepted.
                                             If i = 0 Then
                                                 Select Case .ColumnHeader.Cells(0, Col).Text
                                                     Case "断面積", "断面二次Iz", "断面二次Iy", "ねじり定数"
 
                                                 End Select
                                             Else
-                                                ' After the first dimension sets i, every later
-                                                ' empty cell up to the exit column is an error. The
+                                                ' Once the TYPE sets i, every later empty cell up
+                                                ' to the exit column is an error. The
                                                 ' only exception is a cell whose CanFocus is False,
                                                 ' which is not required.
                                                 If .Cells(Row, Col).CanFocus Then

@@ -70,6 +70,10 @@ Public Class SheetTests
         Dim frm = Opened(FileModelTests.Data("minimal.inp"))
         frm.SprInput.Sheets(0).Cells(6, 0).Value = 0  ' 処理ステップ: analysis needs SID and a load
         Assert.Equal({"拘束(SID)は必ず入力して下さい。"}, Ui.Click(frm.MnuFileSave))
+        frm = Opened(FileModelTests.Data("minimal.inp"))
+        frm.SprInput.Sheets("梁プロパティ").Cells(0, 5).Text = ""  ' the BAR row with no DIM at all
+        frm.SprInput.Sheets("梁プロパティ").Cells(0, 6).Text = ""
+        Assert.Equal({"DIM1は必ず入力して下さい。"}, Ui.Click(frm.MnuFileSave))
         ' a blank coordinate of the first X plane, after a read whose first plane was an X plane
         Dim model = Path.Combine(FemapTests.NewFolder(), "planes.inp")
         Dim withPlanes = Sub(planes As String) File.WriteAllText(model, File.ReadAllText(FileModelTests.Data("minimal.inp")).Replace("END", planes & vbCrLf & "END"))
