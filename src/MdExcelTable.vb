@@ -346,7 +346,7 @@ Module MdExcelTable
                 Select Case SheetName(i)
                     ' Only these six section sheets are loaded, and any other sheet is ignored.
                     Case "等辺山形鋼", "不等辺山形鋼", "不等辺不等厚山形鋼", "I形鋼", "みぞ形鋼", "H形鋼"
-                        StrRtn = GetFileBarJisDataAll(FileBarPropJis, SheetName(i))
+                        StrRtn = GetFileBarJisDataAll(GetFile, SheetName(i))
                         ' A failing sheet is reported in a message box and the loop carries on.
                         ' The value returned is that of the last sheet loaded.
                         If StrRtn.Length() <> 0 Then
@@ -550,7 +550,7 @@ Module MdExcelTable
                 If SheetName(i).Length() = 0 Then Continue For
                 Select Case SheetName(i)
                     Case "等辺山形鋼", "不等辺山形鋼", "不等辺不等厚山形鋼", "I形鋼", "みぞ形鋼", "H形鋼"
-                        StrRtn = GetFileBarUserDataAll(FileBarPropUser, SheetName(i))
+                        StrRtn = GetFileBarUserDataAll(GetFile, SheetName(i))
                         If StrRtn.Length() <> 0 Then
                             GetFileBarUserData = StrRtn
                             Exit Function

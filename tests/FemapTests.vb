@@ -109,6 +109,17 @@ Public Class FemapTests
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "部材合成_JIS.xlsx"), Path.Combine(dir, "jis.xlsx"))
         File.WriteAllText(jis, File.ReadAllText(jis).Replace("JL99x99x9", "UL100x100x8").Replace("FE ,", "FJ , jis.xlsx" & vbLf & "FE ,"))
         Assert.Equal({"Femapの処理を終了しました。"}, Ui.Click(frm.MnuFileOpenExec, Ui.FileName(jis)))
+        ' a user section that only the user workbook named in the file (FU) holds
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "部材合成_USER.xlsx"), Path.Combine(dir, "user.xlsx"))
+        Using zip As New Compression.ZipArchive(File.Open(Path.Combine(dir, "user.xlsx"), FileMode.Open), Compression.ZipArchiveMode.Update)
+            Using strings = zip.GetEntry("xl/sharedStrings.xml").Open()
+                Dim xml = New StreamReader(strings).ReadToEnd()
+                strings.SetLength(0)
+                Dim w As New StreamWriter(strings) : w.Write(xml.Replace("150X150X12", "160X160X12")) : w.Flush()
+            End Using
+        End Using
+        File.WriteAllText(jis, File.ReadAllText(jis).Replace("UL100x100x8", "UL160x160x12").Replace("FE ,", "FU , user.xlsx" & vbLf & "FE ,"))
+        Assert.Equal({"Femapの処理を終了しました。"}, Ui.Click(frm.MnuFileOpenExec, Ui.FileName(jis)))
     End Sub
 
     <Fact>
