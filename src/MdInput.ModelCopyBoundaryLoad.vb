@@ -149,20 +149,21 @@ Partial Module MdInput
                                 If Lo(ii).id >= IDstart And Lo(ii).id <= IDs2 Then
                                     kk = InIdx(Lo(ii).id).Lo
 
-                                    ' These changes are stored in CopyLo(i), so the new type holds
-                                    ' for the remaining sources and repeat sets of this request.
-                                    If .iType = 24 And Lo(kk).iType = 34 Then .iType = 34
-                                    If .iType = 26 And Lo(kk).iType = 36 Then .iType = 36
+                                    ' A source of a type the request covers is matched through
+                                    ' iTyp, so CopyLo(i) keeps its type for the other sources.
+                                    Dim iTyp As Integer = .iType
+                                    If iTyp = 24 And Lo(kk).iType = 34 Then iTyp = 34
+                                    If iTyp = 26 And Lo(kk).iType = 36 Then iTyp = 36
 
                                     ''合力を二力に分解のため
                                     If Main.Dimension = 2 Then
-                                        If .iType = 33 And Lo(kk).iType = 24 Then .iType = Lo(kk).iType
+                                        If iTyp = 33 And Lo(kk).iType = 24 Then iTyp = Lo(kk).iType
                                     ElseIf Main.Dimension = 3 Then
-                                        If .iType = 33 And (Lo(kk).iType >= 41 And Lo(kk).iType <= 46) Then .iType = Lo(kk).iType
+                                        If iTyp = 33 And (Lo(kk).iType >= 41 And Lo(kk).iType <= 46) Then iTyp = Lo(kk).iType
                                     End If
-                                    If .iType = 26 And (Lo(kk).iType >= 51 And Lo(kk).iType <= 56) Then .iType = Lo(kk).iType
-                                    ' Only sources whose type equals the request type are copied.
-                                    If .iType = Lo(kk).iType And .iType > 0 Or .iType = Lo(kk).iType Then
+                                    If iTyp = 26 And (Lo(kk).iType >= 51 And Lo(kk).iType <= 56) Then iTyp = Lo(kk).iType
+                                    ' Only sources whose type equals iTyp are copied.
+                                    If iTyp = Lo(kk).iType And iTyp > 0 Or iTyp = Lo(kk).iType Then
                                         ' For example, ID 100 with incL 50 and j 2 gives 200.
                                         IDs = Lo(ii).id + .incL(k) * j
                                         If IDs > 999 Then

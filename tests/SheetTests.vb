@@ -63,6 +63,7 @@ Public Class SheetTests
         Assert.Equal(1, Gm(InIdx(14).Gm).p1)   ' LIPH at the point of the LIPP above the LICC at 3
         Dim lines = frm.SprInput.Sheets("ライン")
         Assert.Equal({"1", "2"}, {lines.Cells(8, 3).Text, lines.Cells(11, 4).Text})   ' LICC offsets under an LINP at 3 and an LICN at 4
+        Assert.Equal({"MOMC", "FORC"}, {Lo(InIdx(18).Lo).Type, Lo(InIdx(19).Lo).Type})   ' CPLOC copies of both
     End Sub
 
     <Fact>
