@@ -82,7 +82,9 @@ Partial Module MdFemap
                 End If
 
                 ' data comp set
-                bce.ID = id
+                ' With sp too the count is the equation ID, as a scalar point ID could equal the
+                ' count of another call without sp in the same set.
+                bce.ID = numSpoint
                 bce.dof(0) = compI           ' 成分
                 bce.dof(1) = 0
                 bce.dof(2) = compI           ' 成分
@@ -94,7 +96,7 @@ Partial Module MdFemap
                 bce.coefficient(1) = 1
                 bce.coefficient(2) = -1
 
-                bce.Put(id)
+                bce.Put(numSpoint)
             Next
 
             bcn = Nothing

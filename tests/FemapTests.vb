@@ -151,5 +151,7 @@ Public Class FemapTests
         Run(dir, "csys_lnbc.inp")
         Dim lines = Deck(dir, "csys_lnbc.inp")
         Assert.Equal({"SPC1", "1", "3", NodeAt(lines, 866.0254, 500, 0)}, Cards(lines, "SPC1").Single(Function(c) c(2) = "3"))
+        ' MPC 2 (no scalar point) counts its six equations on from MPC 1's, whose scalar point is 6
+        Assert.Equal(7, Cards(lines, "MPC").Count)
     End Sub
 End Class
