@@ -237,7 +237,7 @@ Module MdFemapIdSet
             Call feCurve.first
             Do
                 np = 0
-                ' Each curve type gets its own reference centre. Type 0 averages two standard
+                ' Each curve type gets its own reference centre. Types 0 and 5 average two standard
                 ' points, type 3 averages four and type 4 averages its B-spline point count. Types
                 ' 1 and 2 take standard point 0 as it is.
                 Select Case feCurve.Type
@@ -256,11 +256,11 @@ Module MdFemapIdSet
                         np = feCurve.BSplineNumPoints
 
                     Case 5
-
+                        np = 2
                 End Select
 
                 Select Case feCurve.Type
-                    Case 0, 3, 4
+                    Case 0, 3, 4, 5
                         cx = 0
                         cy = 0
                         cz = 0

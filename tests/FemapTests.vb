@@ -55,6 +55,12 @@ Public Class FemapTests
         Assert.Equal({"50.", "100."}, lines(Array.FindIndex(lines, Function(l) l.StartsWith("PBARL   1")) + 1).Split({" "c}, StringSplitOptions.RemoveEmptyEntries))
         Assert.Equal({"MAT1", "1", "205000.", "79000.", "0.3", "7.85-9"}, Cards(lines, "MAT1").Single())
         Assert.True(File.Exists(Path.Combine(dir, "frame.modfem")))
+        ' ID設定 by a curve's centre (type 614) over a solid's edge (curve type 5) from foot to foot
+        Dim column1 = MdFemap.femap.feCurve, column2 = MdFemap.femap.feCurve, edge = MdFemap.femap.feCurve, id As Integer
+        column1.Get(Gm(InIdx(1).Gm).fidx) : column2.Get(Gm(InIdx(3).Gm).fidx)
+        edge.type = 5 : edge.StdPoint(0) = column1.StdPoint(0) : edge.StdPoint(1) = column2.StdPoint(1) : edge.Put(99)
+        Assert.Equal("", MdFemapIdSet.GetLineIdCenter(2000, 0, 0, id))
+        Assert.Equal(99, id)
     End Sub
 
     ''' <summary>The edge x = 0 (curve 4) is fixed: every node on it, the corners other meshes made too.</summary>
