@@ -200,8 +200,9 @@ Partial Module MdFemap
                         If Commandname.Length AndAlso Not IO.File.Exists(Commandname) Then Return "DOSコマンドの" + Commandname + "は存在しません。"
                         Dim ParaCommand As String = CommandPara
                         ' The whole parameter string is upper-cased. &INPUT matches in any case,
-                        ' and the remaining parameters reach the solver upper-case.
-                        ParaCommand = ParaCommand.ToUpper.Replace("&INPUT", Main.FileExport)
+                        ' and the remaining parameters reach the solver upper-case. The file is
+                        ' quoted, so a path with spaces stays one argument.
+                        ParaCommand = ParaCommand.ToUpper.Replace("&INPUT", """" & Main.FileExport & """")
                         Dim defaultDir As String = IO.Directory.GetCurrentDirectory
                         Try
                             ' The started process inherits this directory, so relative solver

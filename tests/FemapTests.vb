@@ -92,6 +92,20 @@ Public Class FemapTests
         Assert.All(edited, Sub(id) Assert.NotEqual(0, Gm(InIdx(id).Gm).fidx))
     End Sub
 
+    ''' <summary>Analysis (step 0) with the MSC/NASTRAN command: &amp;INPUT gives the exported file as one
+    ''' argument though its folder's name holds a space.</summary>
+    <Fact>
+    Public Sub SolverGetsTheExportedFile()
+        Dim dir = Path.Combine(NewFolder(), "with space"), solver = Path.Combine(NewFolder(), "solver")
+        Directory.CreateDirectory(dir)
+        File.WriteAllText(solver, "#!/bin/sh" & vbLf & "printf '%s\n' ""$@"" > ""$0.args""" & vbLf)
+        Process.Start("chmod", "+x " & solver).WaitForExit()
+        Dim f = ModelIn(dir, "frame.inp")
+        File.WriteAllText(f, File.ReadAllText(f).Replace("AN , 0 , 1", "AN , 0 , 0").Replace("CN , 1", "CN , 0").Replace("END", "OPEX , " & solver & " , &INPUT bat=no" & vbCrLf & "END"))
+        Assert.Empty(Ui.Click(SheetTests.Opened(f).MnuFemapExecEexec))   ' step 0 offers the results menu instead of a message
+        Assert.Equal({dir & "\frame.dat", "BAT=NO"}, File.ReadAllLines(solver & ".args"))
+    End Sub
+
     <Fact>
     Public Sub EmptyGeometryIsRefused()
         Dim frm = SheetTests.NewForm()
