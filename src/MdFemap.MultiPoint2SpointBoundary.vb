@@ -76,14 +76,12 @@ Partial Module MdFemap
 
                     bcn.Put(id)
                 Else
-                    ' Without sp, the running count only serves as a unique equation ID.
                     numSpoint += 1
-                    id = numSpoint
                 End If
 
                 ' data comp set
-                ' With sp too the count is the equation ID, as a scalar point ID could equal the
-                ' count of another call without sp in the same set.
+                ' The running count is the equation ID, with or without sp, as a scalar point ID
+                ' could equal the count of another call without sp in the same set.
                 bce.ID = numSpoint
                 bce.dof(0) = compI           ' 成分
                 bce.dof(1) = 0
